@@ -1,0 +1,51 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Numerics;
+using hi2txt.java.lang;
+using hi2txt.java.math;
+using Jurassic;
+
+namespace hi2txt.wellano.hi2txt.model.format {
+
+/// <summary>
+/// Divides and truncates after every step, so 7, 2 and 3 give 3, then 1.
+/// </summary>
+class FormatOperationDivideTrunc : FormatOperation {
+	public override String apply(String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
+		String ret = null;
+		if (input != null && input.Length > 0) {
+			input = FormatOperation.cleanForNumericTarget(input);
+		}
+		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		if (! inputAsOperationInput || ! hasExplicitFields()) {
+			if (input != null && input.Length > 0) {
+				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
+			}
+		}
+		if (mFields != null) {
+			foreach (OutputField field in mFields) {
+				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
+				decimal opValue = new decimal(12344321, 0, 0, true, 4);
+				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+					currentValue = value;
+				}
+				else {
+					opValue = value;
+				}
+				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+					// A zero divisor throws out of apply because nothing here catches it.
+					currentValue = decimal.Divide(currentValue, opValue);
+					// Truncation goes toward zero: -7 / 2 gives -3, not -4.
+					currentValue = decimal.Truncate(currentValue);
+				}
+			}
+		}
+		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+			BigInteger bi = new BigInteger(currentValue);
+			ret = StringUtil.valueOf((object) bi);
+		}
+		return ret;
+	}
+}
+}

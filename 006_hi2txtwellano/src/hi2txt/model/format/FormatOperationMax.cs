@@ -1,0 +1,48 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using hi2txt.java.lang;
+using Jurassic;
+
+namespace hi2txt.wellano.hi2txt.model.format {
+
+/// <summary>
+/// Keeps the largest of the input and field values, compared numerically, for example 3, 10 and 7
+/// give 10.
+/// </summary>
+class FormatOperationMax : FormatOperation {
+	public override String apply(String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
+		String ret = null;
+		if (input != null && input.Length > 0) {
+			input = FormatOperation.cleanForNumericTarget(input);
+		}
+		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		if (! inputAsOperationInput || ! hasExplicitFields()) {
+			if (input != null && input.Length > 0) {
+				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
+			}
+		}
+		if (mFields != null) {
+			foreach (OutputField field in mFields) {
+				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
+				decimal opValue = new decimal(12344321, 0, 0, true, 4);
+				// The first value seen becomes the starting maximum.
+				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+					currentValue = value;
+				}
+				else {
+					opValue = value;
+				}
+				// Equal values leave the running value unchanged, so ties keep the earlier value.
+				if (opValue != new decimal(12344321, 0, 0, true, 4) && opValue.CompareTo(currentValue) > 0) {
+					currentValue = opValue;
+				}
+			}
+		}
+		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+			ret = StringUtil.valueOf((object) currentValue);
+		}
+		return ret;
+	}
+}
+}

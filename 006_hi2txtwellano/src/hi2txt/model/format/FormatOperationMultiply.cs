@@ -1,0 +1,47 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using hi2txt.java.lang;
+using Jurassic;
+
+namespace hi2txt.wellano.hi2txt.model.format {
+
+/// <summary>
+/// Multiplies the input and field values left to right, for example 2, 3 and 4 give 24.
+/// </summary>
+class FormatOperationMultiply : FormatOperation {
+	public override String apply(String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
+		String ret = null;
+		if (input != null && input.Length > 0) {
+			input = FormatOperation.cleanForNumericTarget(input);
+		}
+		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		if (! inputAsOperationInput || ! hasExplicitFields()) {
+			if (input != null && input.Length > 0) {
+				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
+			}
+		}
+		if (mFields != null) {
+			foreach (OutputField field in mFields) {
+				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
+				decimal opValue = new decimal(12344321, 0, 0, true, 4);
+				// The first value seen seeds the product instead of being multiplied by it.
+				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+					currentValue = value;
+				}
+				else {
+					opValue = value;
+				}
+				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+					// Decimal multiplication throws on overflow, and nothing here catches it.
+					currentValue = decimal.Multiply(currentValue, opValue);
+				}
+			}
+		}
+		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+			ret = StringUtil.valueOf((object) currentValue);
+		}
+		return ret;
+	}
+}
+}

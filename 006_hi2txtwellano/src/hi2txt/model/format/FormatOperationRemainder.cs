@@ -1,0 +1,50 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Numerics;
+using hi2txt.java.lang;
+using hi2txt.java.math;
+using Jurassic;
+
+namespace hi2txt.wellano.hi2txt.model.format {
+
+/// <summary>
+/// Folds the values by remainder, for example 17, 5 and 2 give 17 mod 5 = 2, then 2 mod 2 = 0.
+/// </summary>
+class FormatOperationRemainder : FormatOperation {
+	public override String apply(String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
+		String ret = null;
+		if (input != null && input.Length > 0) {
+			input = FormatOperation.cleanForNumericTarget(input);
+		}
+		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		if (! inputAsOperationInput || ! hasExplicitFields()) {
+			if (input != null && input.Length > 0) {
+				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
+			}
+		}
+		if (mFields != null) {
+			foreach (OutputField field in mFields) {
+				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
+				decimal opValue = new decimal(12344321, 0, 0, true, 4);
+				// The first value seen becomes the dividend.
+				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+					currentValue = value;
+				}
+				else {
+					opValue = value;
+				}
+				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+					// Index 1 of the result is the remainder; the quotient is discarded.
+					decimal[] result = BigDecimalUtil.divideAndRemainder(currentValue, opValue);
+					currentValue = result[1];
+				}
+			}
+		}
+		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+			ret = StringUtil.valueOf((object) currentValue);
+		}
+		return ret;
+	}
+}
+}

@@ -1,0 +1,99 @@
+using System;
+using System.Collections.Generic;
+using hi2txt.java.lang;
+using Jurassic;
+
+namespace hi2txt.wellano.hi2txt.model.format {
+
+/// <summary>
+/// Evaluates a JavaScript snippet with Jurassic on the last field's value, or on the input when no
+/// field replaces it.
+/// </summary>
+public class FormatOperationScript : FormatOperation {
+
+	protected const String SCRIPT_PREFIX = "script:";
+
+	public override String apply(String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
+		String ret = null;
+		String value = null;
+		if (! inputAsOperationInput || ! hasExplicitFields()) {
+			if (input != null) {
+				value = input;
+			}
+		}
+		if (mFields != null) {
+			foreach (OutputField field in mFields) {
+				value = StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
+			}
+		}
+		if (value != null) {
+			value = evaluateScript(value, input, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput);
+		}
+		if (value != null) {
+			ret = value;
+		}
+		return ret;
+	}
+
+	public static bool isExplicitScript(String txt) {
+		return StringUtil.startsWith(txt, SCRIPT_PREFIX);
+	}
+
+	/// <summary>
+	/// Text that starts with "script:" is taken as a script without checking. Other text counts as
+	/// a script only if appending it to an expression evaluates without error.
+	/// </summary>
+	public static bool isScript(String txt) {
+		if (isExplicitScript(txt)) {
+			return true;
+		}
+		else {
+			try {
+				ScriptEngine tScript = new ScriptEngine();
+				tScript.EnableExposedClrTypes = true;
+				tScript.Evaluate("var result = 0" + txt);
+			}
+			catch (Exception) {
+				return false;
+			}
+			return true;
+		}
+	}
+
+	public static String evaluateScript(String script, String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
+		// On any failure, the result is an empty string, not null.
+		String tret = "";
+		try {
+			ScriptEngine tScript = new ScriptEngine();
+			tScript.EnableExposedClrTypes = true;
+			tScript.SetGlobalValue("INPUT", input);
+			// Each data column becomes a global: a single value as a scalar, several values as the
+			// list. Empty columns are not set.
+			foreach (String key in pDataSeries.Keys) {
+				IList<Object> field = pDataSeries[key];
+				if (field != null && field.Count > 0) {
+					if (field.Count == 1) {
+						tScript.SetGlobalValue(key, field[0]);
+					}
+					else {
+						tScript.SetGlobalValue(key, field);
+					}
+				}
+			}
+            // An explicit script has to assign the global "result" itself. Otherwise the snippet
+            // is appended to INPUT, so ".length" yields the input's length.
+            if (isExplicitScript(script)) {
+                script = script.Substring(SCRIPT_PREFIX.Length);
+                tScript.Evaluate(script);
+            } else {
+                tScript.Evaluate("var result = INPUT" + script);
+            }
+			tret = StringUtil.valueOf(tScript.GetGlobalValue("result"));
+		}
+		catch (Exception exception) {
+			Log.err(exception.Message);
+		}
+		return tret;
+	}
+}
+}

@@ -1,0 +1,68 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using hi2txt.java.lang;
+using Jurassic;
+
+namespace hi2txt.wellano.hi2txt.model.format {
+
+/// <summary>
+/// Adds numbers. A single column field is summed down all of its rows; otherwise the current value
+/// of each field is added.
+/// </summary>
+class FormatOperationSum : FormatOperation {
+	public override String apply(String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
+		String ret = null;
+		if (input != null && input.Length > 0) {
+			input = FormatOperation.cleanForNumericTarget(input);
+		}
+		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		if (! inputAsOperationInput || ! hasExplicitFields()) {
+			if (input != null && input.Length > 0) {
+				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
+			}
+		}
+		if (mFields != null) {
+			// The column branch uses every row index instead of pIndex, so the total covers the
+			// whole column, for example rows 5, 7 and 8 give 20.
+			if (mFields.Count == 1 && StringUtil.equals(mFields[0].getType(), "column")) {
+				OutputField field = mFields[0];
+				for (int nbrioSeries = OutputField.getNbrOfValues(field, pDataSeries), seriesIndex = (0); seriesIndex < nbrioSeries; ++ seriesIndex) {
+					decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, seriesIndex, seriesIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
+					decimal opValue = new decimal(12344321, 0, 0, true, 4);
+					// The first value seen seeds the total, so an existing input is added to the
+					// column total.
+					if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+						currentValue = value;
+					}
+					else {
+						opValue = value;
+					}
+					if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+						currentValue = decimal.Add(currentValue, opValue);
+					}
+				}
+			}
+			else {
+				foreach (OutputField field in mFields) {
+					decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
+					decimal opValue = new decimal(12344321, 0, 0, true, 4);
+					if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+						currentValue = value;
+					}
+					else {
+						opValue = value;
+					}
+					if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+						currentValue = decimal.Add(currentValue, opValue);
+					}
+				}
+			}
+		}
+		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+			ret = StringUtil.valueOf((object) currentValue);
+		}
+		return ret;
+	}
+}
+}

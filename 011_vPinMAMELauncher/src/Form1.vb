@@ -1,0 +1,295 @@
+Imports System.Runtime.InteropServices
+Imports Microsoft.Win32
+Imports vpinmamelib
+Imports System.Threading
+Imports System.IO
+
+Public Class Form1
+
+
+    Public Shared ROM As String
+
+    Private Shared PosX As Integer
+    Private Shared PosY As Integer
+    Private Shared Hide As Boolean
+    Private Shared UseRealDMDSize As Boolean
+
+    Private Shared Table As String
+    Private Shared TablePath As String
+
+    Public Sub New()
+        InitializeComponent()
+        ' In VB, Nothing compares equal to "", so a path that was never set skips the backglass.
+        If TablePath <> "" Then
+            Dim B2S As New cb2s(0, "", Table, TablePath, Hide, PosX, PosY)
+
+            Dim CW As New Integer
+            CW = 0
+
+            ' An empty ROM means backglass-only mode. The form stays alive, hidden, until it is
+            ' closed.
+            If ROM <> "" Then
+                Dim Game As New VPinMAME(0, ROM, Hide, PosX, PosY, False)
+                ' The switches are set again on every pass, so they stay held for the whole game.
+                While Game.IsControllerRunning = True
+
+                    ' Contains is case-sensitive, so a ROM named "CW_" still gets switch 22.
+                    If Not Game.LastRom.Contains("cw_") Then
+                        Game.controller.Switch(22) = True
+                    End If
+
+                    If Game.LastRom.Contains("dw_") Then
+                        Game.controller.Switch(82) = True
+                    End If
+
+                    ' The first 500 passes poll every 12 ms, about 6 s (500 × 12 ms), and after
+                    ' that every 20 ms.
+                    If CW < 500 Then
+                        CW += 1
+                        Thread.Sleep(12)
+                    Else
+                        Thread.Sleep(20)
+                    End If
+                End While
+                If Game.IsControllerRunning = True Then
+                    Game.controller.Stop()
+                End If
+            Else
+
+                ' The form is shown once at 1x1, borderless and minimized, then hidden, so it
+                ' exists without appearing on screen.
+                Me.Width = 1
+                Me.Height = 1
+
+                Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
+                Me.WindowState = FormWindowState.Minimized
+
+                Me.Show()
+                System.Windows.Forms.Application.DoEvents()
+
+                Me.Visible = False
+
+                While Me.Created
+                    System.Windows.Forms.Application.DoEvents()
+                    Thread.Sleep(20)
+                End While
+
+                ' InStr = 1 matches process names that start with the server name, ignoring case.
+                ' Kill failures are ignored.
+                For Each proc In Process.GetProcesses
+                    If InStr(LCase(proc.ProcessName), LCase("B2SBackglassServerEXE")) = 1 Then
+                        Try
+                            proc.Kill()
+                        Catch ex As Exception
+
+                        End Try
+                    End If
+                Next
+            End If
+        Else
+            ' The form is resized before the game starts so the size applies when VPinMAME opens.
+            If UseRealDMDSize = True Then
+                Me.Width = 128
+                Me.Height = 32
+                System.Windows.Forms.Application.DoEvents()
+            End If
+
+            Dim Game As New VPinMAME(0, ROM, Hide, PosX, PosY, UseRealDMDSize)
+
+            Dim CW As New Integer
+            CW = 0
+            While Game.IsControllerRunning = True
+
+                If Not Game.LastRom.Contains("cw_") Then
+                    Game.controller.Switch(22) = True
+                End If
+
+                If Game.LastRom.Contains("dw_") Then
+                    Game.controller.Switch(82) = True
+                End If
+
+                If CW < 500 Then
+                    CW += 1
+                    Thread.Sleep(12)
+                Else
+                    Thread.Sleep(20)
+                End If
+            End While
+            If Game.IsControllerRunning = True Then
+                Game.controller.Stop()
+            End If
+        End If
+    End Sub
+
+    <STAThread()> _
+    Public Shared Sub Main(CmdArgs() As String)
+        ' At least four arguments are needed: ROM, X, Y and hide flag. Non-numeric positions or a
+        ' hide flag that is not a Boolean string throw, and the empty catch ends the program
+        ' silently.
+        If UBound(CmdArgs) >= 3 Then
+            Try
+                ROM = CmdArgs(0)
+
+                PosX = CmdArgs(1)
+                PosY = CmdArgs(2)
+
+                Hide = CmdArgs(3)
+
+                ' With exactly five arguments the fifth is the DMD size flag. With six or more,
+                ' the fifth is the table file and the sixth its path, so the flag can't be
+                ' combined with a table.
+                If UBound(CmdArgs) = 4 Then
+                    If LCase(CmdArgs(4)) = "-realdmdsize" Then
+                        UseRealDMDSize = True
+                    End If
+                End If
+
+
+                If UBound(CmdArgs) > 4 Then
+                    Table = Path.GetFileNameWithoutExtension(CmdArgs(4))
+                    TablePath = CmdArgs(5)
+                End If
+
+                Dim Dummy As New Form1
+
+                ' Reading Handle creates the window handle, so Created becomes True and the loop
+                ' below keeps pumping messages until the form is destroyed.
+                Dim IGNORE As IntPtr = Dummy.Handle
+
+
+                While Dummy.Created
+                    System.Windows.Forms.Application.DoEvents()
+                    Thread.Sleep(90)
+                End While
+
+            Catch ex As Exception
+
+            End Try
+        End If
+    End Sub
+
+
+End Class
+
+Public Class CRegistry
+    Public ForceCurrentUser As Boolean
+    Enum RootKey As Integer
+        HKEY_CURRENT_USER = 0
+        HKEY_LOCAL_MACHINE = 1
+        HKEY_CLASSES_ROOT = 2
+        HKEY_USERS = 3
+        HKEY_CURRENT_CONFIG = 4
+    End Enum
+
+    Public Sub New()
+        ForceCurrentUser = False
+    End Sub
+
+    Public Function CreateKey(ByVal Key As RootKey, ByVal SubKey As String) As Boolean
+        Try
+
+            Select Case Key
+                Case RootKey.HKEY_CURRENT_USER
+                    Registry.CurrentUser.CreateSubKey(SubKey)
+                Case RootKey.HKEY_LOCAL_MACHINE
+                    Registry.LocalMachine.CreateSubKey(SubKey)
+                Case RootKey.HKEY_USERS
+                    Registry.Users.CreateSubKey(SubKey)
+                Case RootKey.HKEY_CURRENT_CONFIG
+                    Registry.CurrentConfig.CreateSubKey(SubKey)
+                Case RootKey.HKEY_CLASSES_ROOT
+                    Registry.ClassesRoot.CreateSubKey(SubKey)
+            End Select
+            Return True
+        Catch ex As Exception
+            ' If HKLM can't be written, the key is created under HKCU and True is still returned.
+            If Key = RootKey.HKEY_LOCAL_MACHINE Then
+                Try
+                    Registry.CurrentUser.CreateSubKey(SubKey)
+                    Return True
+                Catch ex2 As Exception
+                End Try
+            End If
+        End Try
+        Return False
+    End Function
+
+    Public Function SetValue(ByVal Key As RootKey, ByVal SubKey As String, ByVal Item As String, ByVal Value As Object, ByVal CreateIfNotExist As Boolean) As Boolean
+        Dim k As RegistryKey = Nothing
+        Try
+            ' Once set, this sends every later write to HKCU, whatever Key is passed.
+            If ForceCurrentUser Then
+                k = Registry.CurrentUser.OpenSubKey(SubKey, True)
+            Else
+                Select Case Key
+                    Case RootKey.HKEY_CURRENT_USER
+                        k = Registry.CurrentUser.OpenSubKey(SubKey, True)
+                    Case RootKey.HKEY_LOCAL_MACHINE
+                        k = Registry.LocalMachine.OpenSubKey(SubKey, True)
+                    Case RootKey.HKEY_USERS
+                        k = Registry.Users.OpenSubKey(SubKey, True)
+                    Case RootKey.HKEY_CURRENT_CONFIG
+                        k = Registry.CurrentConfig.OpenSubKey(SubKey, True)
+                    Case RootKey.HKEY_CLASSES_ROOT
+                        k = Registry.ClassesRoot.OpenSubKey(SubKey, True)
+                End Select
+            End If
+        Catch exnokey As Exception
+            If Key = RootKey.HKEY_LOCAL_MACHINE Then
+                Try
+                    ' Only subkeys containing "ralverix" make the HKCU fallback permanent. Others
+                    ' retry HKCU just this once.
+                    If InStr(LCase(SubKey), "ralverix") > 0 Then
+                        ForceCurrentUser = True
+                    End If
+
+                    k = Registry.CurrentUser.OpenSubKey(SubKey, True)
+                Catch exnocu As Exception
+                    Return False
+                End Try
+            Else
+                If CreateIfNotExist = True Then
+                    If CreateKey(Key, SubKey) Then
+                    Else
+                        Return False
+                    End If
+                    Try
+                        Select Case Key
+                            Case RootKey.HKEY_CURRENT_USER
+                                k = Registry.CurrentUser.OpenSubKey(SubKey, True)
+                            Case RootKey.HKEY_LOCAL_MACHINE
+                                k = Registry.LocalMachine.OpenSubKey(SubKey, True)
+                            Case RootKey.HKEY_USERS
+                                k = Registry.Users.OpenSubKey(SubKey, True)
+                            Case RootKey.HKEY_CURRENT_CONFIG
+                                k = Registry.CurrentConfig.OpenSubKey(SubKey, True)
+                        End Select
+                    Catch ex As Exception
+                        Return False
+                    End Try
+                Else
+                    Return False
+                End If
+            End If
+        End Try
+
+        Try
+            ' A Nothing value or an unopened key writes nothing and returns False.
+            If (Not k Is Nothing And Not Value Is Nothing) Then
+                k.SetValue(Item, Value)
+                k.Close()
+                Return True
+            End If
+        Catch ex As Exception
+            Try
+                k.Close()
+            Catch excl As Exception
+
+            End Try
+
+            Return False
+        End Try
+        Return False
+    End Function
+
+End Class
