@@ -73,10 +73,10 @@ ImagesTried:
             Dim NewPlaylistOnlineUsername As String = Module1.Reg.GetValueString(CRegistry.RootKey.HKEY_CURRENT_USER, "Software\PinballX", "U", "").ToString
 
             Dim PS As SYC = New SYC
-            PS.Initialize(SYC.SymmProvEnum.DES)
+            PS.SymmProv(SYC.SymmProvEnum.DES)
             Dim PW As String = ""
             Try
-                PW = PS.Decrypt(Split(Module1.Reg.GetValueString(CRegistry.RootKey.HKEY_CURRENT_USER, "Software\PinballX", "pass", "").ToString, "|||EE")(0), "DECRYPTION_KEY_PLACEHOLDER")
+                PW = PS.DESDecrypt(Split(Module1.Reg.GetValueString(CRegistry.RootKey.HKEY_CURRENT_USER, "Software\PinballX", "pass", "").ToString, "|||EE")(0), "YOUR_ENCRYPTION_KEY")
             Catch ex As Exception
                 Return True
             End Try

@@ -139,7 +139,7 @@ Module Module1
             End If
             Dim newext As String = LCase(Replace(Path.GetExtension(Form1Ref.OpenFileDialog1.FileName), ".", ""))
             If newext = "m4v" Or newext = "mp4" Or newext = "f4v" Or newext = "avi" Then
-                DesFolder = Form1Ref.ReplaceAllCase(DesFolder, "images", "Videos")
+                DesFolder = ReplaceAllCase(DesFolder, "images", "Videos")
             End If
             DesFolder = Application.StartupPath & "\Media\" & LastSysSection & "\" & DesFolder
             If (DoInstructions = False) AndAlso (DoFlyer = False) Then
@@ -337,8 +337,8 @@ Module Module1
 
             Dim newext As String = LCase(Replace(Path.GetExtension(SelecteFile), ".", ""))
             If newext = "m4v" Or newext = "mp4" Or newext = "f4v" Or newext = "avi" Then
-                DesFolder = Form1Ref.ReplaceAllCase(DesFolder, "images", "Videos")
-                LastOnlineFolder = Form1Ref.ReplaceAllCase(LastOnlineFolder, "images", "Videos")
+                DesFolder = ReplaceAllCase(DesFolder, "images", "Videos")
+                LastOnlineFolder = ReplaceAllCase(LastOnlineFolder, "images", "Videos")
             End If
             Dim DesFile As String = DesFolder & "\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & Path.GetExtension(SelecteFile)
             If File.Exists(DesFile) Then

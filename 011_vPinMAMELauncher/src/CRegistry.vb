@@ -119,4 +119,37 @@ Public Class CRegistry
         Return False
     End Function
 
+    Public Function GetValueString(ByVal Key As RootKey, ByVal SubKey As String, ByVal Item As String, ByVal DefaultValue As Object) As Object
+        Dim k As RegistryKey = Nothing
+        Try
+            Select Case Key
+                Case RootKey.HKEY_CURRENT_USER
+                    k = Registry.CurrentUser.OpenSubKey(SubKey, False)
+                Case RootKey.HKEY_LOCAL_MACHINE
+                    k = Registry.LocalMachine.OpenSubKey(SubKey, False)
+                Case RootKey.HKEY_USERS
+                    k = Registry.Users.OpenSubKey(SubKey, False)
+                Case RootKey.HKEY_CURRENT_CONFIG
+                    k = Registry.CurrentConfig.OpenSubKey(SubKey, False)
+                Case RootKey.HKEY_CLASSES_ROOT
+                    k = Registry.ClassesRoot.OpenSubKey(SubKey, False)
+            End Select
+            If Not k Is Nothing Then
+                Dim Value As Object = k.GetValue(Item, DefaultValue)
+                k.Close()
+                Return Value
+            End If
+        Catch ex As Exception
+        End Try
+        Return DefaultValue
+    End Function
+
+    Public Function GetValueInt(ByVal Key As RootKey, ByVal SubKey As String, ByVal Item As String, ByVal DefaultValue As Integer) As Integer
+        Try
+            Return CInt(GetValueString(Key, SubKey, Item, DefaultValue))
+        Catch ex As Exception
+        End Try
+        Return DefaultValue
+    End Function
+
 End Class
