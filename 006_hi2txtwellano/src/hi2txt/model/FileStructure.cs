@@ -85,7 +85,7 @@ namespace hi2txt.wellano.hi2txt.model
 		}
 
 		public string getGameDescription(string game) {
-			IList<string> tried = new hi2txt.java.util.ArrayList<string>();
+			IList<string> tried = new global::hi2txt.java.util.ArrayList<string>();
 			return _getGameDescription(game, tried);
 		}
 
@@ -154,7 +154,7 @@ namespace hi2txt.wellano.hi2txt.model
 			if (mRepositories != null) {
 				return mRepositories;
 			}
-			IList<string> repositories = new hi2txt.java.util.ArrayList<string>();
+			IList<string> repositories = new global::hi2txt.java.util.ArrayList<string>();
 			if (descriptionDB != null && StringUtil.length(descriptionDB) > 0) {
 				addDirectory(repositories, descriptionDB);
 				addFile(repositories, System.IO.Path.Combine(descriptionDB, REPOSITORY_ZIP));
@@ -309,7 +309,7 @@ namespace hi2txt.wellano.hi2txt.model
 		/// zip entries from any folder.
 		/// </summary>
 		public IList<string> getGamesList(string repository) {
-			IList<string> games = new hi2txt.java.util.ArrayList<string>();
+			IList<string> games = new global::hi2txt.java.util.ArrayList<string>();
 			if (FileX.isDirectory(repository)) {
 				System.IO.FileInfo[] files = FileUtil.listFiles(new System.IO.FileInfo(repository), new ExtensionFilter("xml"));
 				for (int i = 0; i < files.Length; i++) {
