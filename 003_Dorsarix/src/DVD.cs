@@ -6,7 +6,7 @@ using System.Runtime.ExceptionServices;
 using System.Runtime.InteropServices;
 using System.Runtime.Remoting;
 
-namespace Dorsarix;
+namespace Dorsarix.DVD;
 
 public partial class DVD : IDisposable
 {
@@ -355,6 +355,7 @@ public partial class DVD : IDisposable
             }
         }
         m_dvd = created;
+        WireEvents();
     }
 
     public unsafe int SetDirectory(string directory)
