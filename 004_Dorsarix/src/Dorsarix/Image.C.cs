@@ -5,7 +5,7 @@ using Microsoft.VisualC;
 namespace Dorsarix
 {
 	/// <threadsafety instance="false"/>
-	public class Image : IDisposable
+	public partial class Image : IDisposable
 	{
 		#region Constants and enumerations
 		#endregion Constants and enumerations
