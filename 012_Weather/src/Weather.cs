@@ -77,8 +77,8 @@ namespace Weather {
             string queryString = string.Format("select * from weather.forecast where woeid in " +
                 "(select woeid from geo.places(1) where text='{0}') and u='{1}' & format=xml",
                 locationString, tempScaleType == TempScaleType.Celsius ? "c" : "f");
-            string url = string.Format("https://query.yahooapis.com/v1/public/yql?q={0}",
-                queryString);
+            string url = string.Format("{0}?q={1}",
+                Properties.Settings.Default.WeatherQueryUrl, queryString);
 
             try {
                 using(WebClient client = new WebClient()) {
@@ -154,7 +154,7 @@ namespace Weather {
 
                 try {
                     using(WebClient client = new WebClient()) {
-                        downloadString = client.DownloadString(string.Format("http://wxdata.weather.com/wxdata/search/search?where={0}&return=%2Fweather%2Frss%2Fsubscription&from=rss_index&x=25&y=10", HttpUtility.UrlEncode(text)));
+                        downloadString = client.DownloadString(string.Format("{0}?where={1}&return=%2Fweather%2Frss%2Fsubscription&from=rss_index&x=25&y=10", Properties.Settings.Default.LocationSearchUrl, HttpUtility.UrlEncode(text)));
                     }
                 } catch {
                     return false;

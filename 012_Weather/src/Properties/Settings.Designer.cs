@@ -12,5 +12,21 @@ namespace Weather.Properties {
                 return defaultInstance;
             }
         }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("http://wxdata.weather.com/wxdata/search/search")]
+        public string LocationSearchUrl {
+            get {
+                return ((string)(this["LocationSearchUrl"]));
+            }
+        }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("https://query.yahooapis.com/v1/public/yql")]
+        public string WeatherQueryUrl {
+            get {
+                return ((string)(this["WeatherQueryUrl"]));
+            }
+        }
     }
 }
