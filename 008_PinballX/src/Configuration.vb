@@ -96,6 +96,13 @@ Public Class Configuration
 
                 Cmd += 1
             Next
+            ' Sections past the rows shown are left from deleted rows; a CMD of -1 makes both
+            ' readers skip them.
+            For i As Integer = Cmd To 50
+                If .ReadInteger(Section & "_" & i.ToString, "CMD", -1) <> -1 Then
+                    .Write(Section & "_" & i.ToString, "CMD", -1)
+                End If
+            Next
             .Flush()
         End With
     End Sub

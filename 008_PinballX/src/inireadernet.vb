@@ -684,6 +684,8 @@ Public Class inireadernet
         ' File.Create truncates an existing file. The text is written as UTF-16 with a byte order
         ' mark, one INI element per line, and File.OpenText detects that mark when reloading.
         Dim t As New StreamWriter(System.IO.File.Create(Filename), System.Text.Encoding.Unicode)
+        ' Reload splits on CRLF, also where the platform's new line is LF.
+        t.NewLine = vbCrLf
         Dim i As Integer
         For i = 0 To UBound(INI)
             t.WriteLine(INI(i))
