@@ -34,7 +34,7 @@ namespace hi2txt.wellano.hi2txt.model
 			if (pSrc != null) {
 				pSrc = StringUtil.replaceAll(pSrc, "0x", "");
 				byte[] bytes = new byte[pSrc.Length / 2];
-				for (int i = 0; i < pSrc.Length; i += 2) {
+				for (int i = 0; i + 1 < pSrc.Length; i += 2) {
 					string hex = StringUtil.substring(pSrc, i, i + 2);
 					bytes[i / 2] = (byte)((Character.digit(StringUtil.charAt(hex, 0), 16) << 4) + Character.digit(StringUtil.charAt(hex, 1), 16));
 				}

@@ -63,9 +63,8 @@ public class Format
         mApplyTo = XMLTags.readAttribute(pXML, "format", "apply-to", "value", XMLTags.Presence.OPTIONAL);
         mFormatter = XMLTags.readAttribute(pXML, "format", "formatter", null, XMLTags.Presence.OPTIONAL);
         mInputAsSubcolumnsInput = XMLTags.readAttributeAsBoolean(pXML, "format", "input-as-subcolumns-input", mInputAsSubcolumnsInput, XMLTags.Presence.OPTIONAL);
-        // Only these tag names become operations; any other child element is ignored. The list has
-        // no round or divide_round, so those two never load from a format element here.
-        List<XmlNode> operations = XMLFactory.getChildrenByTagName(pXML, new string[] {"concat", "add", "increment", "substract", "decrement", "multiply", "divide", "remainder", "trunc", "divide_trunc", "shift", "pad", "trim", "prefix", "suffix", "postfix", "sum", "max", "min", "replace", "case", "uppercase", "lowercase", "capitalize", "loopindex", "script"});
+        // Only these tag names become operations; any other child element is ignored.
+        List<XmlNode> operations = XMLFactory.getChildrenByTagName(pXML, new string[] {"concat", "add", "increment", "substract", "decrement", "multiply", "divide", "remainder", "trunc", "divide_trunc", "divide_round", "round", "shift", "pad", "trim", "prefix", "suffix", "postfix", "sum", "max", "min", "replace", "case", "uppercase", "lowercase", "capitalize", "loopindex", "script"});
         IList<XmlNode> cases = new List<XmlNode>();
         foreach (XmlNode pOperation in operations) {
             if (pOperation.Name.Equals("case")) {
@@ -251,6 +250,9 @@ public class Format
     /// Trim, otherwise "TrimL_" would read as Trim with argument "L_".
     /// </summary>
     public static Format createAutoFormat(string pFormatId) {
+        if (StringUtil.equalsIgnoreCase(pFormatId, "hexadecimal_string")) {
+            return new FormatHexadecimal();
+        }
         Format format = null;
         if (pFormatId != null && StringUtil.length(pFormatId) > 0) {
             format = new Format(pFormatId);

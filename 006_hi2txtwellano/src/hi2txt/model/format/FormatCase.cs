@@ -82,13 +82,13 @@ class FormatCase
             return false;
         }
         string src = mSrc;
-        // Every "0x" is removed, then src is read as pairs of hex digits, so it needs an even
-        // length. The input's bytes are read as an unsigned big-endian number and cast to int,
+        // Every "0x" is removed, then src is read as pairs of hex digits; an odd trailing digit is
+        // not read. The input's bytes are read as an unsigned big-endian number and cast to int,
         // which wraps values wider than 32 bits.
         if (mSrc.StartsWith("0x")) {
             src = StringUtil.replaceAll(src, "0x", "");
             byte[] bytes = new byte[src.Length / 2];
-            for (int i = 0; i < src.Length; i += 2) {
+            for (int i = 0; i + 1 < src.Length; i += 2) {
                 string v = StringUtil.substring(src, i, i + 2);
                 bytes[i / 2] = ((byte)((Character.digit(StringUtil.charAt(v, 0), 16) << 4) + Character.digit(StringUtil.charAt(v, 1), 16)));
             }

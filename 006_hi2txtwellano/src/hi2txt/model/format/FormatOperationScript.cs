@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
+using System.Numerics;
 using hi2txt.java.lang;
 using Jurassic;
 
@@ -60,6 +62,19 @@ public class FormatOperationScript : FormatOperation {
 		}
 	}
 
+	/// <summary>
+	/// Numbers become script numbers; other values pass as they are.
+	/// </summary>
+	private static Object toScriptValue(Object value) {
+		if (value is BigInteger) {
+			return (double)(BigInteger)value;
+		}
+		if (value is decimal) {
+			return (double)(decimal)value;
+		}
+		return value;
+	}
+
 	public static String evaluateScript(String script, String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
 		// On any failure, the result is an empty string, not null.
 		String tret = "";
@@ -67,16 +82,16 @@ public class FormatOperationScript : FormatOperation {
 			ScriptEngine tScript = new ScriptEngine();
 			tScript.EnableExposedClrTypes = true;
 			tScript.SetGlobalValue("INPUT", input);
-			// Each data column becomes a global: a single value as a scalar, several values as the
-			// list. Empty columns are not set.
+			// Each data column becomes a global: a single value as a scalar, several values as an
+			// array. Empty columns are not set.
 			foreach (String key in pDataSeries.Keys) {
 				IList<Object> field = pDataSeries[key];
 				if (field != null && field.Count > 0) {
 					if (field.Count == 1) {
-						tScript.SetGlobalValue(key, field[0]);
+						tScript.SetGlobalValue(key, toScriptValue(field[0]));
 					}
 					else {
-						tScript.SetGlobalValue(key, field);
+						tScript.SetGlobalValue(key, tScript.Array.New(field.Select(toScriptValue).ToArray()));
 					}
 				}
 			}
