@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Dorsarix
 {
-    public class DriveInfo : IDisposable
+    public partial class DriveInfo : IDisposable
     {
         static unsafe DriveInfo()
         {
