@@ -49,7 +49,7 @@ namespace SetupWizard
             foreach (string section in sectionList)
             {
                 List<IniKeyNode> keyList = null;
-                m_iniFile.TryGetKeyList(section, out keyList);
+                m_iniFile.TryGetKeyList(section, ref keyList);
                 foreach (IniKeyNode keyNode in keyList)
                 {
                     // Only keys starting with "Item" are kept. Other keys in a section are ignored

@@ -1,8 +1,9 @@
 using System.Text;
 using System.ComponentModel;
 using Dorsarix.FrontEnd;
+using SetupWizard;
 
-namespace SetupWizard
+namespace Dorsarix.FrontEnd
 {
     public static class MySettings
     {

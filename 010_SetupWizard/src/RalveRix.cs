@@ -12,6 +12,12 @@ namespace SetupWizard
     public class RalveRix
     {
         /// <summary>
+        /// The slots of RalveRix.ini: Emulator_1 to Emulator_255 and EmulatorGroup_1 to EmulatorGroup_30.
+        /// </summary>
+        public const int NumberOfEmulators = 255;
+        public const int NumberOfGroups = 30;
+
+        /// <summary>
         /// Counts sections whose name contains "emulator_" in any case. "EmulatorGroup_1" does not
         /// match because it has no underscore directly after "emulator".
         /// </summary>
@@ -58,7 +64,7 @@ namespace SetupWizard
             {
                 string systemSection = string.Format("Emulator_{0}", count + 1);
                 List<string> keyList = null;
-                Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryGetKeyList(systemSection, out keyList);
+                Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryGetKeyList(systemSection, ref keyList);
                 // The key list is used without checking the result of TryGetKeyList.
                 for (int count2 = 0; count2 < keyList.Count; count2++)
                 {

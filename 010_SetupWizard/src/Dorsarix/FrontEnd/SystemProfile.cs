@@ -28,8 +28,6 @@ namespace Dorsarix.FrontEnd
     /// </summary>
     public static class SystemProfileManager
     {
-        public const int NumberOfSlots = 255;
-
         /// <summary>
         /// The profiles of folder\*.ini. Name and FileName are the file's name without extension,
         /// so folder\Name.ini is the profile's file.
@@ -81,7 +79,7 @@ namespace Dorsarix.FrontEnd
         /// </summary>
         public static bool SystemProfileExists(IniFile iniFile, SystemProfile systemProfile, ref int slot)
         {
-            for (int i = 0; i < NumberOfSlots; i++)
+            for (int i = 0; i < SetupWizard.RalveRix.NumberOfEmulators; i++)
             {
                 if (string.Equals(iniFile.Read(GetSystemProfileSection(i), "StartPageName"), systemProfile.Name, StringComparison.OrdinalIgnoreCase))
                 {
@@ -110,7 +108,7 @@ namespace Dorsarix.FrontEnd
         /// </summary>
         public static int GetEmptySystemProfileSlot(IniFile iniFile)
         {
-            for (int i = 0; i < NumberOfSlots; i++)
+            for (int i = 0; i < SetupWizard.RalveRix.NumberOfEmulators; i++)
             {
                 if (string.IsNullOrEmpty(iniFile.Read(GetSystemProfileSection(i), "StartPageName")))
                 {
