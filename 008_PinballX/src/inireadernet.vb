@@ -855,3 +855,30 @@ Public Class inireadernet
 
 
 End Class
+
+''' <summary>
+''' The same reader under the name and calls that the CydaLor plug-ins (009, 013) use.
+''' </summary>
+Public Class IniFile
+    Inherits inireadernet
+
+    Public Sub New()
+        MyBase.New(Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the file into memory, replacing what was loaded before (the callers pass Merge False).
+    ''' </summary>
+    Public Sub Load(ByVal File As String, ByVal Merge As Boolean)
+        Filename = File
+        Reload()
+    End Sub
+
+    ''' <summary>
+    ''' The key's value, or an empty string when the section or key is missing.
+    ''' </summary>
+    Public Function GetKeyValue(ByVal Section As String, ByVal Key As String) As String
+        Return ReadString(Section, Key, String.Empty)
+    End Function
+
+End Class

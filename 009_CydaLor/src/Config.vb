@@ -3,7 +3,7 @@ Imports CydaLor
 
 Public Class Config
 
-    Private pbx As New PinballX
+    Private pbx As New CydaLor.PinballX
     Private xml As New XML
 
     Private Sub Button_Exit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Exit.Click
@@ -28,7 +28,7 @@ Public Class Config
 
         ' The settings live in <Plugin_Path>\QuickLaunch\Settings.xml. The folder is created first
         ' so that Load has a directory to work in.
-        XML_Path = Path.Combine(PinballX.Paths.Plugin_Path, "QuickLaunch\Settings.xml")
+        XML_Path = Path.Combine(CydaLor.PinballX.Paths.Plugin_Path, "QuickLaunch\Settings.xml")
         Directory_Path = Path.GetDirectoryName(XML_Path)
 
         If Directory.Exists(Directory_Path) = False Then
@@ -73,7 +73,7 @@ Public Class Config
 
         Dim ini As New IniFile
 
-        ini.Load(PinballX.Paths.INI_File_Path, False)
+        ini.Load(CydaLor.PinballX.Paths.INI_File_Path, False)
         ' Scans the System_1 to System_255 sections of the front end INI, so only 255 extra
         ' emulators are read. Sections with no Name are skipped.
         For i As Integer = 1 To 255

@@ -62,9 +62,9 @@ Partial Public Class Plugin
 
     Public Function Initialize(ByVal InfoPtr As IntPtr) As Boolean
 
-        Dim Info As PinballXInfo
+        Dim Info As PlugInInfo_1
 
-        Info = Marshal.PtrToStructure(InfoPtr, GetType(PinballXInfo))
+        Info = Marshal.PtrToStructure(InfoPtr, GetType(PlugInInfo_1))
         ' Must run before any event handler, since the handlers query the loaded document's root
         ' element.
         Initialize_XML()
@@ -122,6 +122,7 @@ Partial Public Class Plugin
                     ' Written before the Launcher is created, so the time is kept even if that
                     ' construction throws. "G" is the current culture's short date plus long time.
                     xml.Write_Last_Run(Info.SystemName, tmpStr_Array(2), Date.Now.ToString("G"))
+                    xml.Save()
                     launcher = New Launcher(tmpStr_Array(0), tmpStr_Array(1))
                 Next
             End If
@@ -172,6 +173,7 @@ Partial Public Class Plugin
                     ' Written after the Launcher is created, so if construction throws no time is
                     ' recorded for this switch.
                     xml.Write_Last_Run(Info.SystemName, tmpStr_Array(2), Date.Now.ToString("G"))
+                    xml.Save()
                 Next
             End If
         End If
@@ -205,6 +207,7 @@ Partial Public Class Plugin
                     tmpStr_Array(1) = ReplaceVariables(tmpStr_Array(1), Info)
                     launcher = New Launcher(tmpStr_Array(0), tmpStr_Array(1))
                     xml.Write_Last_Run(Info.SystemName, tmpStr_Array(2), Date.Now.ToString("G"))
+                    xml.Save()
                 Next
             End If
         End If
