@@ -5,3 +5,10 @@ internal struct _SECURITY_ATTRIBUTES { }
 internal struct _EXCEPTION_POINTERS { }
 internal struct tagVARIANT { }
 internal struct IUnknown { }
+internal struct tagRECT { internal int left, top, right, bottom; }
+internal struct tagSIZE { internal int cx, cy; }
+internal struct tagMSG { }
+internal struct HWND__ { }
+internal struct HDC__ { }
+internal struct HKEY__ { }
+public struct HMONITOR__ { }

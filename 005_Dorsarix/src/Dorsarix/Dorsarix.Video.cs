@@ -5,7 +5,7 @@ using Microsoft.VisualC;
 
 namespace Dorsarix
 {
-	public class Video : IDisposable
+	public partial class Video : IDisposable
 	{
 		/// <summary>
 		/// The numeric values must match the ints the native engine reports through
