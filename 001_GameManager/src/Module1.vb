@@ -228,7 +228,7 @@ Module Module1
                             If DesFileMatched = "" Then DesFileMatched = FindFile(SrcDir, s1, s1, ".png")
                             If DesFileMatched <> "" Then
                                 Try
-                                    Dim oImg As Bitmap = New Bitmap(DesFileMatched)
+                                    Dim oImg As Bitmap = New Bitmap(New MemoryStream(File.ReadAllBytes(DesFileMatched)))
                                     Dim newImg As New Bitmap(CInt(oImg.Width / 4.2), CInt(oImg.Height / 4.2))
                                     Dim g As System.Drawing.Graphics = Graphics.FromImage(newImg)
                                     g.DrawImage(oImg, New Rectangle(0, 0, newImg.Width, newImg.Height))
@@ -538,7 +538,7 @@ Module Module1
             End If
             If LCase(AssetType) = LCase("Wheel") Then
                 Try
-                    Dim oImg As Bitmap = New Bitmap(DesFile)
+                    Dim oImg As Bitmap = New Bitmap(New MemoryStream(File.ReadAllBytes(DesFile)))
                     Dim newImg As New Bitmap(CInt(oImg.Width / 4.2), CInt(oImg.Height / 4.2))
                     Dim g As System.Drawing.Graphics = Graphics.FromImage(newImg)
                     g.DrawImage(oImg, New Rectangle(0, 0, newImg.Width, newImg.Height))
@@ -559,7 +559,7 @@ Module Module1
     End Sub
     Public Function FindFileExists(ByVal FileNamePath As String) As Boolean
         Static files() As String
-        Dim DirPath As String = Path.GetDirectoryName(FileNamePath).ToLower
+        Dim DirPath As String = Path.GetDirectoryName(FileNamePath)
         FileNamePath = ReplaceInvalidFileChars(Path.GetFileName(FileNamePath))
         Dim MatchIndex As Integer = Array.BinarySearch(ArrFileMatchNamesStr, DirPath & "|")
         If MatchIndex > -1 Then
@@ -623,7 +623,7 @@ Module Module1
         End If
     End Function
     Public Function FindFileMatch(ByVal Dir As String, ByVal fileWoExt As String, ByVal Ext As String, ByRef Result As String) As Boolean
-        Dir = Path.GetDirectoryName(Dir.ToLower & "\test.test")
+        Dir = Path.GetDirectoryName(Dir & "\test.test")
         Dim MatchIndex As Integer = Array.BinarySearch(ArrFileMatchNamesStr, Dir & "|")
         Ext = Replace(LCase(Ext), ".", "")
         fileWoExt = Ext & "|" & Replace(ToAlphaNumeirc(fileWoExt), "the", "")
@@ -722,13 +722,11 @@ Module Module1
     End Function
     Public Function FindFile(Dir As String, S As String, S_Stripped As String, Extension As String) As String
         Dim br As String = ""
-        Dim a1 As String = Dir.ToLower
+        Dim a1 As String = Dir
         If Right(a1, 1) <> "\" Then
             a1 &= "\"
         End If
         Dim i As Integer
-        S = LCase(S)
-        S_Stripped = LCase(S_Stripped)
         Dim b() As String = Split(LCase(Extension), ";")
         For i = 0 To UBound(b)
             If Left(b(i), 1) <> "." Then
