@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace PrivaRo
 {
-    public class madVR : IDisposable
+    public partial class madVR : IDisposable
     {
         #region DllImport static constructor
 
