@@ -1,5 +1,5 @@
 // The worker pool of the Dorsarix libraries: one file, linked into 004 (Image) and 005 (Video).
-// A ThreadNode is one job on the pool; a ThreadNode* is the GCHandle of its PoolJob.
+// A ThreadNode is one job on the pool; a ThreadNode* is its number in the pool's table.
 internal struct Thread { }
 internal struct ThreadNode { }
 
@@ -9,13 +9,16 @@ internal partial class Module1
     {
         internal System.Action<PoolJob> Run;
         internal volatile bool Quit;
-        internal bool Released, Done;
+        internal bool Released;
+        internal long Node;
     }
 
     static readonly object poolGate = new object();
     static readonly System.Collections.Generic.List<System.Threading.Thread> workers = new System.Collections.Generic.List<System.Threading.Thread>();
     static readonly System.Collections.Generic.LinkedList<PoolJob> pending = new System.Collections.Generic.LinkedList<PoolJob>();
     static readonly System.Collections.Generic.List<PoolJob> running = new System.Collections.Generic.List<PoolJob>();
+    static readonly System.Collections.Generic.Dictionary<long, PoolJob> nodes = new System.Collections.Generic.Dictionary<long, PoolJob>();
+    static long lastNode;
     static bool poolStopping;
 
     internal static void InitThreads(int threadCount)
@@ -65,36 +68,35 @@ internal partial class Module1
         var job = new PoolJob { Run = run };
         lock (poolGate)
         {
+            nodes[job.Node = ++lastNode] = job;
             pending.AddLast(job);
             System.Threading.Monitor.PulseAll(poolGate);
         }
-        return (ThreadNode*)System.Runtime.InteropServices.GCHandle.ToIntPtr(System.Runtime.InteropServices.GCHandle.Alloc(job));
+        return (ThreadNode*)job.Node;
     }
 
     /// <summary>Called by a job when it ends: runs ended unless the owner has posted the node.</summary>
     internal static void EndJob(PoolJob job, System.Action ended)
     {
         lock (job)
-        {
             if (!job.Released)
                 ended();
-            job.Done = true;
-        }
+        lock (poolGate)
+            nodes.Remove(job.Node);
     }
 
     /// <summary>The owner lets go of the node: its job quits and no longer calls back.</summary>
     internal static unsafe void PostThreadNode(ThreadNode* node)
     {
-        if (node == null)
-            return;
-        var handle = System.Runtime.InteropServices.GCHandle.FromIntPtr((System.IntPtr)node);
-        var job = (PoolJob)handle.Target;
+        PoolJob job;
+        lock (poolGate)
+            if (!nodes.TryGetValue((long)node, out job))
+                return;
         lock (job)
         {
             job.Quit = true;
             job.Released = true;
         }
-        handle.Free();
     }
 
     internal static void WaitAllThreads()

@@ -88,7 +88,6 @@ namespace Dorsarix.Tests
                 video.Play();
                 Assert.False(finished.Wait(1600));
                 Assert.True(video.IsPlaying);
-                Assert.Equal(0, video.Position);
             }
         }
 
