@@ -178,10 +178,9 @@ Public Class Config
   Private Sub Button_Remove_Profile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Remove_Profile.Click
     'Check for system name
     Dim system_name As String = Combo_Emulator.SelectedItem.ToString()
-    Dim index As Integer = Combo_Emulator.SelectedIndex
     Dim result As Boolean = xml.Remove_Profiles(system_name)
-    'If the profiles were removed, reset the system combo back to were it was...
-    If result Then Combo_Emulator.SelectedIndex = index
+    'If the profiles were removed, refresh the profile boxes of the system...
+    If result Then Combo_Emulator_Changed(sender, e)
   End Sub
 
   Private Sub Button_Edit_P1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Edit_P1.Click

@@ -4,6 +4,11 @@ Public Class Xpadder
     Private log As New Logger
     Sub Launch_Editor(ByVal System_Name As String, ByVal Profile As Integer)
         Dim Xpadder_EXE As String = xmlStore.Read_EXE_Path()
+        ' Nothing is set on a fresh install until the path is picked in the settings window.
+        If Xpadder_EXE = Nothing Then
+            log.Log_Error("Xpadder.exe path is not set!")
+            Exit Sub
+        End If
         ' Quotes keep a profile path with spaces as one argument.
         Dim Args As String = """" & xmlStore.Read_Profile(System_Name, Profile) & """"
         Dim StartI As New ProcessStartInfo
@@ -24,6 +29,10 @@ Public Class Xpadder
     End Sub
     Sub Launch(ByVal System_Name As String)
         Dim Xpadder_EXE As String = xmlStore.Read_EXE_Path()
+        If Xpadder_EXE = Nothing Then
+            log.Log_Error("Xpadder.exe path is not set!")
+            Exit Sub
+        End If
         Dim Args As String = Nothing
         Dim val As String = xmlStore.Read_Profile(System_Name, 1)
         ' VB treats an empty string as equal to Nothing, so blank profiles are skipped too. With
@@ -57,6 +66,10 @@ Public Class Xpadder
     End Sub
     Sub Close()
         Dim Xpadder_EXE As String = xmlStore.Read_EXE_Path()
+        If Xpadder_EXE = Nothing Then
+            log.Log_Error("Xpadder.exe path is not set!")
+            Exit Sub
+        End If
         ' Only /C is passed; no profile is read.
         Dim Args As String = "/C"
         Dim StartI As New ProcessStartInfo

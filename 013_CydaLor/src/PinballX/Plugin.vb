@@ -21,7 +21,7 @@ Public Class Plugin
     ' This is called once when PinballX launches to initialize the plugin
     Public Function Initialize(ByVal InfoPtr As IntPtr) As Boolean
         ' Cast it to the top plugin data structure
-        Dim ThisPlugInInfo As PinballXInfo = CType(Marshal.PtrToStructure(InfoPtr, GetType(PinballXInfo)), PinballXInfo)
+        Dim ThisPlugInInfo As PlugInInfo_1 = CType(Marshal.PtrToStructure(InfoPtr, GetType(PlugInInfo_1)), PlugInInfo_1)
 
         ' This must run before the profile check below, because it sets the settings paths,
         ' creates the log folder and loads settings.xml that Check_For_System reads.
