@@ -316,9 +316,10 @@ namespace SetupWizard
 			{
 				Main.Dispose();
 
-				GoToPreviousSectionMode();
-
+				// A question's jump leads forward only; going back ignores it.
 				m_sectionJump = null;
+
+				GoToPreviousSectionMode();
 
 				ShowSection();
 			}
@@ -443,6 +444,9 @@ namespace SetupWizard
 
 		public void ShowButtons(ToolStripButton back, ToolStripButton def, ToolStripButton next)
 		{
+			back.Enabled = MySettings.SetupWizard.SectionIndex > 0;
+			def.Enabled = CurrentXmlSection.XmlSettingList.Count > 0;
+			next.Enabled = MySettings.SetupWizard.SectionIndex < XmlSectionList.Count - 1;
 		}
 
 		public void SetSectionDefaults()

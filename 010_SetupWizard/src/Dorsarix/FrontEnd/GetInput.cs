@@ -103,6 +103,7 @@ namespace Dorsarix.FrontEnd
                     m_label.Text = "No input device is read here. Type the button number or code:";
                     m_code = new TextBox { Location = new Point(12, 50), Size = new Size(316, 20) };
                     Controls.Add(m_code);
+                    ActiveControl = m_code;
                     Button ok = new Button { Text = "OK", Location = new Point(172, 75), Size = new Size(75, 25) };
                     ok.Click += delegate { Value = m_code.Text.Trim(); DialogResult = DialogResult.OK; };
                     Controls.Add(ok);
