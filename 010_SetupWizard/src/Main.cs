@@ -1838,6 +1838,11 @@ namespace SetupWizard
             m_emuSelection.Dispose();
             m_emuSelection = null;
          }
+         if (m_mameSelection != null)
+         {
+            m_mameSelection.Dispose();
+            m_mameSelection = null;
+         }
          if (m_emuDownload != null)
          {
             m_emuDownload.Dispose();
