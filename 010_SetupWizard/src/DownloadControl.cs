@@ -368,9 +368,16 @@ namespace SetupWizard
             {
                 FileIO.DeleteAll(workingFolder);
             }
+            // The rows are unchecked as their files arrive, so the checked ones are kept, by their
+            // place in the repository list, for OnDownloadComplete.
+            Array.Clear(m_checkList, 0, m_checkList.Length);
             foreach(ListViewItem lvi in listView.CheckedItems)
             {
                 RepoDownloadNode repoDownloadNode = (RepoDownloadNode)lvi.Tag;
+                for (int i = 0; i < m_checkList.Length; i++)
+                {
+                    m_checkList[i] |= m_repoList[i].Id == repoDownloadNode.Id;
+                }
                 // Update the values that are specific to a file type
                 DownloadFileNode fileNode = (DownloadFileNode)repoDownloadNode.Tag;
                 switch (fileNode.Category)
@@ -460,6 +467,10 @@ namespace SetupWizard
                 frmDownloads.PostProcessSucceeded += new frmDownload.FileEventHandler(OnPostProcessSucceeded);
                 frmDownloads.PostProcessFailed += new frmDownload.FileEventHandler(OnPostProcessFailed);
                 frmDownloads.ShowDialog(Dorsarix.FrontEnd.Globals.MainForm);
+            }
+            if (OnDownloadComplete != null)
+            {
+                OnDownloadComplete(m_systemProfileList, m_checkList);
             }
         }
 
