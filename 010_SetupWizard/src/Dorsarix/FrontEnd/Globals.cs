@@ -84,22 +84,4 @@ namespace Dorsarix.FrontEnd
             return true;
         }
     }
-
-    /// <summary>
-    /// Stand-in: watching drives for discs (Windows device messages) is not done here; nothing
-    /// reads a result from it.
-    /// </summary>
-    public static class CDROM
-    {
-        public static void Initialize(IntPtr hWnd) { }
-        public static void Shutdown() { }
-    }
-
-    /// <summary>
-    /// Stand-in: virtual drive detection (Windows only); nothing reads a result from it.
-    /// </summary>
-    public static class VirtualDrive
-    {
-        public static void Initialize() { }
-    }
 }
