@@ -20,7 +20,11 @@ Public Class QuickLaunchTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ' Beside the test runner: leave nothing behind there.
         Directory.Delete(Path.GetDirectoryName(Settings), True)
-        If Directory.GetFileSystemEntries(Path.GetDirectoryName(Path.GetDirectoryName(Settings))).Length = 0 Then Directory.Delete(Path.GetDirectoryName(Path.GetDirectoryName(Settings)))
+        Try
+            ' Plugins\ itself only when empty: another plug-in's tests may be using it.
+            Directory.Delete(Path.GetDirectoryName(Path.GetDirectoryName(Settings)))
+        Catch ex As IOException
+        End Try
         Directory.Delete(Programs, True)
     End Sub
 
