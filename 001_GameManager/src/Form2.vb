@@ -383,7 +383,7 @@ ImagesTried:
                 Dim missing As Integer = -1
                 For i As Integer = 0 To UBound(filelistFolder)
                     missing = missing + 1
-                    filelist(missing) = Mid(filelistFolder(i), InStrRev(filelistFolder(i), "\") + 1)
+                    filelist(missing) = IO.Path.GetFileName(filelistFolder(i))
                 Next
 
                 For i2 As Integer = 0 To UBound(filelistFile)

@@ -1075,6 +1075,12 @@ Module Module1
             File.Delete(Application.StartupPath & "\tmplaunch.bat")
         Catch ex As Exception
         End Try
+        ArrFileMatchFiles.Clear()
+        ArrFileMatchFilesForSearching.Clear()
+        ArrFileMatchNames.Clear()
+        ArrFileMatchNamesStr = {}
+        ArrFileMatchNamesStrIndex = {}
+        ArrFileMatchNamesIndex = {}
         ValidateGame(Ref.txtGame.Text, Ref.txtDesc.Text, Ref)
     End Sub
     Public Sub LaunchFile(Ref As UserControl1)

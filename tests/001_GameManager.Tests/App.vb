@@ -39,6 +39,9 @@ Public Module App
         Info.UseShellExecute = False
         Info.RedirectStandardError = True
         Info.EnvironmentVariables("MONO_IOMAP") = "all"
+        ' Its own home: Mono's registry and the file dialog's start folder (Desktop) are found there.
+        Info.EnvironmentVariables("HOME") = Folder
+        Directory.CreateDirectory(Path.Combine(Folder, "Desktop"))
         Dim Child As Process = Process.Start(Info)
         Dim Errors As Threading.Tasks.Task(Of String) = Child.StandardError.ReadToEndAsync()
         If Child.WaitForExit(60000) = False Then Child.Kill()
@@ -66,9 +69,39 @@ Public Module App
         T.Start()
     End Sub
 
-    ''' <summary>Presses the button with this text on the next message box.</summary>
-    Public Sub Answer(ByVal ButtonText As String)
-        WhenOpen("MessageBoxForm", Sub(F) F.Controls.OfType(Of Button)().First(Function(B) B.Text = ButtonText).PerformClick())
+    ''' <summary>
+    ''' Presses the button with this text on the next message box, and on as many more as Count
+    ''' says; the result counts those pressed.
+    ''' </summary>
+    Public Function Answer(ByVal ButtonText As String, Optional ByVal Count As Integer = 1) As StrongBox(Of Integer)
+        Dim Answered As New StrongBox(Of Integer)
+        Dim Press As Action(Of Form) = Nothing
+        Press = Sub(F)
+                    Answered.Value += 1
+                    If Answered.Value < Count Then WhenOpen("MessageBoxForm", Press)
+                    F.Controls.OfType(Of Button)().First(Function(B) B.Text = ButtonText).PerformClick()
+                End Sub
+        WhenOpen("MessageBoxForm", Press)
+        Return Answered
+    End Function
+
+    ''' <summary>Chooses this file in the next open-file dialog (Mono's: its file name box and Open button).</summary>
+    Public Sub ChooseFile(ByVal Dialog As OpenFileDialog, ByVal FileName As String)
+        WhenOpen("DialogForm", Sub(F)
+                                   Dim Field As Func(Of String, Object) = Function(N) GetType(FileDialog).GetField(N, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Dialog)
+                                   CType(Field("fileNameComboBox"), ComboBox).Text = FileName
+                                   CType(Field("openSaveButton"), Button).PerformClick()
+                               End Sub)
+    End Sub
+
+    ''' <summary>Picks this entry in the next list dialog (Form2) and presses Select.</summary>
+    Public Sub PickInList(ByVal Item As String, Optional ByVal Offered As List(Of String) = Nothing)
+        WhenOpen("Form2", Sub(F)
+                              Dim Dialog As Form2 = F
+                              If Offered IsNot Nothing Then Offered.AddRange(Dialog.ListBox1.Items.Cast(Of String)())
+                              Dialog.ListBox1.SelectedItem = Item
+                              Dialog.Button1.PerformClick()
+                          End Sub)
     End Sub
 
     Public Function Root() As String
@@ -89,6 +122,8 @@ Public Module App
         File.WriteAllText(Root() & "\Config\PinballX.ini", Join({
             "[VisualPinball]", "TablePath=" & Root() & "\Tables", "WorkingPath=" & Root() & "\VP",
             "Executable=" & Root() & "\Emulator.exe", "Parameters=-play ""[TABLEPATH]\[TABLEFILE]""",
+            "LaunchBeforeEnabled=True", "LaunchBeforeExecutable=" & Root() & "\Before.exe", "LaunchBeforeParameters=[TABLEFILE]", "LaunchBeforeWorkingPath=" & Root(),
+            "LaunchAfterEnabled=True", "LaunchAfterExecutable=" & Root() & "\After.exe", "LaunchAfterParameters=-path ""[TABLEPATH]""", "LaunchAfterWorkingPath=" & Root(),
             "[FuturePinball]", "TablePath=" & Root() & "\FP",
             "[System_1]", "Name=MAME", "TablePath=" & Root() & "\MAME", ""}, vbCrLf))
         For i As Integer = 0 To Databases.Length - 1 Step 2
