@@ -105,7 +105,7 @@ ImagesTried:
             BandWidthExceeded = False
             If SelectedGameDescription <> "" Then
                 Try
-                    msgrec = GlobalWC.UploadString("https://media.vendor.example/Media_Search_PinballX.aspx", DataString)
+                    msgrec = GlobalWC.UploadString(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx", DataString)
                 Catch ex As Exception
                     Failed = True
 
@@ -180,7 +180,7 @@ ImagesTried:
             DataString = DataString & "&search=" & System.Web.HttpUtility.UrlEncode(SelectedGameName)
 
             Try
-                msgrec = GlobalWC.UploadString("https://media.vendor.example/Media_Search_PinballX.aspx", DataString)
+                msgrec = GlobalWC.UploadString(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx", DataString)
                 If InStr(LCase(msgrec), LCase("ERROR: Bandwidth exceeded")) > 0 Then
 
                     Dim result As Integer = MsgBox("Your download limit has been exceeded for the day." & vbCrLf & vbCrLf & "Please try again tomorrow or sign up for a package." & vbCrLf & vbCrLf & "Do you want to sign up for a package?", MsgBoxStyle.YesNo, "Bandwidth Exceeded")

@@ -427,7 +427,7 @@ Module Module1
         Dim WC As New WebClient
         Try
             If Doinstructions = False Then
-                WC.DownloadFile("https://online.ralverix.com/Media_Search_PinballX.aspx?" & params, DesFile)
+                WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
             End If
             If DoFlyer = True Then
                 Try
@@ -446,7 +446,7 @@ Module Module1
                         params &= "&folder=" & HttpUtility.UrlEncode(LastOnlineFolder)
                         params &= "&file=" & HttpUtility.UrlEncode(SelecteFile)
                         params &= "&download=1"
-                        WC.DownloadFile("https://online.ralverix.com/Media_Search_PinballX.aspx?" & params, DesFile)
+                        WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                     Next
                 Catch
                 End Try
@@ -465,7 +465,7 @@ Module Module1
                     params &= "&folder=" & HttpUtility.UrlEncode(LastOnlineFolder)
                     params &= "&file=" & HttpUtility.UrlEncode(SelecteFile)
                     params &= "&download=1"
-                    WC.DownloadFile("https://online.ralverix.com/Media_Search_PinballX.aspx?" & params, DesFile)
+                    WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                 Catch ex As Exception
                 End Try
             End If
@@ -493,7 +493,7 @@ Module Module1
                             params &= "&folder=" & HttpUtility.UrlEncode(LastOnlineFolder)
                             params &= "&file=" & HttpUtility.UrlEncode(testfile2)
                             params &= "&download=1"
-                            WC.DownloadFile("https://online.ralverix.com/Media_Search_PinballX.aspx?" & params, DesFile)
+                            WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                         Next
                     Catch
                     End Try
@@ -510,7 +510,7 @@ Module Module1
                     End If
                     DesFile = DesFolder & "\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & Path.GetExtension(SelecteFile)
                     Try
-                        WC.DownloadFile("https://online.ralverix.com/Media_Search_PinballX.aspx?" & params, DesFile)
+                        WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                     Catch
                         If SelecteFile <> testfile Then
                             If Directory.Exists(DesFolder) = False Then
@@ -527,13 +527,13 @@ Module Module1
                             params &= "&download=1"
                             DesFile = DesFolder & "\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & Path.GetExtension(SelecteFile)
                             Try
-                                WC.DownloadFile("https://online.ralverix.com/Media_Search_PinballX.aspx?" & params, DesFile)
+                                WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                             Catch
                             End Try
                         End If
                     End Try
                 Else
-                    WC.DownloadFile("https://online.ralverix.com/Media_Search_PinballX.aspx?" & params, DesFile)
+                    WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                 End If
             End If
             If LCase(AssetType) = LCase("Wheel") Then
