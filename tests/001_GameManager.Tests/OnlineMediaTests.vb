@@ -24,7 +24,7 @@ Public Class OnlineMediaTests
         Dim Port As Integer = CType(Probe.LocalEndpoint, Net.IPEndPoint).Port
         Probe.Stop()
         MediaServer.MediaService.Serve(Port, Root() & "/service", "player", "secret", BandwidthExceeded)
-        Game_Manager.My.MySettings.Default.MediaServiceUrl = "http://127.0.0.1:" & Port & "/"
+        Game_Manager.My.MySettings.Default("MediaServiceUrl") = "http://127.0.0.1:" & Port & "/"
     End Sub
 
     Private Function Served(ByVal RelativePath As String, ByVal Text As String) As String

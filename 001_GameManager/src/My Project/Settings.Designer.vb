@@ -16,15 +16,12 @@ Namespace My
         End Property
 
         ''' <summary>The online media service's base address (Media_Search_PinballX.aspx is below it).</summary>
-        <Global.System.Configuration.UserScopedSettingAttribute(), _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
          Global.System.Configuration.DefaultSettingValueAttribute("https://online.ralverix.com/")> _
-        Public Property MediaServiceUrl() As String
+        Public ReadOnly Property MediaServiceUrl() As String
             Get
                 Return CType(Me("MediaServiceUrl"), String)
             End Get
-            Set(ByVal value As String)
-                Me("MediaServiceUrl") = value
-            End Set
         End Property
     End Class
 End Namespace
