@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data.SQLite;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using Dorsarix.Tools;
@@ -89,22 +90,24 @@ namespace SetupWizard.Tests
         }
 
         /// <summary>
-        /// Presses the button; answer (if given) acts on the modal dialog the button opens.
+        /// Presses the button; answer (if given) acts on the modal dialog the button opens. Any other
+        /// dialog is closed, so a test fails instead of waiting for input.
         /// </summary>
         void Press(string button, Action<Form> answer = null)
         {
             Timer timer = new Timer { Interval = 50 };
             timer.Tick += delegate
             {
-                foreach (Form form in Application.OpenForms)
+                foreach (Form form in new List<Form>(Application.OpenForms.Cast<Form>()))
                 {
                     if (form == m_form || !form.Modal || !form.Visible || form is Dorsarix.FrontEnd.frmProcessing) continue;
-                    timer.Stop();
-                    answer(form);
-                    return;
+                    Action<Form> act = answer ?? (dialog => dialog.Close());
+                    answer = null;
+                    try { act(form); }
+                    catch { form.Close(); }
                 }
             };
-            if (answer != null) timer.Start();
+            timer.Start();
             Field<Button>(button).PerformClick();
             timer.Dispose();
             Application.DoEvents();
@@ -217,11 +220,26 @@ namespace SetupWizard.Tests
             Select("m_lvwDestSystemProfiles", 1);
             Press("m_butExport", form =>
             {
+                // The file dialog may open on a folder that does not exist (its Desktop): go to Personal first.
+                Control personal = FindControl<Control>(form, c => c.Text == "Personal" && c.GetType().Name == "PopupButton");
+                typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(personal, new object[] { EventArgs.Empty });
                 FindControl<ComboBox>(form, c => c.Text == "Arcade.ini").Text = file;
                 Click(form, "Save");
             });
 
             Assert.Equal(new[] { "[Emulator]", "StartPageName=Arcade", "Enabled=False" }, File.ReadAllLines(file));
+        }
+
+        [Fact]
+        public void ImportSkipsAnUncheckedProfileAndGoesOn()
+        {
+            List<Dorsarix.FrontEnd.SystemProfile> profiles = Dorsarix.FrontEnd.SystemProfileManager.GetSystemProfileList(Profiles);
+
+            Main_ImportProfiles.ImportSystemProfile(profiles, new[] { false, true, false });
+
+            Assert.Equal("Genesis", Ini("Emulator_3", "StartPageName"));
+            Assert.Equal("Arcade", Ini("Emulator_2", "StartPageName"));
+            Assert.Null(Ini("Emulator_4", "StartPageName"));
         }
     }
 }
