@@ -83,10 +83,10 @@ namespace SetupWizard
 
             RalveRixIniFile.Write("SetupWizard", "ShowPanel", "true");
             RalveRixIniFile.Write("SetupWizard", "FontSize", 1.0f);
-            RalveRixIniFile.Write("SetupWizard", "Language", "en");
+            RalveRixIniFile.Write("General", "Language", "English");
 
             RalveRixIniFile.Write("SetupWizard", "WizardMode", WizardMode.Basic);
-            RalveRixIniFile.WriteArray("SetupWizard", "SectionArray", new string[] { });
+            RalveRixIniFile.WriteArray("SetupWizard", "CustomArray", new string[] { });
             RalveRixIniFile.WriteArray("SetupWizard", "SearchArray", new string[] { });
             RalveRixIniFile.Write("SetupWizard", "SavePosition", "False");
 

@@ -99,11 +99,10 @@ namespace SetupWizard
             // Process the import profiles
             for (int i = 0; i < systemProfileList.Count; i++)
             {
-                // Stop at the first unchecked profile
+                // Skip an unchecked profile and go on with the next
                 if (!checkList[i])
                 {
-                    // Any later profiles are skipped even if they are checked.
-                    return;
+                    continue;
                 }
 
                 // Get a temporary system profile

@@ -22,6 +22,8 @@ namespace SetupWizard
 		enum XmlElement { Nothing, Section, Setting, Option, Default }
 
 		string m_sectionJump = null;
+		// The toolbar buttons last handed to ShowButtons, so a move from the section list updates them too.
+		ToolStripButton m_back, m_default, m_next;
 		#endregion
 
 		#region Constructor
@@ -40,6 +42,12 @@ namespace SetupWizard
 		#region Private Sections
 		void ShowError(string error)
 		{
+			// The command-line switches run without a window: the error goes to the log.
+			if (Globals.MainPanel == null)
+			{
+				LogFile.WriteLine(error);
+				return;
+			}
 			int resultantWidth;
 			List<Control> controlList = FormControls.AddTitle(Globals.MainPanel, 8, 8, "An Error Has Occured!", error, false, Settings.SetupWizard.FontSize, MySettings.SetupWizard.TextColor, out resultantWidth);
 
@@ -292,6 +300,8 @@ namespace SetupWizard
 			m_sectionJump = null;
 
 			ShowSection();
+
+			if (m_back != null) ShowButtons(m_back, m_default, m_next);
 		}
 
 		public void GoToStartSection()
@@ -444,8 +454,11 @@ namespace SetupWizard
 
 		public void ShowButtons(ToolStripButton back, ToolStripButton def, ToolStripButton next)
 		{
+			m_back = back;
+			m_default = def;
+			m_next = next;
 			back.Enabled = MySettings.SetupWizard.SectionIndex > 0;
-			def.Enabled = CurrentXmlSection.XmlSettingList.Count > 0;
+			def.Enabled = CurrentXmlSection.XmlSettingList.Exists(xmlSetting => xmlSetting.Default != null);
 			next.Enabled = MySettings.SetupWizard.SectionIndex < XmlSectionList.Count - 1;
 		}
 

@@ -1,0 +1,185 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Windows.Forms;
+using Dorsarix.Tools;
+using Xunit;
+using FrontEndGlobals = Dorsarix.FrontEnd.Globals;
+using FrontEndSettings = Dorsarix.FrontEnd.Settings;
+
+namespace SetupWizard.Tests
+{
+    /// <summary>
+    /// The command-line switches that run without a window: the program is started from a folder
+    /// made here, with its own CONFIG files, and the files it leaves are read back.
+    /// </summary>
+    [Collection("010 statics")]
+    public class SwitchTests : IDisposable
+    {
+        readonly string m_folder = Path.Combine(Path.GetTempPath(), "010-switches-" + Guid.NewGuid().ToString("N"));
+
+        const string Xml = @"<?xml version=""1.0"" encoding=""utf-8""?>
+<config version=""3.1.5"">
+  <section name=""Display"" mode=""Basic"" description=""d"">
+    <setting name=""Title Text"" default=""Arcade"" type=""textbox"" inisection=""General"" ininame=""TitleText"" description=""d"" />
+  </section>
+  <section name=""Text / Language"" mode=""Advanced"" description=""t"">
+    <setting name=""Loading"" default=""Loading..."" type=""textbox"" inisection=""TEXT"" ininame=""Loading"" description=""d"" />
+  </section>
+</config>";
+
+        string Config => Path.Combine(m_folder, "CONFIG");
+        string XmlFile => Path.Combine(Config, "SetupWizard_en.xml");
+        string LanguageFile => Path.Combine(Config, "LANGUAGES", "English.ini");
+
+        public SwitchTests()
+        {
+            Directory.CreateDirectory(Path.Combine(Config, "LANGUAGES"));
+            string bin = AppDomain.CurrentDomain.BaseDirectory;
+            foreach (string file in Directory.GetFiles(bin))
+            {
+                string name = Path.GetFileName(file);
+                if (name.EndsWith(".dll") || name.StartsWith("SetupWizard.exe") || name == "System.Data.SQLite.dll.config")
+                    File.Copy(file, Path.Combine(m_folder, name));
+            }
+            File.WriteAllText(XmlFile, Xml);
+            File.WriteAllText(Path.Combine(Config, "RalveRix.ini"),
+                "[General]\r\nLanguage=Custom\r\nTitleText=Mine\r\n\r\n[SetupWizard]\r\nCustomArray=Display|Sound\r\nWizardMode=Custom\r\n\r\n[Emulator_2]\r\nStartPageName=NES\r\n");
+        }
+
+        public void Dispose() => Directory.Delete(m_folder, true);
+
+        void Run(string argument)
+        {
+            ProcessStartInfo startInfo = new ProcessStartInfo("mono", "SetupWizard.exe " + argument) { WorkingDirectory = m_folder, UseShellExecute = false };
+            using (Process process = Process.Start(startInfo))
+            {
+                Assert.True(process.WaitForExit(60000), argument);
+                Assert.Equal(0, process.ExitCode);
+            }
+        }
+
+        string Ini(string section, string key)
+        {
+            using (IniFile ini = new IniFile(Path.Combine(Config, "RalveRix.ini"))) return ini.Read(section, key);
+        }
+
+        [Fact]
+        public void SetDefaultsWritesTheXmlDefaultsAndClearsTheEmulators()
+        {
+            Run("-setdefaults");
+
+            Assert.Equal("Arcade", Ini("General", "TitleText"));
+            Assert.Equal("Loading...", Ini("TEXT", "Loading"));
+            Assert.Null(Ini("Emulator_2", "StartPageName"));
+            Assert.Equal("Basic", Ini("SetupWizard", "WizardMode"));
+        }
+
+        [Fact]
+        public void SetDefaultsWithoutTheXmlLogsTheErrorAndStillResetsTheSettings()
+        {
+            File.Delete(XmlFile);
+
+            Run("-setdefaults");
+
+            Assert.Contains("SetupWizard_en.xml", File.ReadAllText(Path.Combine(m_folder, "LOG", "SetupWizard.log")));
+            Assert.Equal("", Ini("SetupWizard", "CustomArray"));
+            Assert.Equal("English", Ini("General", "Language"));
+            Assert.Equal("Mine", Ini("General", "TitleText"));
+        }
+
+        [Fact]
+        public void ExportLanguageWritesTheTextsAndImportLanguageReadsThemBack()
+        {
+            Run("-exportlanguage=en");
+            Assert.Equal(new[] { "[TEXT]", "Loading=Loading..." }, File.ReadAllLines(LanguageFile));
+
+            File.WriteAllText(LanguageFile, "[TEXT]\r\nLoading=Please wait\r\n");
+            Run("-importlanguage=en");
+
+            XmlSectionManager manager = new XmlSectionManager();
+            FrontEndSettings.Folders.Config = Config;
+            Assert.True(manager.TryReadXmlFile("en"));
+            Assert.Equal("Please wait", manager.XmlSectionList[1].XmlSettingList[0].Default);
+            Assert.Equal("Arcade", manager.XmlSectionList[0].XmlSettingList[0].Default);
+        }
+    }
+
+    /// <summary>
+    /// Back, Default and Next as the window hands them to XmlSectionManager after a move.
+    /// </summary>
+    [Collection("010 statics")]
+    public class NavigationButtonTests : IDisposable
+    {
+        readonly string m_folder = Path.Combine(Path.GetTempPath(), "010-buttons-" + Guid.NewGuid().ToString("N"));
+        readonly Form m_form = new Form();
+
+        const string Xml = @"<?xml version=""1.0"" encoding=""utf-8""?>
+<config version=""3.1.5"">
+  <section name=""Welcome"" mode=""All"" description=""w"" />
+  <section name=""Display"" mode=""Basic"" description=""d"">
+    <setting name=""Title Text"" default=""Arcade"" type=""textbox"" inisection=""General"" ininame=""TitleText"" description=""d"" />
+  </section>
+  <section name=""Notes"" mode=""Basic"" description=""n"">
+    <setting name=""Title"" type=""title"" description=""t"" />
+  </section>
+  <section name=""Finished"" mode=""All"" description=""f"" />
+</config>";
+
+        public NavigationButtonTests()
+        {
+            Directory.CreateDirectory(m_folder);
+            File.WriteAllText(Path.Combine(m_folder, "SetupWizard_en.xml"), Xml);
+            FrontEndSettings.Folders.Config = m_folder;
+            FrontEndGlobals.RalveRixIniFile = new IniFile(Path.Combine(m_folder, "RalveRix.ini"));
+            FrontEndGlobals.CustomInputIniFile = new IniFile(Path.Combine(m_folder, "CustomInput.ini"));
+            Globals.MainPanel = new Panel { Width = 600, Height = 400 };
+            Globals.LeftPanel = new Panel();
+            Globals.SectionListView = new ListView { View = View.Details };
+            Globals.SectionListView.Columns.Add("Section");
+            m_form.Controls.Add(Globals.MainPanel);
+            m_form.Controls.Add(Globals.SectionListView);
+            m_form.Show();
+            FrontEndSettings.SetupWizard.NeedsRefresh = true;
+            MySettings.SetupWizard.WizardMode = WizardMode.Basic;
+            MySettings.SetupWizard.SectionIndex = 0;
+            Globals.XmlSectionManager = new XmlSectionManager();
+            Assert.True(Globals.XmlSectionManager.TryReadXmlFile());
+        }
+
+        public void Dispose()
+        {
+            Main.Dispose();
+            m_form.Dispose();
+            FrontEndGlobals.RalveRixIniFile.Dispose();
+            FrontEndGlobals.CustomInputIniFile.Dispose();
+            Directory.Delete(m_folder, true);
+        }
+
+        [Fact]
+        public void BackDefaultAndNextFollowThePage()
+        {
+            XmlSectionManager manager = Globals.XmlSectionManager;
+            ToolStripButton back = new ToolStripButton(), def = new ToolStripButton(), next = new ToolStripButton();
+            Func<string> state = () => (back.Enabled ? "B" : "-") + (def.Enabled ? "D" : "-") + (next.Enabled ? "N" : "-");
+
+            manager.ShowSection();
+            manager.ShowButtons(back, def, next);
+            Assert.Equal("--N", state());
+
+            manager.GoToNextSection();
+            manager.ShowButtons(back, def, next);
+            Assert.Equal("BDN", state());
+
+            manager.GoToNextSection();
+            manager.ShowButtons(back, def, next);
+            Assert.Equal("B-N", state());
+
+            // A click in the section list moves too.
+            Globals.SectionListView.Items[2].Selected = false;
+            Globals.SectionListView.Items[3].Selected = true;
+            Assert.Equal("Finished", manager.CurrentXmlSection.Name);
+            Assert.Equal("B--", state());
+        }
+    }
+}
