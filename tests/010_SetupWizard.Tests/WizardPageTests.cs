@@ -124,6 +124,21 @@ namespace SetupWizard.Tests
             Assert.True(Find<CheckedListBox>("Show").GetItemChecked(1));
         }
 
+        [Fact]
+        public void TheAnswerPickedOnAQuestionPageChoosesTheNextPage()
+        {
+            XmlSectionManager manager = Globals.XmlSectionManager;
+            manager.GoToSection(3);
+            Assert.Equal("Remote?", manager.CurrentXmlSection.Name);
+            RadioButton yes = null;
+            Assert.True(Dorsarix.FrontEnd.FormControls.TryGetControl(m_panel, manager.CurrentXmlSection.XmlSettingList[0].GetXmlOption("Yes"), ref yes));
+
+            yes.PerformClick();
+            manager.GoToNextSection();
+
+            Assert.Equal("Remote Keys", manager.CurrentXmlSection.Name);
+        }
+
         static List<string> Walk(XmlSectionManager manager)
         {
             List<string> names = new List<string>();
