@@ -1,4 +1,3 @@
-Imports System.Runtime.CompilerServices
 
 ''' <summary>
 ''' The program finds its files beside its exe (Application.StartupPath, from the command line).

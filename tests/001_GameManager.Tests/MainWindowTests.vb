@@ -1,5 +1,3 @@
-Imports System.Security.Cryptography
-Imports Microsoft.Win32
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -1,5 +1,3 @@
-Imports System.Security.Cryptography
-Imports Microsoft.Win32
 
 Public Class OnlineMediaTests
     Private Const TwoGames As String = "<GameList>" &
