@@ -154,20 +154,12 @@ Public Class MainWindowTests
         Assert.Equal({"afm_113b", "tz_92"}, VPinMAMEList)
         Dim Row As UserControl1 = Rows(Window)(2)
 
-        WhenOpen("Form2", Sub(F)
-                              Dim Dialog As Form2 = F
-                              Dialog.ListBox1.SelectedItem = "Funhouse (Williams 1990)"
-                              Dialog.Button1.PerformClick()
-                          End Sub)
+        PickInList("Funhouse (Williams 1990)")
         Row.Button2.PerformClick()
         Assert.Equal({"Williams", "1990", "SS"}, {Row.txtManu.Text, Row.txtYear.Text, Row.txtType.Text})
         Assert.Equal("Funhouse (Williams 1990)", Row.txtDesc.Text)
 
-        WhenOpen("Form2", Sub(F)
-                              Dim Dialog As Form2 = F
-                              Dialog.ListBox1.SelectedItem = "tz_92"
-                              Dialog.Button1.PerformClick()
-                          End Sub)
+        PickInList("tz_92")
         Row.cmdROM.PerformClick()
         Assert.Equal("tz_92", Row.cmdROM.Text)
         WhenOpen("Form2", Sub(F) CType(F, Form2).Button3.PerformClick())
@@ -183,12 +175,7 @@ Public Class MainWindowTests
         Assert.Equal({"Visual Pinball", "Future Pinball", "MAME"}, Window.DropSystem.Items.Cast(Of String)())
 
         Dim Offered As New List(Of String)
-        WhenOpen("Form2", Sub(F)
-                              Dim Dialog As Form2 = F
-                              Offered.AddRange(Dialog.ListBox1.Items.Cast(Of String)())
-                              Dialog.ListBox1.SelectedItem = "MAME"
-                              Dialog.Button1.PerformClick()
-                          End Sub)
+        PickInList("MAME", Offered)
         WhenOpen("Form", Sub(F)
                              F.Controls.OfType(Of TextBox)().First().Text = "Favorites"
                              F.Controls.OfType(Of Button)().First(Function(B) B.DialogResult = DialogResult.OK).PerformClick()
