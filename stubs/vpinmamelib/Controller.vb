@@ -79,10 +79,7 @@ Namespace vpinmamelib
             End Get
         End Property
 
-        Public Property Value(ByVal Name As String) As Object
-            Get
-                Return If(Values.ContainsKey(Name), Values(Name), Nothing)
-            End Get
+        Public WriteOnly Property Value(ByVal Name As String) As Object
             Set(ByVal v As Object)
                 Values(Name) = v
             End Set
