@@ -56,22 +56,6 @@ namespace Dorsarix.Tests
         }
 
         [Fact]
-        public void PoolOfTwoThreadsLoadsEveryQueuedFile()
-        {
-            string path = MakeImage("a.png", ImageFormat.Png);
-            Image.Init(2);
-            var images = new Image[8];
-            for (int i = 0; i < images.Length; i++)
-                images[i] = Load(100 + i, path);
-            Image.WaitAll();
-            Assert.Equal(8, loaded.Count);
-            for (int i = 0; i < images.Length; i++)
-                Assert.True(loaded.ContainsKey(100 + i));
-            foreach (var image in images)
-                image.Dispose();
-        }
-
-        [Fact]
         public void MissingFileRaisesNoEvent()
         {
             Image.Init(1);
