@@ -5,13 +5,13 @@ internal struct q { }
 internal struct _iobuf { }
 internal struct _s__ThrowInfo { }
 internal struct _SETJMP_FLOAT128 { }
-internal enum __enative_startup_state { __uninitialized, __initializing, __initialized }
+internal enum __enative_startup_state { __uninitialized }
 
 namespace e
 {
     internal struct LanguageSupport { }
     internal struct ThisModule { }
-    internal static class Progress { internal enum State { __uninitialized, __initializing, __initialized } }
+    internal static class Progress { internal enum State { __uninitialized } }
 }
 
 namespace d

@@ -14,7 +14,7 @@ internal struct IVMRSurfaceAllocator9 { }
 internal struct IVMRImagePresenter9 { }
 internal struct _AMMediaType { }
 internal struct tagVIDEOINFOHEADER { }
-internal enum _PinDirection { PINDIR_INPUT, PINDIR_OUTPUT }
+internal enum _PinDirection { }
 internal struct _GUID { }
 public struct IDirect3DDevice9 { }
 public struct IDirect3DTexture9 { }

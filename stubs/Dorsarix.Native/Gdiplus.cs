@@ -2,7 +2,7 @@
 // Mono's "gdiplus" map). Structures the code reads have the GDI+ layout; the rest are opaque.
 namespace Gdiplus
 {
-    internal enum Status { Ok = 0, GenericError = 1, InvalidParameter = 2, OutOfMemory = 3, FileNotFound = 10, UnknownImageFormat = 13 }
+    internal enum Status { Ok = 0 }
 
     internal struct Rect { internal int X, Y, Width, Height; }
 
