@@ -139,13 +139,12 @@ namespace SetupWizard
         public static Panel MainPanel = null;
         public static XmlSectionManager XmlSectionManager = null;
         public static string VerifyText = string.Empty;
+        public static Dorsarix.FrontEnd.FrontEnd FrontEnd;
+        public static Dorsarix.FrontEnd.SystemProfile CurrentSystemProfile;
+        public static object CurrentSystemInfo, CurrentGame;
 
         // frmMain sets these on Dorsarix.FrontEnd.Globals; the wizard's files read them here.
         public static Form MainForm { get => Dorsarix.FrontEnd.Globals.MainForm; set => Dorsarix.FrontEnd.Globals.MainForm = value; }
         public static Dorsarix.Tools.IniFile RalveRixIniFile { get => Dorsarix.FrontEnd.Globals.RalveRixIniFile; set => Dorsarix.FrontEnd.Globals.RalveRixIniFile = value; }
-        public static Dorsarix.FrontEnd.FrontEnd FrontEnd { get => Dorsarix.FrontEnd.Globals.FrontEnd; set => Dorsarix.FrontEnd.Globals.FrontEnd = value; }
-        public static Dorsarix.FrontEnd.SystemProfile CurrentSystemProfile { get => Dorsarix.FrontEnd.Globals.CurrentSystemProfile; set => Dorsarix.FrontEnd.Globals.CurrentSystemProfile = value; }
-        public static object CurrentSystemInfo { get => Dorsarix.FrontEnd.Globals.CurrentSystemInfo; set => Dorsarix.FrontEnd.Globals.CurrentSystemInfo = value; }
-        public static object CurrentGame { get => Dorsarix.FrontEnd.Globals.CurrentGame; set => Dorsarix.FrontEnd.Globals.CurrentGame = value; }
     }
 }

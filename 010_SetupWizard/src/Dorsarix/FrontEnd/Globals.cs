@@ -8,7 +8,7 @@ namespace Dorsarix.FrontEnd
 {
     /// <summary>
     /// Objects shared by the whole program: the main window, the two ini files and the engine's
-    /// objects (the engine ones stay null in the classic layout).
+    /// assets (they stay null in the classic layout).
     /// </summary>
     public static class Globals
     {
@@ -16,11 +16,7 @@ namespace Dorsarix.FrontEnd
         public static IniFile RalveRixIniFile;
         public static IniFile CustomInputIniFile;
         public static Random Random = new Random();
-        public static FrontEnd FrontEnd;
         public static object Assets, Assets_MAME, Assets_MAME_SL, Assets_MAME_NSL;
-        public static SystemProfile CurrentSystemProfile;
-        public static object CurrentSystemInfo;
-        public static object CurrentGame;
 
         /// <summary>
         /// A bitmap from one of the program's resource files, e.g. ("SetupWizard.SetupWizard", "help").
