@@ -73,13 +73,14 @@ namespace Dorsarix.FrontEnd
     }
 
     /// <summary>
-    /// Edits the public fields of an object that carry [XmlSetting]: one row per field, a list
-    /// of its [XmlOption] choices (in index order) or a text box. OK writes the rows back.
+    /// Edits the public enum fields of an object that carry [XmlSetting]: one row per field, a
+    /// list of its [XmlOption] choices in index order (an option's index is the enum value). OK
+    /// writes the rows back.
     /// </summary>
     public class frmObject : Form
     {
         readonly object m_target;
-        readonly List<KeyValuePair<FieldInfo, Control>> m_rows = new List<KeyValuePair<FieldInfo, Control>>();
+        readonly List<KeyValuePair<FieldInfo, ComboBox>> m_rows = new List<KeyValuePair<FieldInfo, ComboBox>>();
 
         public frmObject(object target, string title, string description)
         {
@@ -105,27 +106,16 @@ namespace Dorsarix.FrontEnd
                 Controls.Add(new Label { Text = (setting.Name ?? field.Name) + " :", Location = new Point(8, y + 3), Size = new Size(120, 20), TextAlign = ContentAlignment.TopRight });
                 List<XmlOptionAttribute> options = new List<XmlOptionAttribute>((XmlOptionAttribute[])Attribute.GetCustomAttributes(field, typeof(XmlOptionAttribute)));
                 options.Sort((a, b) => a.Index.CompareTo(b.Index));
-                Control editor;
-                if (options.Count > 0)
+                ComboBox comboBox = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList, Location = new Point(136, y), Size = new Size(216, 20) };
+                foreach (XmlOptionAttribute option in options)
                 {
-                    ComboBox comboBox = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
-                    foreach (XmlOptionAttribute option in options)
-                    {
-                        comboBox.Items.Add(option.Translation);
-                    }
-                    comboBox.Tag = options;
-                    int current = field.FieldType.IsEnum ? Convert.ToInt32(field.GetValue(target)) : options.FindIndex(o => o.Name == Convert.ToString(field.GetValue(target)));
-                    comboBox.SelectedIndex = Math.Max(0, options.FindIndex(o => o.Index == current));
-                    editor = comboBox;
+                    comboBox.Items.Add(option.Translation);
                 }
-                else
-                {
-                    editor = new TextBox { Text = Convert.ToString(field.GetValue(target)) };
-                }
-                editor.Location = new Point(136, y);
-                editor.Size = new Size(216, 20);
-                Controls.Add(editor);
-                m_rows.Add(new KeyValuePair<FieldInfo, Control>(field, editor));
+                comboBox.Tag = options;
+                int current = Convert.ToInt32(field.GetValue(target));
+                comboBox.SelectedIndex = Math.Max(0, options.FindIndex(o => o.Index == current));
+                Controls.Add(comboBox);
+                m_rows.Add(new KeyValuePair<FieldInfo, ComboBox>(field, comboBox));
                 y += 30;
             }
             Button ok = new Button { Text = "OK", Location = new Point(196, y + 8), Size = new Size(75, 25) };
@@ -140,19 +130,10 @@ namespace Dorsarix.FrontEnd
 
         void Ok_Click(object sender, EventArgs e)
         {
-            foreach (KeyValuePair<FieldInfo, Control> row in m_rows)
+            foreach (KeyValuePair<FieldInfo, ComboBox> row in m_rows)
             {
-                FieldInfo field = row.Key;
-                ComboBox comboBox = row.Value as ComboBox;
-                if (comboBox != null)
-                {
-                    XmlOptionAttribute option = ((List<XmlOptionAttribute>)comboBox.Tag)[comboBox.SelectedIndex];
-                    field.SetValue(m_target, field.FieldType.IsEnum ? Enum.ToObject(field.FieldType, option.Index) : (object)option.Name);
-                }
-                else
-                {
-                    field.SetValue(m_target, Convert.ChangeType(row.Value.Text, field.FieldType));
-                }
+                XmlOptionAttribute option = ((List<XmlOptionAttribute>)row.Value.Tag)[row.Value.SelectedIndex];
+                row.Key.SetValue(m_target, Enum.ToObject(row.Key.FieldType, option.Index));
             }
             DialogResult = DialogResult.OK;
         }
