@@ -37,11 +37,6 @@ Public Class AddCommand
     Private Sub Button_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_OK.Click
         Dim Process_Name As String = Me.Text_Process_Name.Text.Trim
 
-        If Process_Name = String.Empty Then
-            MsgBox("Please enter a process name.", MsgBoxStyle.Exclamation, Me.Text)
-            Exit Sub
-        End If
-
         ' A renamed process is written under its new name, so the old entry goes first.
         If Switch_Name IsNot Nothing AndAlso Switch_Name <> Process_Name Then xml.Remove_Switch(System_Name, Switch_Name)
 
