@@ -1,10 +1,8 @@
 using System;
 using System.Diagnostics;
 using System.IO;
-using System.Windows.Forms;
 using Dorsarix.Tools;
 using Xunit;
-using FrontEndGlobals = Dorsarix.FrontEnd.Globals;
 using FrontEndSettings = Dorsarix.FrontEnd.Settings;
 
 namespace SetupWizard.Tests
@@ -102,84 +100,6 @@ namespace SetupWizard.Tests
             Assert.True(manager.TryReadXmlFile("en"));
             Assert.Equal("Please wait", manager.XmlSectionList[1].XmlSettingList[0].Default);
             Assert.Equal("Arcade", manager.XmlSectionList[0].XmlSettingList[0].Default);
-        }
-    }
-
-    /// <summary>
-    /// Back, Default and Next as the window hands them to XmlSectionManager after a move.
-    /// </summary>
-    [Collection("010 statics")]
-    public class NavigationButtonTests : IDisposable
-    {
-        readonly string m_folder = Path.Combine(Path.GetTempPath(), "010-buttons-" + Guid.NewGuid().ToString("N"));
-        readonly Form m_form = new Form();
-
-        const string Xml = @"<?xml version=""1.0"" encoding=""utf-8""?>
-<config version=""3.1.5"">
-  <section name=""Welcome"" mode=""All"" description=""w"" />
-  <section name=""Display"" mode=""Basic"" description=""d"">
-    <setting name=""Title Text"" default=""Arcade"" type=""textbox"" inisection=""General"" ininame=""TitleText"" description=""d"" />
-  </section>
-  <section name=""Notes"" mode=""Basic"" description=""n"">
-    <setting name=""Title"" type=""title"" description=""t"" />
-  </section>
-  <section name=""Finished"" mode=""All"" description=""f"" />
-</config>";
-
-        public NavigationButtonTests()
-        {
-            Directory.CreateDirectory(m_folder);
-            File.WriteAllText(Path.Combine(m_folder, "SetupWizard_en.xml"), Xml);
-            FrontEndSettings.Folders.Config = m_folder;
-            FrontEndGlobals.RalveRixIniFile = new IniFile(Path.Combine(m_folder, "RalveRix.ini"));
-            FrontEndGlobals.CustomInputIniFile = new IniFile(Path.Combine(m_folder, "CustomInput.ini"));
-            Globals.MainPanel = new Panel { Width = 600, Height = 400 };
-            Globals.LeftPanel = new Panel();
-            Globals.SectionListView = new ListView { View = View.Details };
-            Globals.SectionListView.Columns.Add("Section");
-            m_form.Controls.Add(Globals.MainPanel);
-            m_form.Controls.Add(Globals.SectionListView);
-            m_form.Show();
-            FrontEndSettings.SetupWizard.NeedsRefresh = true;
-            MySettings.SetupWizard.WizardMode = WizardMode.Basic;
-            MySettings.SetupWizard.SectionIndex = 0;
-            Globals.XmlSectionManager = new XmlSectionManager();
-            Assert.True(Globals.XmlSectionManager.TryReadXmlFile());
-        }
-
-        public void Dispose()
-        {
-            Main.Dispose();
-            m_form.Dispose();
-            FrontEndGlobals.RalveRixIniFile.Dispose();
-            FrontEndGlobals.CustomInputIniFile.Dispose();
-            Directory.Delete(m_folder, true);
-        }
-
-        [Fact]
-        public void BackDefaultAndNextFollowThePage()
-        {
-            XmlSectionManager manager = Globals.XmlSectionManager;
-            ToolStripButton back = new ToolStripButton(), def = new ToolStripButton(), next = new ToolStripButton();
-            Func<string> state = () => (back.Enabled ? "B" : "-") + (def.Enabled ? "D" : "-") + (next.Enabled ? "N" : "-");
-
-            manager.ShowSection();
-            manager.ShowButtons(back, def, next);
-            Assert.Equal("--N", state());
-
-            manager.GoToNextSection();
-            manager.ShowButtons(back, def, next);
-            Assert.Equal("BDN", state());
-
-            manager.GoToNextSection();
-            manager.ShowButtons(back, def, next);
-            Assert.Equal("B-N", state());
-
-            // A click in the section list moves too.
-            Globals.SectionListView.Items[2].Selected = false;
-            Globals.SectionListView.Items[3].Selected = true;
-            Assert.Equal("Finished", manager.CurrentXmlSection.Name);
-            Assert.Equal("B--", state());
         }
     }
 }

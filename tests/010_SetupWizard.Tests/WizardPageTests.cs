@@ -124,6 +124,36 @@ namespace SetupWizard.Tests
             Assert.True(Find<CheckedListBox>("Show").GetItemChecked(1));
         }
 
+        /// <summary>
+        /// Back, Default and Next as the window hands them to XmlSectionManager after a move.
+        /// </summary>
+        [Fact]
+        public void BackDefaultAndNextFollowThePage()
+        {
+            XmlSectionManager manager = Globals.XmlSectionManager;
+            ToolStripButton back = new ToolStripButton(), def = new ToolStripButton(), next = new ToolStripButton();
+            Func<string> state = () => (back.Enabled ? "B" : "-") + (def.Enabled ? "D" : "-") + (next.Enabled ? "N" : "-");
+
+            manager.ShowSection();
+            manager.ShowButtons(back, def, next);
+            Assert.Equal("--N", state());
+
+            manager.GoToNextSection();
+            manager.ShowButtons(back, def, next);
+            Assert.Equal("BDN", state());
+
+            // A click in the section list moves too.
+            Globals.SectionListView.Items[1].Selected = false;
+            Globals.SectionListView.Items[4].Selected = true;
+            Assert.Equal("Remote Keys", manager.CurrentXmlSection.Name);
+            Assert.Equal("B-N", state());
+
+            Globals.SectionListView.Items[4].Selected = false;
+            Globals.SectionListView.Items[8].Selected = true;
+            Assert.Equal("Finished", manager.CurrentXmlSection.Name);
+            Assert.Equal("B--", state());
+        }
+
         [Fact]
         public void TheAnswerPickedOnAQuestionPageChoosesTheNextPage()
         {
