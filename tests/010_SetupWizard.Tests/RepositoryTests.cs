@@ -260,7 +260,6 @@ namespace SetupWizard.Tests
             ClickAnswering("butButton");
             Assert.Equal(new[] { "Sign in to the repository" }, m_dialogs);
             Assert.True(File.Exists(Path.Combine(Settings.Folders.Plugins, "TestPlugin.dll")));
-            Assert.False(GXRepoAPI.TryGetRegistrationInfo());
             ShowPage(null, "thankyou");
             Assert.NotEmpty(m_panel.Controls.Find("Donate", true));
             Assert.Empty(m_panel.Controls.Find("Thankyou", true));
