@@ -106,7 +106,7 @@ namespace Dorsarix.FrontEnd
 
         static string GetFilePath(DownloadFileNode fileNode)
         {
-            return Path.Combine(fileNode.DestinationFolder ?? FileIO.GetTempFolder(), fileNode.FileName);
+            return Path.Combine(fileNode.DestinationFolder, fileNode.FileName);
         }
 
         void NextFile()
