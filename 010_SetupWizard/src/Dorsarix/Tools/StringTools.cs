@@ -75,7 +75,4 @@ namespace Dorsarix.Tools
 
 namespace Dorsarix.Tools.ExtensionMethods
 {
-    public static class ExtensionMethods
-    {
-    }
 }
