@@ -6,11 +6,9 @@ using Xunit;
 
 namespace hi2txt.Tests {
     public class TableTests {
-        [Fact]
-        public void TableSortsDescendingWithIndexColumn() {
+        static OutputTable LoadTable(string tableText) {
             XmlDocument document = new XmlDocument();
-            document.LoadXml("<hi2txt><table id='scores' sort='score' sort-order='desc'>"
-                + "<column id='rank' src='index' format='+1'/><column id='score'/><column id='name'/></table></hi2txt>");
+            document.LoadXml("<hi2txt>" + tableText + "</hi2txt>");
             XmlNode root = document.DocumentElement;
             XmlNode tableXml = root.SelectSingleNode("table");
             IDictionary<string, Format> formats = new Dictionary<string, Format>();
@@ -19,6 +17,13 @@ namespace hi2txt.Tests {
                 OutputField field = new OutputField().loadDescription(column, formats, root);
                 table.Add(field.getId(), field);
             }
+            return table;
+        }
+
+        [Fact]
+        public void TableSortsDescendingWithIndexColumn() {
+            OutputTable table = LoadTable("<table id='scores' sort='score' sort-order='desc'>"
+                + "<column id='rank' src='index' format='+1'/><column id='score'/><column id='name'/></table>");
             var series = new Dictionary<string, IList<object>> {
                 { "score", new List<object> { "100", "300", "200" } },
                 { "name", new List<object> { "AAA", "BBB", "CCC" } },
@@ -33,6 +38,15 @@ namespace hi2txt.Tests {
             }
 
             Assert.Equal(new[] { "1 300 BBB", "2 200 CCC", "3 100 AAA" }, lines);
+        }
+
+        [Fact]
+        public void ScriptSortFormatOrdersWithoutDataSeries() {
+            OutputTable table = LoadTable("<table id='scores' sort='score' sort-format='script:result=INPUT*-1'><column id='score'/></table>");
+
+            int[] order = table.getSortedIterationOrder(new Dictionary<string, IList<object>> { { "score", new List<object> { "100", "300", "200" } } });
+
+            Assert.Equal(new[] { 1, 2, 0 }, order);
         }
     }
 }

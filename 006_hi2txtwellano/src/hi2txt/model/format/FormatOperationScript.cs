@@ -83,7 +83,8 @@ public class FormatOperationScript : FormatOperation {
 			tScript.EnableExposedClrTypes = true;
 			tScript.SetGlobalValue("INPUT", input);
 			// Each data column becomes a global: a single value as a scalar, several values as an
-			// array. Empty columns are not set.
+			// array. Empty columns are not set, nor any column when no series is handed in.
+			if (pDataSeries != null)
 			foreach (String key in pDataSeries.Keys) {
 				IList<Object> field = pDataSeries[key];
 				if (field != null && field.Count > 0) {
