@@ -40,8 +40,8 @@ Namespace vpinmamelib
         End Property
 
         Public Sub Run(ByVal hWnd As Integer)
-            Dim Seconds As Double = 3
-            Double.TryParse(Environment.GetEnvironmentVariable("VPINMAME_STUB_SECONDS"), Seconds)
+            Dim Seconds As Double
+            If Not Double.TryParse(Environment.GetEnvironmentVariable("VPINMAME_STUB_SECONDS"), Seconds) Then Seconds = 3
             RunUntil = Date.Now.AddSeconds(Seconds)
             Dim Settings As New List(Of String)
             For Each Item In Games(GameName).Values
