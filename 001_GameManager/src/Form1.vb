@@ -340,7 +340,7 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' A new, empty custom list Databases\System\Name.xml for a system that has a database.
+    ''' A new, empty custom list Databases\System\Name.xml (the system's folder is made when missing).
     ''' </summary>
     Private Sub cmdNewList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNewList.Click
         If LoseChangeMade(False) = False OrElse CheckAndSaveChanges(True) = False Then Exit Sub
@@ -351,6 +351,7 @@ Public Class Form1
         Dim ListName As String = ReplaceInvalidFileChars(Trim(InputBox("Name of the new list:", "New List")))
         If ListName = "" Then Exit Sub
         Dim ListFile As String = Application.StartupPath & "\Databases\" & SystemName & "\" & ListName & ".xml"
+        IO.Directory.CreateDirectory(Application.StartupPath & "\Databases\" & SystemName)
         If IO.File.Exists(ListFile) = False Then IO.File.WriteAllText(ListFile, New XElement("GameList").ToString)
         ChangesMade = False
         ChangesMadeNotComplete = False

@@ -194,5 +194,17 @@ Public Class MainWindowTests
         Assert.False(File.Exists(Root() & "/Databases/MAME/Favorites.xml"))
         Assert.Equal("MAME", LastSys)
         Assert.Equal("3", Rows(Window).Single().DropGrid.Text)
+
+        ' A system without a database folder yet gets one.
+        Assert.False(Directory.Exists(Root() & "/Databases/Future Pinball"))
+        PickInList("Future Pinball")
+        WhenOpen("Form", Sub(F)
+                             F.Controls.OfType(Of TextBox)().First().Text = "FP Faves"
+                             F.Controls.OfType(Of Button)().First(Function(B) B.DialogResult = DialogResult.OK).PerformClick()
+                         End Sub)
+        Window.cmdNewList.PerformClick()
+        Assert.Equal("<GameList />", File.ReadAllText(Root() & "/Databases/Future Pinball/FP Faves.xml"))
+        Assert.Equal("FP Faves", Window.DropSystem.SelectedItem)
+        Assert.Equal("Future Pinball", Window.ArrSystemNames(Window.DropSystem.SelectedIndex))
     End Sub
 End Class
