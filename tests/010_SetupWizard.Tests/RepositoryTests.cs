@@ -111,12 +111,13 @@ namespace SetupWizard.Tests
         }
 
         /// <summary>
-        /// Fetches the repository list as the window does at its start, and reads it.
+        /// Fetches the repository list as the window does at its start (served: whether the
+        /// download is to succeed), and reads it.
         /// </summary>
-        static void DownloadRepositoryList()
+        static void DownloadRepositoryList(bool served = true)
         {
             bool done = false;
-            Assert.True(GXRepoAPI.TryDownloadFile(Settings.RepoAPI.DownloadRepoXml, Settings.Files.RepositoryListXml, null, (sender, e) => done = e.Error == null));
+            Assert.True(GXRepoAPI.TryDownloadFile(Settings.RepoAPI.DownloadRepoXml, Settings.Files.RepositoryListXml, null, (sender, e) => done = (e.Error == null) == served));
             Stopwatch stopwatch = Stopwatch.StartNew();
             while (!done && stopwatch.ElapsedMilliseconds < 10000)
             {
@@ -220,6 +221,23 @@ namespace SetupWizard.Tests
             Assert.Equal(new[] { "Blue Sky", "1.1", "Themes" }, new[] { Column(listView, 0, 1), Column(listView, 0, 2), Column(listView, 0, 4) });
             ClickAnswering("butButton");
             Assert.Equal("1.1", GXRepoAPI.GetInstalledList("Themes").Single().OldVersion);
+        }
+
+        [Fact]
+        public void DownloadUpdatesListsTheInstalledItemsOnItsFirstVisitAndAFailedDownloadKeepsTheList()
+        {
+            // A fresh start: installed before, nothing read of the installed list yet.
+            File.WriteAllText(Settings.Files.RepositoryListIni, "[theme1]\r\nName=Blue Sky\r\nVersion=1.0\r\nCategory=Themes\r\n[plugin1]\r\nName=Test Plugin\r\nVersion=0.9\r\nCategory=Plugins\r\n");
+            typeof(GXRepoAPI).GetField("m_installed", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, new Dictionary<string, RepoNode>());
+            WriteRepositoryList("1.1");
+            DownloadRepositoryList();
+            ShowPage(null, "repoupdates");
+            ListView listView = CheckAll("lvwFileList");
+            Assert.Equal(new[] { "Blue Sky", "Test Plugin" }, listView.Items.Cast<ListViewItem>().Select(item => item.SubItems[1].Text).OrderBy(name => name));
+
+            m_server.Stop();
+            DownloadRepositoryList(false);
+            Assert.Equal(2, GXRepoAPI.GetUpdatedList("All").Count);
         }
 
         [Fact]
