@@ -124,7 +124,7 @@ namespace SetupWizard
                     if (SystemProfileManager.SystemProfileExists(Globals.RalveRixIniFile, tempSystemProfile, ref selectedIndex))
                     {
                         // Ask to overwrite           
-                        if (MessageBox.Show(frmProcessing, String.Format("The {0} Profile Already Exists\nOverwrite?", tempSystemProfile.Name), "Overwrite", MessageBoxButtons.YesNo) != DialogResult.Yes)
+                        if ((DialogResult)control.Invoke(new Func<DialogResult>(() => MessageBox.Show(frmProcessing, String.Format("The {0} Profile Already Exists\nOverwrite?", tempSystemProfile.Name), "Overwrite", MessageBoxButtons.YesNo))) != DialogResult.Yes)
                         {
                             return;
                         }

@@ -93,7 +93,9 @@ namespace SetupWizard.Tests
         /// Presses the button; answer (if given) acts on the modal dialog the button opens. Any other
         /// dialog is closed, so a test fails instead of waiting for input.
         /// </summary>
-        void Press(string button, Action<Form> answer = null)
+        void Press(string button, Action<Form> answer = null) => Press(Field<Button>(button).PerformClick, answer);
+
+        void Press(Action press, Action<Form> answer)
         {
             Timer timer = new Timer { Interval = 50 };
             timer.Tick += delegate
@@ -108,7 +110,7 @@ namespace SetupWizard.Tests
                 }
             };
             timer.Start();
-            Field<Button>(button).PerformClick();
+            press();
             timer.Dispose();
             Application.DoEvents();
         }
@@ -240,6 +242,22 @@ namespace SetupWizard.Tests
             Assert.Equal("Genesis", Ini("Emulator_3", "StartPageName"));
             Assert.Equal("Arcade", Ini("Emulator_2", "StartPageName"));
             Assert.Null(Ini("Emulator_4", "StartPageName"));
+        }
+
+        [Fact]
+        public void ImportOverAnExistingProfileAsksOverwrite()
+        {
+            List<Dorsarix.FrontEnd.SystemProfile> profiles = Dorsarix.FrontEnd.SystemProfileManager.GetSystemProfileList(Profiles);
+            bool[] nes = { false, false, true };
+
+            Press(() => Main_ImportProfiles.ImportSystemProfile(profiles, nes), form => Click(form, "No"));
+            Assert.Equal("True", Ini("Emulator_1", "Enabled"));
+            Assert.Null(Ini("Emulator_1", "Emulator"));
+
+            Press(() => Main_ImportProfiles.ImportSystemProfile(profiles, nes), form => Click(form, "Yes"));
+            Assert.Equal("Nestopia", Ini("Emulator_1", "Emulator"));
+            Assert.Null(Ini("Emulator_1", "Enabled"));
+            Assert.Null(Ini("Emulator_3", "StartPageName"));
         }
     }
 }
