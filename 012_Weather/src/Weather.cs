@@ -21,7 +21,7 @@ namespace Weather {
                     return false;
 
                 //Write out the results to an xmil file.
-                System.IO.File.WriteAllText(weatherXmlPath, HttpUtility.HtmlDecode(resultString));
+                System.IO.File.WriteAllText(weatherXmlPath, resultString);
             }
             catch(Exception) {
                 return false;
@@ -76,7 +76,7 @@ namespace Weather {
 
             string queryString = string.Format("select * from weather.forecast where woeid in " +
                 "(select woeid from geo.places(1) where text='{0}') and u='{1}' & format=xml",
-                locationString, tempScaleType == TempScaleType.Celsius ? "c" : "f");
+                HttpUtility.UrlEncode(locationString.Replace("'", "\\'")), tempScaleType == TempScaleType.Celsius ? "c" : "f");
             string url = string.Format("{0}?q={1}",
                 Properties.Settings.Default.WeatherQueryUrl, queryString);
 

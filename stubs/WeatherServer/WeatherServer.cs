@@ -48,16 +48,16 @@ namespace WeatherServer {
             }
             if(q != null) {
                 // Forecast query: the first place matching text='...', temperature in the unit u='c' or u='f'.
-                Match text = Regex.Match(q, "text='([^']*)'"), unit = Regex.Match(q, "u='([cf])'");
+                Match text = Regex.Match(q, @"text='((?:\\.|[^'\\])*)'"), unit = Regex.Match(q, "u='([cf])'");
                 if(!text.Success || !unit.Success)
                     return null;
-                string[] place = places.FirstOrDefault(p => p[1].IndexOf(text.Groups[1].Value, StringComparison.OrdinalIgnoreCase) >= 0);
+                string[] place = places.FirstOrDefault(p => p[1].IndexOf(text.Groups[1].Value.Replace("\\'", "'"), StringComparison.OrdinalIgnoreCase) >= 0);
                 string condition = "";
                 if(place != null) {
                     double celsius = double.Parse(place[3], System.Globalization.CultureInfo.InvariantCulture);
                     double temp = unit.Groups[1].Value == "f" ? Math.Round(celsius * 9 / 5 + 32) : celsius;
-                    condition = string.Format("<channel><item><yweather:condition xmlns:yweather=\"http://xml.weather.yahoo.com/ns/rss/1.0\" code=\"{0}\" temp=\"{1}\" text=\"{2}\"/></item></channel>",
-                        place[2], temp, SecurityElement.Escape(place[4]));
+                    condition = string.Format("<channel><title>Weather - {3}</title><item><yweather:condition xmlns:yweather=\"http://xml.weather.yahoo.com/ns/rss/1.0\" code=\"{0}\" temp=\"{1}\" text=\"{2}\"/></item></channel>",
+                        place[2], temp, SecurityElement.Escape(place[4]), SecurityElement.Escape(place[1]));
                 }
                 return string.Format("<?xml version=\"1.0\" encoding=\"UTF-8\"?><query xmlns:yahoo=\"http://www.yahooapis.com/v1/base.rng\" yahoo:count=\"{0}\"><results>{1}</results></query>",
                     place != null ? 1 : 0, condition);

@@ -60,6 +60,11 @@ namespace Weather.Tests {
             Get<Button>("btnUpdate").PerformClick();
             Assert.Equal("48°F", Get<Label>("lblTemp").Text);
             Assert.Contains("temp=\"48\"", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Weather.xml")));
+
+            // A place whose name holds an ampersand reaches the query whole, and its escaped title is saved as it came.
+            Search("spain");
+            Get<Button>("btnUpdate").PerformClick();
+            Assert.Equal("88°F", Get<Label>("lblTemp").Text);
         }
 
         [Fact]
