@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.IO.Compression;
+using hi2txt.wellano.common.xml;
 using hi2txt.wellano.hi2txt.model;
 using Xunit;
 
@@ -58,7 +59,15 @@ namespace hi2txt.Tests {
             Assert.Equal("4e88:04:00:00", Hiscoredat.getLocation(entries, "pacman"));
             Assert.Equal("8a20:3c:01:01", Hiscoredat.getLocation(entries, "galaga"));
             Assert.Equal(new[] { "mspacman" }, Hiscoredat.getClones(entries, "mspacman"));
-            Assert.Equal(new[] { "galaga" }, Hiscoredat.getClones(Hiscoredat.read(hs, "galaga"), "galaga"));
+            Assert.Equal(new[] { "galaga" }, Assert.Single(Hiscoredat.read(hs, "galaga")).getGames());
+        }
+
+        [Fact]
+        public void DocumentFileIsClosedOnceLoaded() {
+            string path = write("descr/galaga.xml", "<hi2txt>galaga</hi2txt>");
+
+            Assert.Equal("galaga", XMLFactory.getDocument(new FileInfo(path), false, null).DocumentElement.InnerText);
+            File.WriteAllText(path, "<hi2txt>galaga 2</hi2txt>");
         }
     }
 }

@@ -87,11 +87,12 @@ namespace hi2txt.wellano.common.xml {
                 lSettings.DtdProcessing = pValidation ? DtdProcessing.Parse : DtdProcessing.Prohibit;
                 lSettings.ValidationType = pValidation ? System.Xml.ValidationType.DTD : System.Xml.ValidationType.None;
                 lSettings.XmlResolver = new XMLEntityResolver().setDTDLocation(pAlternateDTDLocation);
-                XmlReader lReader = XmlReader.Create(pFile.FullName, lSettings);
-                Document lDocument = new Document();
-                lDocument.Load(lReader);
+                using (XmlReader lReader = XmlReader.Create(pFile.FullName, lSettings)) {
+                    Document lDocument = new Document();
+                    lDocument.Load(lReader);
 
-                return lDocument;
+                    return lDocument;
+                }
             }
             return lReturnValue;
         }

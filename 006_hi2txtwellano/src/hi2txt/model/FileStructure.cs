@@ -284,7 +284,7 @@ namespace hi2txt.wellano.hi2txt.model
 				}
 			} else if (FileX.isFile(repository) && StringUtil.endsWith(repository, ".zip")) {
 				string zipPath = FileUtil.getAbsolutePath(new System.IO.FileInfo(repository));
-				ZipArchive zip = System.IO.Compression.ZipFile.OpenRead(repository);
+				using (ZipArchive zip = System.IO.Compression.ZipFile.OpenRead(repository))
 				foreach (ZipArchiveEntry entry in zip.Entries) {
 					// Entries are matched by file name alone, so the first entry of that name in
 					// any zip folder is used.
@@ -316,7 +316,7 @@ namespace hi2txt.wellano.hi2txt.model
 					ListX.add<string>(games, FileUtil.getName(files[i]));
 				}
 			} else if (FileX.isFile(repository) && StringUtil.endsWith(repository, ".zip")) {
-				ZipArchive zip = System.IO.Compression.ZipFile.OpenRead(repository);
+				using (ZipArchive zip = System.IO.Compression.ZipFile.OpenRead(repository))
 				foreach (ZipArchiveEntry entry in zip.Entries) {
 					if (StringUtil.endsWith(entry.Name, ".xml")) {
 						ListX.add<string>(games, entry.Name);

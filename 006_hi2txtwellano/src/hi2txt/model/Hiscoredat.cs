@@ -85,7 +85,8 @@ namespace hi2txt.wellano.hi2txt.model
 								ListX.add(occurrences, occurrence);
 								if (gameRestriction != null) {
 									// With a restriction, reading stops at the first matching
-									// entry.
+									// entry, which is not added again after the loop.
+									occurrence = new HiscoredatEntry();
 									break;
 								}
 							}
