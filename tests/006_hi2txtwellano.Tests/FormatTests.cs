@@ -31,6 +31,8 @@ namespace hi2txt.Tests {
         [InlineData("<format id='c' apply-to='char'><uppercase/><suffix>-</suffix></format>", "c", "ab", "A-B-")]
         [InlineData("<format id='r'><round/></format>", "r", "2.5", "3")]
         [InlineData("<format id='d'><divide_round>2</divide_round></format>", "d", "7", "4")]
+        [InlineData("<format id='u'><Uppercase/><suffix>-</suffix></format>", "u", "ab", "ab-")]
+        [InlineData("<format id='o' input-as-subcolumns-input='true'><uppercase/></format>", "o", "ab", "AB")]
         public void FormatsChainTheirOperations(string formats, string fieldFormat, string value, string expected) {
             Assert.Equal(expected, format(formats, fieldFormat, value));
         }
@@ -39,8 +41,9 @@ namespace hi2txt.Tests {
         [InlineData("A", "hex A")]
         [InlineData("1", "one")]
         [InlineData("7", "other")]
+        [InlineData("ABCDE", "other")]
         public void CasesMatchHexTextOrDefault(string value, string expected) {
-            string cases = "<format id='s'><case src='0x411' dst='hex A'/><case src='1' dst='one'/><case src='' default='true' dst='other'/></format>";
+            string cases = "<format id='s'><case src='0x80000000' dst='high'/><case src='0x411' dst='hex A'/><case src='1' dst='one'/><case src='' default='true' dst='other'/></format>";
             Assert.Equal(expected, format(cases, "s", value));
         }
 

@@ -81,8 +81,11 @@ public class Format
                     cases.Clear();
                 }
                 FormatOperation operation = FormatOperation.createAndLoadDescription(pOperation, pFormats, pRoot);
-                // The result is added even when null, and formatUnit would then fail on it.
-                addOperation(operation);
+                // A tag the factory does not know (the names above match in any case) gives null,
+                // which is not added.
+                if (operation != null) {
+                    addOperation(operation);
+                }
             }
         }
         // A run of cases at the end of the element has no later operation to flush it, so it is

@@ -83,8 +83,8 @@ class FormatCase
         }
         string src = mSrc;
         // Every "0x" is removed, then src is read as pairs of hex digits; an odd trailing digit is
-        // not read. The input's bytes are read as an unsigned big-endian number and cast to int,
-        // which wraps values wider than 32 bits.
+        // not read. Both src and the input's bytes are read as unsigned big-endian numbers whose
+        // low 32 bits become an int, so wider values and values from 0x80000000 up wrap.
         if (mSrc.StartsWith("0x")) {
             src = StringUtil.replaceAll(src, "0x", "");
             byte[] bytes = new byte[src.Length / 2];
@@ -93,9 +93,9 @@ class FormatCase
                 bytes[i / 2] = ((byte)((Character.digit(StringUtil.charAt(v, 0), 16) << 4) + Character.digit(StringUtil.charAt(v, 1), 16)));
             }
             BigInteger n = BigIntegerUtil.createUnsigned(bytes);
-            int o = (int)n;
+            int o = (int)(uint)(n & uint.MaxValue);
             BigInteger t = BigIntegerUtil.createUnsigned(StringUtil.getBytes(pInput));
-            int val = (int)t;
+            int val = (int)(uint)(t & uint.MaxValue);
             // Operator formats run on the decimal form of the input number before the comparison.
             val = IntegerUtil.valueOf(format(StringUtil.valueOf(val), mOperationFormats));
             if (mOperator == null) {

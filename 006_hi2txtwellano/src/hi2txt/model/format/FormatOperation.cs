@@ -231,8 +231,7 @@ public abstract class FormatOperation
     }
 
     /// <summary>
-    /// Despite its name, this is true when any field is implicit. hasExplicitFields is its
-    /// negation.
+    /// True when any field is explicit; hasExplicitFields gives the same answer.
     /// </summary>
     public bool hasNonImplicitFields() {
         bool nonImplicitField = false;
@@ -241,7 +240,7 @@ public abstract class FormatOperation
                 IList<OutputField> fields = mFields;
                 for (int fieldIndex = 0; fieldIndex < fields.Count; fieldIndex++) {
                     OutputField pField = fields[fieldIndex];
-                    if (pField.isImplicitField()) {
+                    if (!pField.isImplicitField()) {
                         nonImplicitField = true;
                         break;
                     }
@@ -252,7 +251,7 @@ public abstract class FormatOperation
     }
 
     public bool hasExplicitFields() {
-        return !hasNonImplicitFields();
+        return hasNonImplicitFields();
     }
 
     public IList<OutputField> getFields() {
