@@ -114,9 +114,11 @@ namespace hi2txt.wellano.hi2txtu {
                         foreach(String lGame2 in lEntry.getGames()) {
                             String lLocation2 = lEntry.getLocation();
                             if (!StringUtil.equalsIgnoreCase(lGame2, lGame) && StringUtil.equalsIgnoreCase(lLocation2, lLocation)) {
-                                ListX.add(lGamesClonedSimple, lGame);
-                                // Only stops scanning the games of the current entry, so the game
-                                // can be added again from a later entry.
+                                if (!ListX.contains(lGamesClonedSimple, lGame)) {
+                                    ListX.add(lGamesClonedSimple, lGame);
+                                }
+                                // Only stops scanning the games of the current entry; a later
+                                // entry finds the game listed already.
                                 break;
                             }
                         }

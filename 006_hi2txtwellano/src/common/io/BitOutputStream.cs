@@ -77,7 +77,7 @@ namespace hi2txt.wellano.common.io {
 
             int lNumBits = 31;
             for (; lNumBits >= 0; lNumBits--) {
-                if ((aMaxValue & (1 << lNumBits)) > 0) {
+                if ((aMaxValue & (1 << lNumBits)) != 0) {
                     break;
                 }
             }
