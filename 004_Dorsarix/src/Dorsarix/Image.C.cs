@@ -130,16 +130,16 @@ namespace Dorsarix
             if (m_isDisposed)
                 return;
 
-            // Release callback pointers
-            m_pImageLoaded.Free();
-            m_pThreadEnded.Free();
-
             // m_image is null once ThreadEnded has run, and then the native callback setter is not
             // called.
             if (m_image != null)
                 Module1.Image_SetOnImageLoadedCallback(m_image, 0);
 
             DoFinalize();
+
+            // Release callback pointers once native code no longer holds them
+            m_pImageLoaded.Free();
+            m_pThreadEnded.Free();
 
             m_isDisposed = true;
         }
