@@ -168,18 +168,13 @@ namespace Dorsarix
 		}
 
 		/// <summary>
-		/// Runs at most once, guarded by m_isDisposed. The four GCHandles are freed before the
-		/// native callbacks are cleared, so the clearing must stay ahead of any native call that
-		/// could still reach a freed delegate.
+		/// Runs at most once, guarded by m_isDisposed. The native callbacks are cleared before the
+		/// four GCHandles are freed, so no native call can still reach a freed delegate.
 		/// </summary>
 		private unsafe void CheckedDispose()
 		{
 			if (!m_isDisposed)
 			{
-				m_pPlayStateChange.Free();
-				m_pTextureAllocated.Free();
-				m_pDisplayChanged.Free();
-				m_pThreadEnded.Free();
 				if (m_video != null)
 				{
 					// Passing null detaches every callback, so the native side stops calling into
@@ -189,6 +184,10 @@ namespace Dorsarix
 					Module1.SetVideoDisplayChangeCallback(m_video, null);
 					Module1.SetVideoThreadEndedCallback(m_video, null);
 				}
+				m_pPlayStateChange.Free();
+				m_pTextureAllocated.Free();
+				m_pDisplayChanged.Free();
+				m_pThreadEnded.Free();
 				// The thread node is posted only after the callbacks are cleared. Both the
 				// finalizer path and explicit disposal post it.
 				PostThreadNode();
