@@ -71,14 +71,15 @@ namespace PrivaRo
         #region Member functions
 
         /// <summary>
-        /// After this, the handles no longer keep the callback delegates alive.
+        /// After this, the handles no longer keep the callback delegates alive; they are freed
+        /// only once the native renderer has shut down and can no longer call them.
         /// </summary>
         public unsafe void Shutdown ()
         {
+            CydaLor.CmadVR_Shutdown (m_madVR);
             m_pSetDevice.Free ();
             m_pClearBackground.Free ();
             m_pRenderOsd.Free ();
-            CydaLor.CmadVR_Shutdown (m_madVR);
         }
 
         public unsafe void SetDevice (IDirect3DDevice9* pDevice)
