@@ -189,31 +189,31 @@ Module Module1
                         Form2.loadform(False, False, True, False, False)
                         Form2.ShowDialog()
                         If SelecteFile = "" Then Exit Sub
-                        If File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & Ref.txtDesc.Text & ".png") Or File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & Ref.txtDesc.Text & ".swf") Then
+                        If File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & ".png") Or File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & ".swf") Then
                             If MsgBox(AssetType & " already exists." & vbNewLine & vbNewLine & "Do you wish to overwrite?", MsgBoxStyle.OkCancel, "Confirm Overwrite") = MsgBoxResult.Cancel Then Exit Sub
                         End If
                         If File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & ".png") Then
                             Try
-                                File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & ".png", Application.StartupPath & "\MEDIA\Instruction Cards\" & Ref.txtDesc.Text & ".png", True)
+                                File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & ".png", Application.StartupPath & "\MEDIA\Instruction Cards\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & ".png", True)
                             Catch ex As Exception
                             End Try
                         End If
                         If File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & ".swf") Then
                             Try
-                                File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & ".swf", Application.StartupPath & "\MEDIA\Instruction Cards\" & Ref.txtDesc.Text & ".swf", True)
+                                File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & ".swf", Application.StartupPath & "\MEDIA\Instruction Cards\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & ".swf", True)
                             Catch ex As Exception
                             End Try
                         End If
                         For i = 1 To 20
                             If File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & " " & i.ToString & ".png") Then
                                 Try
-                                    File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & " " & i.ToString & ".png", Application.StartupPath & "\MEDIA\Instruction Cards\" & Ref.txtDesc.Text & " " & i.ToString & ".png", True)
+                                    File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & " " & i.ToString & ".png", Application.StartupPath & "\MEDIA\Instruction Cards\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & " " & i.ToString & ".png", True)
                                 Catch ex As Exception
                                 End Try
                             End If
                             If File.Exists(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & " " & i.ToString & ".swf") Then
                                 Try
-                                    File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & " " & i.ToString & ".swf", Application.StartupPath & "\MEDIA\Instruction Cards\" & Ref.txtDesc.Text & " " & i.ToString & ".swf", True)
+                                    File.Copy(Application.StartupPath & "\MEDIA\Instruction Cards\" & SelecteFile & " " & i.ToString & ".swf", Application.StartupPath & "\MEDIA\Instruction Cards\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & " " & i.ToString & ".swf", True)
                                 Catch ex As Exception
                                 End Try
                             End If
@@ -245,14 +245,15 @@ Module Module1
                             End If
                         End If
                     End If
-                Catch
+                Catch ex As Exception
+                    MsgBox("Error: " & vbNewLine & ex.Message)
                 End Try
             Else
                 Form2.loadform(False, True, False, False, False)
                 Form2.ShowDialog()
                 If SelecteFile <> "" Then
                     Dim SrcName As String = SelecteFile
-                    Dim DesName As String = Ref.txtDesc.Text
+                    Dim DesName As String = ReplaceInvalidFileChars(Ref.txtDesc.Text)
                     Dim FlyerFolders As New ArrayList
                     FlyerFolders.Add("Back")
                     FlyerFolders.Add("Front")
@@ -330,8 +331,8 @@ Module Module1
                 Form2.ShowDialog()
             End If
             If SelecteFile = "" Then Exit Sub
-            DesFolder = Application.StartupPath & "\Media\" & LastSysSection & "\" & DesFolder
             DesFolder = ReplaceAllCase(DesFolder, " lite", "") 'Removes a stray " lite" suffix from the media folder name.
+            DesFolder = Application.StartupPath & "\Media\" & LastSysSection & "\" & DesFolder
             If DoInstructions = True Then DesFolder = Application.StartupPath & "\MEDIA\INSTRUCTION CARDS"
             If DoFlyer = True Then DesFolder = Application.StartupPath & "\MEDIA\FLYER IMAGES\FRONT"
 
@@ -1184,6 +1185,7 @@ Module Module1
                             Table = origtable
                         Else
                             MsgBox("Game not found")
+                            Exit Sub
                         End If
                     Else
                         Table = tmpLeft & Path.GetFileName(Table)

@@ -57,7 +57,7 @@ Public Class MediaAndLaunchTests
     <Fact>
     Public Sub InstructionCardsAreReusedUnderTheGamesName()
         If RanInAppFolder(Me) Then Return
-        MakeAppFolder("Visual Pinball/Visual Pinball.xml", TwoGames)
+        MakeAppFolder("Visual Pinball/Visual Pinball.xml", Replace(TwoGames, "Attack from Mars (Bally 1995)", "AC/DC (Stern 2012)"))
         Made(Root() & "/MEDIA/Instruction Cards/Funhouse.png", "card")
         Made(Root() & "/MEDIA/Instruction Cards/Funhouse 1.png", "card 1")
         Dim Window As Form1 = OpenMainWindow()
@@ -70,6 +70,13 @@ Public Class MediaAndLaunchTests
         Assert.Equal("card", File.ReadAllText(Root() & "/MEDIA/Instruction Cards/Twilight Zone (Bally 1993).png"))
         Assert.Equal("card 1", File.ReadAllText(Root() & "/MEDIA/Instruction Cards/Twilight Zone (Bally 1993) 1.png"))
         Assert.DoesNotContain("Instructions", Row.lblMissing.Text)
+
+        ' A description with a character no file name can hold gives the cards its name without it.
+        Row = Rows(Window)(1)
+        Row.DropImport.SelectedItem = "Instructions"
+        PickInList("Funhouse")
+        Row.cmdImport.PerformClick()
+        Assert.Equal("card 1", File.ReadAllText(Root() & "/MEDIA/Instruction Cards/ACDC (Stern 2012) 1.png"))
     End Sub
 
     <Fact>
@@ -109,12 +116,13 @@ Public Class MediaAndLaunchTests
         LaunchFile(Rows(Window)(1))
         Assert.Equal(Root() & "/VP |-play|" & Path.GetTempPath() & "Unzipped7-Zip\Attack from Mars.vpx", File.ReadAllText(Root() & "/Emulator.log").Trim())
 
-        ' A table that is nowhere to be found is reported (Mono then also reports the emulator's
-        ' start with the unbalanced quote left in its parameters).
+        ' A table that is nowhere to be found is reported, and nothing is started.
         File.Delete(Root() & "/Tables/TZ.vpx")
+        File.Delete(Root() & "/Before.log")
         Dim Reported = Answer("OK", 2)
         LaunchFile(Rows(Window)(0))
-        Assert.True(Reported.Value >= 1)
+        Assert.Equal(1, Reported.Value)
+        Assert.False(File.Exists(Root() & "/Before.log"))
     End Sub
 
     <Fact>
