@@ -282,7 +282,10 @@ ImagesTried:
                 End If
             Next
 
-            ListBox1.Items.AddRange(filelist)
+            If h >= 0 Then
+                ReDim Preserve realimages(h)
+                ListBox1.Items.AddRange(realimages)
+            End If
 
 
 
