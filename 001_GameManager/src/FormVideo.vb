@@ -31,6 +31,7 @@ Public Class FormVideo
             Me.Close()
             Exit Sub
         End If
+        ' The front end's argument is Overwrite, as for -createvideos: True only when Skip is unchecked.
         Dim boolSkipExisting As Boolean = False
         If chkSkip.Checked = False Then boolSkipExisting = True
 
