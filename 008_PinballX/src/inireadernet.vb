@@ -69,7 +69,7 @@ Public Class inireadernet
         SectionsSeek = New ArrayList
 
         ' With DontStoreInMemory set, nothing is loaded now; each typed read loads and clears the
-        ' data itself.
+        ' data itself, and Write loads it when nothing is loaded.
         If LowMemory = False Then
             Reload()
         End If
@@ -221,8 +221,8 @@ Public Class inireadernet
             key2 = key & "="
 
             ' i still indexes the matched section here. Because the sentinel is always the last
-            ' entry, i + 1 is in range whenever pos was set.
-            For j = pos To SectionsSeek(i + 1)
+            ' entry, i + 1 is in range whenever pos was set. The scan stops before the next header.
+            For j = pos To SectionsSeek(i + 1) - 2
                 ' The key is only trimmed and lowercased, while INI2 has inner spaces removed, so
                 ' a key passed with inner spaces never matches.
                 If INI2(j).IndexOf(key2) = 0 Then
@@ -262,7 +262,7 @@ Public Class inireadernet
 
             key = key.Trim.ToLower
             tmpS2 = key & "="
-            For j = pos To SectionsSeek(i + 1)
+            For j = pos To SectionsSeek(i + 1) - 2
                 If INI2(j).IndexOf(tmpS2) = 0 Then
                     Return Me.RemoveDoubleQuotes(Mid$(INI(j), InStr(INI(j), "=") + 1).Trim)
                 End If
@@ -332,7 +332,7 @@ Public Class inireadernet
         ' Keys are matched against INI2, so key must already be lowercase with no spaces, which
         ' Write prepares. A matching line is replaced whole as "key=value", losing its original
         ' case and spacing. INI2 stays valid because the key part does not change.
-        For keyLine = line To SectionsSeek(i + 1)
+        For keyLine = line To SectionsSeek(i + 1) - 2
             If InStr(INI2(keyLine), key & "=") = 1 Then
                 INI(keyLine) = key & "=" & defVal
                 Me.Modified = True
@@ -387,7 +387,7 @@ Public Class inireadernet
         'fix seek table
         For i = 0 To SectionsSeek.Count - 1
             ' Every seek after the insertion point moves down by one. This includes the sentinel,
-            ' which stays equal to UBound(INI).
+            ' which stays equal to UBound(INI) + 2.
             If CInt(SectionsSeek(i)) > line Then SectionsSeek(i) = CInt(SectionsSeek(i)) + 1
         Next
 
@@ -544,7 +544,7 @@ Public Class inireadernet
                                 ByVal defVal As Boolean) As Boolean
 
         ' A missing key parses defVal.ToString and so returns defVal. A present value that
-        ' Boolean.Parse rejects, such as "1" or "yes", returns False instead.
+        ' Boolean.Parse rejects, such as "1" or "yes", returns defVal too.
         If LowMemory = True Then
             Reload()
 
@@ -552,7 +552,7 @@ Public Class inireadernet
             Try
                 val = Boolean.Parse(ReadString(section, key, defVal.ToString))
             Catch ex As Exception
-                val = False
+                val = defVal
             End Try
 
             Dispose()
@@ -563,7 +563,7 @@ Public Class inireadernet
             Try
                 Return Boolean.Parse(ReadString(section, key, defVal.ToString))
             Catch
-                Return False
+                Return defVal
             End Try
         End If
     End Function
@@ -615,6 +615,10 @@ Public Class inireadernet
         ' lookups stay case-insensitive.
         section = section.Trim
 
+        ' Nothing is loaded in low-memory mode or after Dispose (a file read leaves at least the
+        ' sentinel in Sections), so the file is read first and the key joins what it holds.
+        If Sections.Count = 0 Then Reload()
+
         ' WriteString returns False only when nothing is loaded or the section is missing, so
         ' everything below appends a new section.
         If Me.WriteString(section, key, value) = True Then Return True
@@ -664,7 +668,7 @@ Public Class inireadernet
         Next
 
         Sections.Add("ZZZZZZZZZ")
-        SectionsSeek.Add(cnt - 1)
+        SectionsSeek.Add(cnt + 1)
 
         Return True
 
@@ -692,6 +696,7 @@ Public Class inireadernet
         Next
         t.Flush()
         t.Close()
+        Return True
     End Function
 
     ''' <summary>
@@ -765,10 +770,11 @@ Public Class inireadernet
             sr.Close()
 
             ' The sentinel is uppercase and has no brackets, so no "[name]" lookup can match it.
-            ' Its seek value is UBound(INI), which lets SectionsSeek(i + 1) bound the scan of the
-            ' last real section. Every lookup that reads i + 1 depends on this entry being last.
+            ' Its seek value is UBound(INI) + 2, as for a header just past the end, which lets
+            ' SectionsSeek(i + 1) - 2 bound the scan of the last real section as it does for the
+            ' others. Every lookup that reads i + 1 depends on this entry being last.
             Sections.Add("ZZZZZZZZZ")
-            SectionsSeek.Add(count - 1)
+            SectionsSeek.Add(count + 1)
         End If
 
     End Function

@@ -130,6 +130,36 @@ Public Class PluginTests
         Assert.Equal(Expected, String.Join(" ", Got))
     End Sub
 
+    <Fact>
+    Public Sub AKeyMissingFromASectionIsNotReadFromTheNext()
+        File.WriteAllText(IniFile, String.Join(vbCrLf, {"[Commands_Select_1]", "CMD=0", "Device=0", "Ports=0",
+                                                         "[Commands_Select_2]", "Wait=500", "CMD=1", "Device=0", "Ports=0", ""}))
+        Boards(1, 0)
+        Dim p As New Plugin
+        Assert.True(p.Load())
+        Assert.Equal({0, 500}, p.Commands_Select.Select(Function(c) c.Wait))
+    End Sub
+
+    <Fact>
+    Public Sub AKeyMissingFromASectionIsWrittenIntoIt()
+        File.WriteAllText(IniFile, String.Join(vbCrLf, {"[Commands_Select_1]", "CMD=0", "[Commands_Select_2]", "Wait=500", ""}))
+        Dim Ini As New inireadernet(IniFile)
+        Assert.True(Ini.Write("Commands_Select_1", "Wait", 300))
+        Ini.Flush()
+        Dim Saved As New inireadernet(IniFile)
+        Assert.Equal({300, 500}, {Saved.ReadInteger("Commands_Select_1", "Wait"), Saved.ReadInteger("Commands_Select_2", "Wait")})
+    End Sub
+
+    <Fact>
+    Public Sub WritingInLowMemoryModeKeepsTheRestOfTheFile()
+        WriteIni("Commands_Select_1|0|0|0|300")
+        Dim Ini As New inireadernet(IniFile, True)
+        Assert.True(Ini.Write("Commands_Launch_1", "CMD", 2))
+        Ini.Flush()
+        Dim Saved As New inireadernet(IniFile)
+        Assert.Equal({300, 2}, {Saved.ReadInteger("Commands_Select_1", "Wait"), Saved.ReadInteger("Commands_Launch_1", "CMD")})
+    End Sub
+
     Private Shared Function Rows(ByVal f As Configuration) As List(Of UC_CMD)
         Return f.Controls("Panel1").Controls.Cast(Of UC_CMD).ToList()
     End Function
