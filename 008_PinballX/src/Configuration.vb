@@ -189,6 +189,17 @@ Public Class Configuration
     End Sub
 
     Private Sub CmdTest_Click(sender As System.Object, e As System.EventArgs) Handles CmdTest.Click
+        ' The running test must stop before the boards are shut down and loaded again, as on
+        ' closing.
+        If _Plugin._Thread IsNot Nothing Then
+            _Plugin.DoExitThread = True
+            While _Plugin._Thread.IsAlive
+                _Plugin.DoExitThread = True
+                System.Threading.Thread.Sleep(10)
+            End While
+            _Plugin.DoExitThread = False
+        End If
+
         If _Plugin.Initialized Then
             _Plugin.LedWiz.Shutdown()
             _Plugin.PDrive.Shutdown()
@@ -197,27 +208,10 @@ Public Class Configuration
         If _Plugin.Load() = False Then Exit Sub
 
         If CmdTest.Text = "Stop Test" Then
-            If _Plugin._Thread IsNot Nothing Then
-                _Plugin.DoExitThread = True
-                While _Plugin._Thread.IsAlive
-                    _Plugin.DoExitThread = True
-                    System.Threading.Thread.Sleep(10)
-                End While
-                _Plugin.DoExitThread = False
-            End If
             CmdTest.Text = "Test"
         Else
             ' Saved first so the test runs what is on screen.
             Save()
-
-            If _Plugin._Thread IsNot Nothing Then
-                _Plugin.DoExitThread = True
-                While _Plugin._Thread.IsAlive
-                    _Plugin.DoExitThread = True
-                    System.Threading.Thread.Sleep(10)
-                End While
-                _Plugin.DoExitThread = False
-            End If
 
             CmdTest.Text = "Stop Test"
             Dim CMDS() As PinballX.Plugin.Struct_LEDCommand

@@ -221,4 +221,30 @@ Public Class PluginTests
         Assert.Equal("Led_On _Loop", String.Join(" ", p.Commands_Select.Select(Function(c) c.CMD.ToString)))
     End Sub
 
+    ''' <summary>Notes whether the test thread was still running when the LED-Wiz was shut down.</summary>
+    Private Class ShutdownWatch
+        Inherits StringWriter
+        Public Plugin As Plugin
+        Public ThreadRan As Boolean
+        Public Overrides Sub WriteLine(ByVal value As String)
+            If value.EndsWith("LEDWiz shut down") AndAlso Plugin._Thread IsNot Nothing AndAlso Plugin._Thread.IsAlive Then ThreadRan = True
+            MyBase.WriteLine(value)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub StoppingATestEndsItsThreadBeforeTheBoardsShutDown()
+        WriteIni("Commands_Select_1|0|0|0|0", "Commands_Select_2|4|0||0")
+        Boards(1, 0)
+        Dim p As New Plugin
+        Dim Watch As New ShutdownWatch With {.Plugin = p}
+        Console.SetOut(TextWriter.Synchronized(Watch))
+        Dim f As Configuration = Open(p)
+        Dim Test As Button = f.Controls("CmdTest")
+        Test.PerformClick()
+        Test.PerformClick()
+        f.Close()
+        Assert.False(Watch.ThreadRan, "a board was shut down while the test thread still drove it")
+    End Sub
+
 End Class
