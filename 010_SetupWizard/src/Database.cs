@@ -25,13 +25,16 @@ namespace SetupWizard
 
 		/// <summary>
 		/// Both arrays are matched by index and must be the same length, since destArray is read at
-		/// every srcArray index; any failure is silently ignored and the connection may stay open.
+		/// every srcArray index. Both passes run in one transaction, kept only when every update
+		/// succeeds; any failure is silently ignored and the connection closed.
 		/// </summary>
 		public void ReplaceEmulator(int[] srcArray, int[] destArray)
 		{
 			try
 			{
 		   		m_sqlLiteConnection.Open();
+				SQLiteTransaction transaction = m_sqlLiteConnection.BeginTransaction();
+				bool updated = true;
 
 				List<string> cols = new List<string>();
 				List<string> vals = new List<string>();
@@ -46,7 +49,7 @@ namespace SetupWizard
 					// 1→10001, 2→10002, then 10001→1... wait order is dest-based: 1→10002,
 					// 2→10001.
 					vals.Add((destArray[i] + 10000).ToString());
-					DB_UpdateOLEDBRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + srcArray[i].ToString());
+					updated &= DB_UpdateOLEDBRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + srcArray[i].ToString());
 				}
 
 				for(int i = 0; i < srcArray.Length; ++i)
@@ -55,14 +58,18 @@ namespace SetupWizard
 					vals.Add(destArray[i].ToString());
 					// The second pass strips the offset, e.g. 10002 becomes 2; this only works
 					// while no real entry already sits at 10000 or above.
-					DB_UpdateOLEDBRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + (destArray[i] + 10000).ToString());
+					updated &= DB_UpdateOLEDBRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + (destArray[i] + 10000).ToString());
 				}
+
+				// A failed update undoes the whole renumbering, so no row is left at an offset number.
+				if (updated) transaction.Commit(); else transaction.Rollback();
 
 				m_sqlLiteConnection.Close();
 
 			}
 			catch
 			{
+				m_sqlLiteConnection.Close();
 			}
 		}
 
@@ -120,6 +127,7 @@ namespace SetupWizard
 
 			catch
 			{
+				sqlCommand.Dispose();
 				return false;
 			}
 
