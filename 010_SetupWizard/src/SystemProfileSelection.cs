@@ -172,7 +172,7 @@ namespace SetupWizard
             m_butAdd.SuspendLayout();
             m_butAdd.BackgroundImage = (System.Drawing.Image)(rm.GetObject("add"));
             // Buttons are stacked 40 px apart around the list's vertical middle, from -120 (Add)
-            // down to +80.
+            // down to +120 (Generate).
             m_butAdd.Location = new System.Drawing.Point((width / 2) - 20, top + (m_lvwDestSystemProfiles.Height / 2) - 120);
             m_butAdd.Name = "butAdd";
             m_butAdd.Size = new System.Drawing.Size(40, 40);
@@ -263,7 +263,7 @@ namespace SetupWizard
             //
             m_butGenerate.SuspendLayout();                     
             m_butGenerate.BackgroundImage = (System.Drawing.Image)(rm.GetObject("refresh"));                     
-            m_butGenerate.Location = new System.Drawing.Point((width / 2) - 20, top + (m_lvwDestSystemProfiles.Height / 2) + 80);                     
+            m_butGenerate.Location = new System.Drawing.Point((width / 2) - 20, top + (m_lvwDestSystemProfiles.Height / 2) + 120);                     
             m_butGenerate.Name = "butGenerate";                     
             m_butGenerate.Size = new System.Drawing.Size(40, 40);                     
             m_butGenerate.TabIndex = 0;                     
@@ -815,9 +815,11 @@ namespace SetupWizard
                             text = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read(emuSection, @"Emulator");
                             break;
                     }
-                    // Only sections with a value for the chosen sort field take part in the sort.
+                    // Only sections that hold a profile (a StartPageName) take part in the sort; one
+                    // without a value for the chosen field sorts as empty text, before the others.
                     // Platform falls back to the older System key, as in the list view.
-                    if (text == null) continue;
+                    if (text == null && Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read(emuSection, @"StartPageName") == null) continue;
+                    if (text == null) text = string.Empty;
                     SystemProfileSortIndex systemProfileSortIndex = new SystemProfileSortIndex(text, i);
                     systemProfileSortIndexList.Add(systemProfileSortIndex);
                     // Every key of the section is saved before it is cleared, because the sections
@@ -942,7 +944,7 @@ namespace SetupWizard
                         {
                             m_lvwDestSystemProfiles.Items[destIndex].Selected = true;
                         }));
-                        int percent = (int)((float)i / (float)Globals.XmlSectionManager.XmlSectionList.Count * 100.0f);
+                        int percent = (int)((float)i / (float)indexList.Count * 100.0f);
                         backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", sourceEmuSection));
                     }
                 }
@@ -974,11 +976,14 @@ namespace SetupWizard
             backgroundWorker.DoWork += new DoWorkEventHandler(
             delegate(object sender, DoWorkEventArgs e)
             {
+                // Indexes are walked from the bottom up, so a selected block moves down together.
+                // Rows 2 and 3 first swap 3 with 4, then swap 2 with 3, leaving the selection on
+                // rows 3 and 4.
                 if (indexList.Count == 0) return;
+                indexList.Reverse();
                 for (int i = 0; i < indexList.Count; i++)
                 {
-                    // The last row cannot move down. Reaching it ends the work, and no later
-                    // selected row is moved.
+                    // The last row cannot move down. A selection that holds it is not moved.
                     if (indexList[i] >= m_lvwDestSystemProfiles.Items.Count - 1) return;
                     int sourceIndex = indexList[i];
                     int destIndex = indexList[i] + 1;
@@ -1014,7 +1019,7 @@ namespace SetupWizard
                     {
                         m_lvwDestSystemProfiles.Items[destIndex].Selected = true;
                     }));
-                    int percent = (int)((float)i / (float)Globals.XmlSectionManager.XmlSectionList.Count * 100.0f);
+                    int percent = (int)((float)i / (float)indexList.Count * 100.0f);
                     backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", sourceEmuSection));
                 }
             });
@@ -1063,7 +1068,7 @@ namespace SetupWizard
                         {
                             Directory.Delete(destSystemDirectory, true);
                         }
-                        int percent = (int)((float)i / (float)Globals.XmlSectionManager.XmlSectionList.Count * 100.0f);
+                        int percent = (int)((float)i / (float)indexList.Count * 100.0f);
                         backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", systemProfile.Name));
                     }
                     else
@@ -1075,7 +1080,7 @@ namespace SetupWizard
                         {
                             UpdateDestSystemProfile(emuIndex);
                         }));
-                        int percent = (int)((float)i / (float)Globals.XmlSectionManager.XmlSectionList.Count * 100.0f);
+                        int percent = (int)((float)i / (float)indexList.Count * 100.0f);
                         backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", emuSection));
                     }
                 }
@@ -1186,7 +1191,9 @@ namespace SetupWizard
                 if (disposing)
                 {
                     // Dispose all managed resources.
-                    m_customMenu.Dispose();
+                    // The menu is made with the controls, which Evo mode creates only once the
+                    // icons are built.
+                    if (m_customMenu != null) m_customMenu.Dispose();
                     DestroySystemBitmapList();
                 }
             }

@@ -190,6 +190,28 @@ namespace SetupWizard.Tests
         }
 
         [Fact]
+        public void MovingTwoSlotsDownMovesThemTogether()
+        {
+            Select("m_lvwDestSystemProfiles", 0, 1);
+            Press("m_butDown");
+
+            Assert.Null(Ini("Emulator_1", "StartPageName"));
+            Assert.Equal("NES", Ini("Emulator_2", "StartPageName"));
+            Assert.Equal("Arcade", Ini("Emulator_3", "StartPageName"));
+            Assert.Equal("2;3", Ini("EmulatorGroup_1", "Emulators"));
+            Assert.Equal(new[] { "Mario=2", "Pacman=3", "Sonic=1" }, Games());
+            Assert.Equal(new[] { 1, 2 }, Field<ListView>("m_lvwDestSystemProfiles").SelectedIndices.Cast<int>().OrderBy(i => i));
+        }
+
+        [Fact]
+        public void GenerateSitsBelowExportOnTheMamePage()
+        {
+            Open("mameselect");
+            Assert.True(Field<Button>("m_butGenerate").Visible);
+            Assert.False(Field<Button>("m_butGenerate").Bounds.IntersectsWith(Field<Button>("m_butExport").Bounds));
+        }
+
+        [Fact]
         public void SortOrdersTheSlotsByNameAndRenumbersTheRest()
         {
             Press("m_butSort", form => Click(form, "OK"));
@@ -198,6 +220,22 @@ namespace SetupWizard.Tests
             Assert.Equal("NES", Ini("Emulator_2", "StartPageName"));
             Assert.Equal("2;1", Ini("EmulatorGroup_1", "Emulators"));
             Assert.Equal(new[] { "Mario=2", "Pacman=1", "Sonic=3" }, Games());
+        }
+
+        [Fact]
+        public void SortByCategoryKeepsAProfileWithoutOne()
+        {
+            FrontEndGlobals.RalveRixIniFile.Write("Emulator_2", "Category", "Arcades");
+            Press("m_butSort", form =>
+            {
+                FindControl<ComboBox>(form, c => true).SelectedIndex = 2;
+                Click(form, "OK");
+            });
+
+            Assert.Equal("NES", Ini("Emulator_1", "StartPageName"));
+            Assert.Equal("Arcade", Ini("Emulator_2", "StartPageName"));
+            Assert.Equal("1;2", Ini("EmulatorGroup_1", "Emulators"));
+            Assert.Equal(new[] { "Mario=1", "Pacman=2", "Sonic=3" }, Games());
         }
 
         [Fact]
