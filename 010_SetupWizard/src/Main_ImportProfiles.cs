@@ -35,7 +35,8 @@ namespace SetupWizard
             backgroundWorker.WorkerReportsProgress = true;
             backgroundWorker.ProgressChanged += new ProgressChangedEventHandler(OnImportProfilesProgressChanged);
             backgroundWorker.DoWork += new DoWorkEventHandler(OnImportProfilesDoWork);
-            backgroundWorker.RunWorkerCompleted += new RunWorkerCompletedEventHandler(OnImportProfilesRunWorkerCompleted);
+            // The dictionary is handed on here, as a failed worker has no result to read it from.
+            backgroundWorker.RunWorkerCompleted += delegate(object sender, RunWorkerCompletedEventArgs e) { OnImportProfilesRunWorkerCompleted(variableDictionary, e); };
             backgroundWorker.RunWorkerAsync(variableDictionary);
 
             frmProcessing.ShowDialog(Globals.MainForm);
@@ -123,10 +124,10 @@ namespace SetupWizard
                     // Does it exist?
                     if (SystemProfileManager.SystemProfileExists(Globals.RalveRixIniFile, tempSystemProfile, ref selectedIndex))
                     {
-                        // Ask to overwrite           
+                        // Ask to overwrite; No skips only this profile
                         if ((DialogResult)control.Invoke(new Func<DialogResult>(() => MessageBox.Show(frmProcessing, String.Format("The {0} Profile Already Exists\nOverwrite?", tempSystemProfile.Name), "Overwrite", MessageBoxButtons.YesNo))) != DialogResult.Yes)
                         {
-                            return;
+                            continue;
                         }
 
                         // Delete the existing system
@@ -149,15 +150,19 @@ namespace SetupWizard
         }
 
         /// <summary>
-        /// Unlike the other generators, there is no caller handler to pass the result to.
+        /// Unlike the other generators, there is no caller handler to pass the result to; an error
+        /// of the worker is shown once the form is closed.
         /// </summary>
-        static void OnImportProfilesRunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
+        static void OnImportProfilesRunWorkerCompleted(Dictionary<string, object> variableDictionary, RunWorkerCompletedEventArgs e)
         {
-            Dictionary<string, object> variableDictionary = (Dictionary<string, object>)e.Result;
             frmProcessing frmProcessing = (frmProcessing)variableDictionary["[FORM_PROCESSING]"];
             
             frmProcessing.Close();
             Globals.MainForm.Cursor = Cursors.Default;
+            if (e.Error != null)
+            {
+                MessageBox.Show(Globals.MainForm, e.Error.Message, "Import");
+            }
         }
     }
 }

@@ -91,18 +91,21 @@ namespace SetupWizard.Tests
 
         /// <summary>
         /// Presses the button; answer (if given) acts on the modal dialog the button opens. Any other
-        /// dialog is closed, so a test fails instead of waiting for input.
+        /// dialog is closed, so a test fails instead of waiting for input; so is a processing form
+        /// still open after 30 s.
         /// </summary>
         void Press(string button, Action<Form> answer = null) => Press(Field<Button>(button).PerformClick, answer);
 
         void Press(Action press, Action<Form> answer)
         {
             Timer timer = new Timer { Interval = 50 };
+            int ticks = 0;
             timer.Tick += delegate
             {
+                bool late = ++ticks > 600;
                 foreach (Form form in new List<Form>(Application.OpenForms.Cast<Form>()))
                 {
-                    if (form == m_form || !form.Modal || !form.Visible || form is Dorsarix.FrontEnd.frmProcessing) continue;
+                    if (form == m_form || !form.Modal || !form.Visible || (form is Dorsarix.FrontEnd.frmProcessing && !late)) continue;
                     Action<Form> act = answer ?? (dialog => dialog.Close());
                     answer = null;
                     try { act(form); }
@@ -280,6 +283,35 @@ namespace SetupWizard.Tests
             Assert.Equal("Genesis", Ini("Emulator_3", "StartPageName"));
             Assert.Equal("Arcade", Ini("Emulator_2", "StartPageName"));
             Assert.Null(Ini("Emulator_4", "StartPageName"));
+        }
+
+        [Fact]
+        public void ImportGoesOnAfterAnOverwriteIsDeclined()
+        {
+            List<Dorsarix.FrontEnd.SystemProfile> profiles = Dorsarix.FrontEnd.SystemProfileManager.GetSystemProfileList(Profiles);
+
+            Press(() => Main_ImportProfiles.ImportSystemProfile(profiles, new[] { true, true, false }), form => Click(form, "No"));
+
+            Assert.Equal("False", Ini("Emulator_2", "Enabled"));
+            Assert.Equal("Genesis", Ini("Emulator_3", "StartPageName"));
+        }
+
+        [Fact]
+        public void ImportThatFailsClosesItsProgressAndSaysWhy()
+        {
+            List<Dorsarix.FrontEnd.SystemProfile> profiles = Dorsarix.FrontEnd.SystemProfileManager.GetSystemProfileList(Profiles);
+            // The ini's folder is gone (e.g. a removed drive), so writing the profile throws.
+            FrontEndGlobals.RalveRixIniFile = new IniFile(Path.Combine(m_folder, "gone", "RalveRix.ini"));
+            string message = null;
+
+            Press(() => Main_ImportProfiles.ImportSystemProfile(profiles, new[] { false, true, false }), form =>
+            {
+                message = form.Text;
+                form.Close();
+            });
+
+            Assert.Equal("Import", message);
+            Assert.Equal(Cursors.Default, m_form.Cursor);
         }
 
         [Fact]
