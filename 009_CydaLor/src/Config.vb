@@ -189,11 +189,14 @@ Public Class Config
         End Select
 
         Last_Run = xml.Read_Last_Run(Emu_Name, Process_Name)
-        ' The status labels are only filled when a last run is recorded. Otherwise they keep
-        ' whatever text they held before.
+        ' The status labels show the last run when one is recorded. Otherwise they are blanked,
+        ' so they do not keep the previously selected process's last run.
         If Last_Run <> vbNullString Then
             Me.Label_Status_Header.Text = "LAST RUN:"
             Me.Label_Status_Info.Text = Last_Run
+        Else
+            Me.Label_Status_Header.Text = ""
+            Me.Label_Status_Info.Text = ""
         End If
 
     End Sub

@@ -167,7 +167,10 @@ Public Class QuickLaunchTests
         Assert.Equal({"Old|0|" & Program & "|old", "Added|2|" & Program & "|added [gamename]"}, Switches())
         Assert.Equal("Visual Pinball", Emulator.SelectedItem)
 
+        Process.SelectedItem = "Old"
         Process.SelectedItem = "Added"
+        ' Added has not run yet: the status bar no longer shows Old's last run.
+        Assert.Equal("", Status.Items(0).Text & Status.Items(1).Text)
         ClickAndAnswer(Window, "Button_Edit_Process",
             Sub(Dialog)
                 Assert.Equal(Program, Find(Dialog, "Text_Process_Location").Text)
