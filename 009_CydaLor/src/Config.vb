@@ -212,6 +212,7 @@ Public Class Config
         AddNew = New AddCommand(Emu_Name, "Add A New Process...")
 
         Dim Result As DialogResult = AddNew.ShowDialog()
+        AddNew.Dispose()
 
         ' Cancel leaves the settings file untouched. On OK the file is saved and the lists are
         ' rebuilt.
@@ -242,6 +243,7 @@ Public Class Config
 
         AddNew = New AddCommand(Emu_Name, Process_Name, "Edit Existing Process...")
         Result = AddNew.ShowDialog()
+        AddNew.Dispose()
 
         If Result = DialogResult.OK Then
             ' Copy config values back to program variables and save to XML file...
