@@ -42,9 +42,12 @@ Public Class Config
   End Sub
 
   Private Sub Button_Exit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Exit.Click
-    ' Save is called only here in this form, so closing the window another way does not reach it.
-    xml.Save()
     Me.Close()
+  End Sub
+
+  Private Sub Config_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+    ' Every way of closing the window saves, EXIT and the title-bar close alike.
+    xml.Save()
   End Sub
 
   Private Sub Initialize_Plugin()

@@ -141,4 +141,19 @@ Public Class XpadderTests
         Assert.Equal(2, Saved.SelectNodes("/xpadder/system/profile").Count)
     End Sub
 
+    <Fact>
+    Public Sub ConfigWindowSavesWhenClosedWithoutExit()
+        WriteSettings("Visual Pinball|/p/vp1.xpadderprofile", "Future Pinball|/p/fp1.xpadderprofile")
+        Dim Window As New Config
+        Window.Show()
+        DirectCast(Find(Window, "Combo_Emulator"), ComboBox).SelectedItem = "Future Pinball"
+        DirectCast(Find(Window, "Button_Remove_Profile"), Button).PerformClick()
+        ' As the title-bar close does.
+        Window.Close()
+
+        Dim Saved As New XmlDocument
+        Saved.Load(Settings)
+        Assert.Equal({"Visual Pinball"}, Saved.SelectNodes("/xpadder/system").Cast(Of XmlElement).Select(Function(s) s.GetAttribute("name")).ToArray())
+    End Sub
+
 End Class
