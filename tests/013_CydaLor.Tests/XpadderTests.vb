@@ -93,6 +93,22 @@ Public Class XpadderTests
     End Sub
 
     <Fact>
+    Public Sub AProgramThatHasExitedBeforeTheWaitIsNoFault()
+        ' /bin/true often ends before the plug-in waits for it to be ready.
+        Directory.CreateDirectory(Folder)
+        File.WriteAllText(Settings, "<xpadder><settings><exe>/bin/true</exe></settings><system name=""Visual Pinball""><profile number=""1"">/p/vp1.xpadderprofile</profile></system></xpadder>")
+        Dim VP As IntPtr = Info("Visual Pinball")
+        Dim p As New PinballX.Plugin
+
+        Assert.True(p.Initialize(VP))
+        For i As Integer = 1 To 50
+            Assert.True(p.Event_GameRun(VP))
+            p.Event_App_Exit()
+        Next
+        Marshal.FreeHGlobal(VP)
+    End Sub
+
+    <Fact>
     Public Sub FreshInstallRunsTheEventsAndLogsThatNoPathIsSet()
         Dim VP As IntPtr = Info("Visual Pinball")
         Dim p As New PinballX.Plugin

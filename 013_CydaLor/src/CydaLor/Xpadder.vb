@@ -24,8 +24,13 @@ Public Class Xpadder
         Dim Start As New Process
         Start.StartInfo = StartI
         Start.Start()
-        ' Blocks until the started program is waiting for input.
-        Start.WaitForInputIdle()
+        ' Blocks until the started program is waiting for input. A program that has already
+        ' exited has nothing to wait for, and WaitForInputIdle throws then.
+        Try
+            Start.WaitForInputIdle()
+        Catch ex As InvalidOperationException
+        End Try
+        Start.Dispose()
     End Sub
     Sub Launch(ByVal System_Name As String)
         Dim Xpadder_EXE As String = xmlStore.Read_EXE_Path()
@@ -62,7 +67,11 @@ Public Class Xpadder
         Dim Start As New Process
         Start.StartInfo = StartI
         Start.Start()
-        Start.WaitForInputIdle()
+        Try
+            Start.WaitForInputIdle()
+        Catch ex As InvalidOperationException
+        End Try
+        Start.Dispose()
     End Sub
     Sub Close()
         Dim Xpadder_EXE As String = xmlStore.Read_EXE_Path()
@@ -84,7 +93,11 @@ Public Class Xpadder
         Dim Start As New Process
         Start.StartInfo = StartI
         Start.Start()
-        Start.WaitForInputIdle()
+        Try
+            Start.WaitForInputIdle()
+        Catch ex As InvalidOperationException
+        End Try
+        Start.Dispose()
     End Sub
 End Class
 End Namespace
