@@ -75,15 +75,15 @@ Public Class Form1
                 End While
 
                 ' InStr = 1 matches process names that start with the server name, ignoring case.
-                ' Kill failures are ignored.
+                ' A process that ends during the scan, or can't be killed, is skipped.
                 For Each proc In Process.GetProcesses
-                    If InStr(LCase(proc.ProcessName), LCase("B2SBackglassServerEXE")) = 1 Then
-                        Try
+                    Try
+                        If InStr(LCase(proc.ProcessName), LCase("B2SBackglassServerEXE")) = 1 Then
                             proc.Kill()
-                        Catch ex As Exception
+                        End If
+                    Catch ex As Exception
 
-                        End Try
-                    End If
+                    End Try
                 Next
             End If
         Else
