@@ -69,7 +69,7 @@ namespace SetupWizard
                 {
                     lst.Add(new string[] { "", ((LegacySystemProfile)systemProfile).System, systemProfile.Category, systemProfile.Emulator, systemProfile.Version, systemProfile.Rating, systemProfile.RequiredFiles, systemProfile.Website, systemProfile.Info });
                 }
-                RepoNode repoNode = new RepoNode(systemProfile.DownloadId, systemProfile.Name, null, Path.GetFileName(((LegacySystemProfile)systemProfile).WorkingPath), systemProfile.Version, null, "Emulators", null);
+                RepoNode repoNode = new RepoNode(systemProfile.DownloadId, systemProfile.Name, null, Path.GetFileName((systemProfile as LegacySystemProfile)?.WorkingPath), systemProfile.Version, null, "Emulators", null);
                 m_repoList.Add(repoNode);
             }
             // The list starts below the path label, so the label must exist before this call.
@@ -481,11 +481,15 @@ namespace SetupWizard
         }
 
         /// <summary>
-        /// Rebuilds the rows from the repository, which clears all check marks.
+        /// Rebuilds the rows from the repository, which clears all check marks. A page built with
+        /// no entries has no list to rebuild.
         /// </summary>
         public void Refresh()
         {
-            GetFileList();
+            if (m_lvwFileList != null)
+            {
+                GetFileList();
+            }
         }
 
         public void Dispose()

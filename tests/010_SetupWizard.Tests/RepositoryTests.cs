@@ -211,6 +211,8 @@ namespace SetupWizard.Tests
             // Installed and current: neither offered for download nor as an update.
             ShowPage(null, "themedownload");
             Assert.Empty(m_panel.Controls.Find("lvwFileList", true));
+            // A sign-in refreshes the page; with no list there is nothing to rebuild.
+            Main.RefreshDownloads();
             ShowPage(null, "repoupdates");
             Assert.Empty(m_panel.Controls.Find("lvwFileList", true));
 
