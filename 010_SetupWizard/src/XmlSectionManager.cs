@@ -62,7 +62,7 @@ namespace SetupWizard
 		{
 			Globals.MainPanel.SuspendLayout();
 
-			for (int i = 0; i < Globals.MainPanel.Controls.Count; i++)
+			for (int i = Globals.MainPanel.Controls.Count - 1; i >= 0; i--)
 			{
 				Globals.MainPanel.Controls[i].Dispose();
 			}
@@ -519,7 +519,7 @@ namespace SetupWizard
 
 			lines.Add("<html>");
 			lines.Add("<head>");
-			lines.Add("<meta http-equiv=\"Content-Type\" content=\"text/html; charset=windows-1252\">");
+			lines.Add("<meta http-equiv=\"Content-Type\" content=\"text/html; charset=utf-8\">");
 			lines.Add("<title>SetupWizard</title>");
 			lines.Add("</head>");
 			lines.Add("<body>");

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using Dorsarix.Tools;
 using SetupWizard;
@@ -103,8 +104,10 @@ namespace SetupWizard.Tests
             Find<CheckedListBox>("Show").SetItemChecked(1, true);
             Application.DoEvents();
             Find<TextBox>("Up Key").Text = "200";
+            Control[] displayControls = m_panel.Controls.Cast<Control>().ToArray();
 
             manager.GoToNextSection();
+            Assert.All(displayControls, control => Assert.True(control.IsDisposed, control.Name));
 
             IniFile ralveRix = new IniFile(Path.Combine(m_folder, "RalveRix.ini"));
             IniFile customInput = new IniFile(Path.Combine(m_folder, "CustomInput.ini"));
