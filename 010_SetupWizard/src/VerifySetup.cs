@@ -212,14 +212,15 @@ namespace SetupWizard
             };
 
             // RunWorkerCompleted is raised on the UI thread that created the worker, so the text
-            // box is used directly here.
-            bw.RunWorkerCompleted += delegate
+            // box is used directly here. An error that stopped the worker is shown in red instead
+            // of "Finished!".
+            bw.RunWorkerCompleted += delegate(object sender, RunWorkerCompletedEventArgs e)
             {
                 bw.Dispose();
                 frmProcessing.Close();
 
-                m_rtbVerify.SelectionColor = Color.Blue;
-                m_rtbVerify.AppendText("Finished!" + m_newLine);
+                m_rtbVerify.SelectionColor = e.Error == null ? Color.Blue : Color.Red;
+                m_rtbVerify.AppendText((e.Error == null ? "Finished!" : "Verification stopped: " + e.Error.Message) + m_newLine);
             };
 
             bw.RunWorkerAsync();
@@ -227,6 +228,7 @@ namespace SetupWizard
             // calls run. It returns only when RunWorkerCompleted closes the form, so the worker
             // must be started first.
             frmProcessing.ShowDialog(control);
+            frmProcessing.Dispose();
         }
                 
         private void ProcessSetting(XmlSetting xmlSetting)
@@ -381,9 +383,10 @@ namespace SetupWizard
                     m_rtbVerify.Invoke(new Action(() => { m_rtbVerify.AppendText(string.Format("Verifying Mapped Drive {0}...", i + 1) + m_newLine); }));
 
                     // IsUnc is true for a share path such as \\server\share and false for a drive
-                    // path such as C:\games.
-                    Uri uncSharePath = new Uri(unc);
-                    if (!uncSharePath.IsUnc)
+                    // path such as C:\games; a path that is not absolute, such as games, is not
+                    // valid either.
+                    Uri uncSharePath;
+                    if (!Uri.TryCreate(unc, UriKind.Absolute, out uncSharePath) || !uncSharePath.IsUnc)
                     {
                         m_rtbVerify.Invoke(new MethodInvoker(() => { m_rtbVerify.SelectionColor = Color.Red; }));
                         m_rtbVerify.Invoke(new Action(() => { m_rtbVerify.AppendText(string.Format("         {0} is not valid.", unc) + m_newLine); }));

@@ -33,6 +33,9 @@ namespace SetupWizard.Tests
     <setting name=""Emulator"" type=""EmuSetup"" description=""d"" />
     <setting name=""Emulator Path"" type=""folder"" inisection=""Emulator_1"" ininame=""EmulatorPath"" description=""d"" />
   </section>
+  <section name=""Mapped Drives"" type=""mappeddrives"" mode=""Advanced"" description=""n"">
+    <setting name=""Network Path"" type=""textbox"" inisection=""MappedDrives_1"" ininame=""UncPath"" description=""d"" />
+  </section>
   <section name=""Media"" mode=""Advanced"" description=""m"">
     <setting name=""Video Folders"" type=""multifolder"" inisection=""General"" ininame=""VideoFolders"" description=""d"" />
   </section>
@@ -104,7 +107,8 @@ namespace SetupWizard.Tests
             WriteIni("[General]\r\nVideoFolders=" + good + ";" + missing + "\r\n" +
                 "[Emulator_1]\r\nEnabled=True\r\nStartPageName=Good\r\nEmulatorPath=" + good + "\r\n" +
                 "[Emulator_2]\r\nEnabled=True\r\nStartPageName=Broken\r\nEmulatorPath=" + missing + "\r\n" +
-                "[Emulator_3]\r\nEnabled=False\r\nStartPageName=Off\r\nEmulatorPath=" + missing + "3\r\n");
+                "[Emulator_3]\r\nEnabled=False\r\nStartPageName=Off\r\nEmulatorPath=" + missing + "3\r\n" +
+                "[MappedDrives_1]\r\nUncPath=games\r\n");
 
             using (VerifySetup page = new VerifySetup(40))
             {
@@ -114,6 +118,7 @@ namespace SetupWizard.Tests
 
                 Assert.Equal(Color.Blue, ColorOf(report, "Verifying Emulator 1: Good..."));
                 Assert.Equal(Color.Red, ColorOf(report, "Emulator Path: \"" + missing + "\" does not exist."));
+                Assert.Equal(Color.Red, ColorOf(report, "games is not valid."));
                 Assert.Equal(Color.Red, ColorOf(report, "Video Folders: \"" + missing + "\" does not exist."));
                 Assert.DoesNotContain("\"" + good + "\"", text);
                 Assert.DoesNotContain("Off", text);
