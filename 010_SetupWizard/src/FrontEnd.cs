@@ -30,15 +30,16 @@ namespace SetupWizard
 			// load MAME list
 			MAMEData.LoadMAMEDataStarted += new EventHandler<DoWorkEventArgs>(OnLoadMAMEDataStarted);
 			MAMEData.LoadMAMEDataProgressChanged += new EventHandler<ProgressChangedEventArgs>(OnLoadMAMEDataProgressChanged);
-			MAMEData.LoadMAMEDataCompleted += new EventHandler<RunWorkerCompletedEventArgs>(OnLoadMAMEDataCompleted);
-			// Handlers are added on every call, so calling this twice fires each handler twice per
+			// The arguments are handed over here, since a failed or cancelled load has no result.
+			MAMEData.LoadMAMEDataCompleted += (sender, e) => OnLoadMAMEDataCompleted(sender, e, args);
+			// Handlers are added on every call, so calling this twice fires the handlers twice per
 			// event.
 			MAMEData.LoadMAMEData(Globals.MainForm, true, args);
 
 			// The dialog blocks here until the completed handler closes it, keeping the wait
 			// cursor on until then.
 			frmProcessing.ShowDialog(Globals.MainForm);
-
+			frmProcessing.Dispose();
 		}
 
 
@@ -57,15 +58,16 @@ namespace SetupWizard
 			frmProcessing.UpdateProgressBar(e.ProgressPercentage, textMessage);
 		}
 
-		private static void OnLoadMAMEDataCompleted(object sender, RunWorkerCompletedEventArgs e)
+		private static void OnLoadMAMEDataCompleted(object sender, RunWorkerCompletedEventArgs e, Dictionary<string, object> d)
 		{
-			// The worker has to hand the args dictionary back as its result, or the cast and form
-			// lookup fail.
-			Dictionary<string, object> d = (Dictionary<string, object>)e.Result;
 			Control c = (Control)d["[CONTROL]"];
 			frmProcessing frmProcessing = (frmProcessing)d["[FORM_PROCESSING]"];
 			frmProcessing.Close();
 			Globals.MainForm.Cursor = Cursors.Default;
+			if (e.Error != null)
+			{
+				Dorsarix.Tools.LogFile.WriteLine("FrontEnd", "OnLoadMAMEDataCompleted", e.Error.Message, e.Error.StackTrace);
+			}
 
 		}
 	}

@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.IO;
 using System.ComponentModel;
@@ -34,7 +35,8 @@ namespace SetupWizard
             backgroundWorker.WorkerReportsProgress = true;
             backgroundWorker.ProgressChanged += new ProgressChangedEventHandler(OnGenerateMAMEProfilesProgressChanged);
             backgroundWorker.DoWork += new DoWorkEventHandler(OnGenerateMAMEProfilesDoWork);
-            backgroundWorker.RunWorkerCompleted += new RunWorkerCompletedEventHandler(OnGenerateMAMEProfilesRunWorkerCompleted);
+            // The dictionary is handed over here, since a failed worker has no result to carry it.
+            backgroundWorker.RunWorkerCompleted += (sender, e) => OnGenerateMAMEProfilesRunWorkerCompleted(sender, e, variableDictionary);
             backgroundWorker.RunWorkerAsync(variableDictionary);
 
             frmProcessing.ShowDialog(Globals.MainForm);
@@ -70,6 +72,15 @@ namespace SetupWizard
                 backgroundWorker = (BackgroundWorker)sender;
             }
 
+            // Get the MAME version to process with
+            string mameVersion = null;
+            if (!MAMEXml.TryGetMAMEVersion(Settings.Files.MAME.MAMEExe, ref mameVersion))
+            {
+                // Without a version read from the configured emulator executable nothing is
+                // generated, so the folder is left as it is and the caller gets the error.
+                throw new InvalidOperationException(string.Format("The MAME version could not be read from \"{0}\".", Settings.Files.MAME.MAMEExe));
+            }
+
             // Create or clear the folder
             if (Directory.Exists(destFolder))
             {
@@ -78,15 +89,6 @@ namespace SetupWizard
             else
             {
                 Directory.CreateDirectory(destFolder);
-            }
-
-            // Get the MAME version to process with
-            string mameVersion = null;
-            if (!MAMEXml.TryGetMAMEVersion(Settings.Files.MAME.MAMEExe, ref mameVersion))
-            {
-                // Without a version read from the configured emulator executable nothing is
-                // generated, yet the folder is already cleared.
-                return;
             }
 
             // Create the full MAME profiles
@@ -98,11 +100,10 @@ namespace SetupWizard
 
         /// <summary>
         /// Closes the form and restores the cursor, then passes the worker result on to the
-        /// caller's handler.
+        /// caller's handler, also when the worker failed.
         /// </summary>
-        static void OnGenerateMAMEProfilesRunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
+        static void OnGenerateMAMEProfilesRunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e, Dictionary<string, object> variableDictionary)
         {
-            Dictionary<string, object> variableDictionary = (Dictionary<string, object>)e.Result;
             frmProcessing frmProcessing = (frmProcessing)variableDictionary["[FORM_PROCESSING]"];
             RunWorkerCompletedEventHandler runWorkerCompletedEventHandler = (RunWorkerCompletedEventHandler)variableDictionary["[EVENT_RUN_WORKER_COMPLETED]"];
 

@@ -33,7 +33,8 @@ namespace SetupWizard
             backgroundWorker.WorkerReportsProgress = true;
             backgroundWorker.ProgressChanged += new ProgressChangedEventHandler(OnGenerateSystemImagesProgressChanged);
             backgroundWorker.DoWork += new DoWorkEventHandler(OnGenerateSystemImagesDoWork);
-            backgroundWorker.RunWorkerCompleted += new RunWorkerCompletedEventHandler(OnGenerateSystemImagesRunWorkerCompleted);     
+            // The dictionary is handed over here, since a failed worker has no result to carry it.
+            backgroundWorker.RunWorkerCompleted += (sender, e) => OnGenerateSystemImagesRunWorkerCompleted(sender, e, variableDictionary);
             backgroundWorker.RunWorkerAsync(variableDictionary);
 
             // ShowDialog blocks here until the completion handler closes the form, so this method
@@ -81,11 +82,11 @@ namespace SetupWizard
         }
 
         /// <summary>
-        /// Closes the form and restores the cursor before calling the caller's handler.
+        /// Closes the form and restores the cursor before calling the caller's handler, also when
+        /// the worker failed.
         /// </summary>
-        static void OnGenerateSystemImagesRunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
+        static void OnGenerateSystemImagesRunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e, Dictionary<string, object> variableDictionary)
         {
-            Dictionary<string, object> variableDictionary = (Dictionary<string, object>)e.Result;
             frmProcessing frmProcessing = (frmProcessing)variableDictionary["[FORM_PROCESSING]"];
             RunWorkerCompletedEventHandler runWorkerCompletedEventHandler = (RunWorkerCompletedEventHandler)variableDictionary["[EVENT_RUN_WORKER_COMPLETED]"];
             

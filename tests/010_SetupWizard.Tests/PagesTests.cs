@@ -1,4 +1,5 @@
 using System;
+using System.ComponentModel;
 using System.Diagnostics;
 using System.Drawing;
 using System.IO;
@@ -133,6 +134,32 @@ namespace SetupWizard.Tests
                 Assert.DoesNotContain("No files found", report.Text);
                 Assert.Contains("Verifying Emulator 1", report.Text);
             }
+        }
+
+        [Fact]
+        public void GeneratingMAMEProfilesWithoutAVersionKeepsTheProfilesAndClosesTheProcessingForm()
+        {
+            string profiles = Path.Combine(m_folder, "MAME System Profiles");
+            Directory.CreateDirectory(profiles);
+            File.WriteAllText(Path.Combine(profiles, "pacman.ini"), "[Emulator]\r\n");
+            RunWorkerCompletedEventArgs result = null;
+            bool stuck = false;
+            using (System.Windows.Forms.Timer watchdog = new System.Windows.Forms.Timer { Interval = 10000 })
+            {
+                watchdog.Tick += delegate
+                {
+                    watchdog.Stop();
+                    stuck = true;
+                    foreach (Form form in Application.OpenForms.OfType<Dorsarix.FrontEnd.frmProcessing>().ToArray()) form.Close();
+                };
+                watchdog.Start();
+                Main_GenerateMAMEProfiles.GenerateMAMEProfiles(profiles, (sender, e) => result = e);
+            }
+
+            // No MAME program here, so no version is read: nothing is generated or deleted.
+            Assert.False(stuck);
+            Assert.NotNull(result?.Error);
+            Assert.True(File.Exists(Path.Combine(profiles, "pacman.ini")));
         }
 
         [Fact]
