@@ -67,11 +67,11 @@ namespace SetupWizard
         /// <param name="e">The <see cref="System.EventArgs"/> instance containing the event data.</param>
         internal void ProcessExited(object sender, EventArgs e)
         {
+            ((Process)sender).Close();
             // If the plugin is still not found, for example because the installer was cancelled,
             // the warning and button stay visible so the user can run it again.
             if (RegistryTools.IsKaraokeInstalled())
             {
-                ((Process)sender).Close();
                 // The fields are null when the plugin was already present at construction.
                 if (m_karaokeLabel != null)
                 {
@@ -104,12 +104,14 @@ namespace SetupWizard
                     // Exited is raised only when EnableRaisingEvents is true.
                     process.EnableRaisingEvents = true;
                     process.Exited += new EventHandler(this.ProcessExited);
+                    // Exited is raised on the UI thread, which owns the label and the button.
+                    process.SynchronizingObject = Dorsarix.FrontEnd.Globals.MainForm;
                     bool ret = process.Start();
                 }
             }
-            catch
+            catch (Exception exception)
             {
-                
+                MessageBox.Show(Dorsarix.FrontEnd.Globals.MainForm, exception.Message, "Install DX Karaoke Plugin");
             }
         }
         #endregion

@@ -25,10 +25,10 @@ namespace SetupWizard
 
             fileName = RalveRix.FixFileName(fileName);
 
+            // Launch the file
+            ProcessEx processEx = new ProcessEx();
             try
             {
-                // Launch the file
-                ProcessEx processEx = new ProcessEx();
                 // The control rides on the process so the exit handler can find its setting again.
                 processEx.Tag = control;
                 processEx.StartInfo.FileName = fileName;
@@ -40,6 +40,7 @@ namespace SetupWizard
             }
             catch
             {
+                processEx.Dispose();
             }
         }
 
@@ -74,6 +75,7 @@ namespace SetupWizard
             // The text box must be updated on the UI thread, hence BeginInvoke; the search starts
             // from the button's parent.
             Globals.MainForm.BeginInvoke(launchFileTextBoxDelegate, control.Parent, xmlSetting);
+            processEx.Dispose();
         }
     }
 }

@@ -26,6 +26,7 @@ namespace SetupWizard
             set
             {
                 m_printerName = value;
+                m_prtSetting.PrinterName = value;
             }
         }
 
