@@ -8,7 +8,7 @@ Public Class Configuration
     Public Sections As New ArrayList
     Private LastSelectedIndex As Integer = 0
 
-    Private Sub Config_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub StopTest()
         ' The thread must stop before the boards are shut down; the flag is cleared afterwards so
         ' a later thread is not stopped at once.
         If _Plugin._Thread IsNot Nothing Then
@@ -19,6 +19,10 @@ Public Class Configuration
             End While
             _Plugin.DoExitThread = False
         End If
+    End Sub
+
+    Private Sub Config_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        StopTest()
         If _Plugin.Initialized Then
             _Plugin.LedWiz.Shutdown()
             _Plugin.PDrive.Shutdown()
@@ -191,14 +195,7 @@ Public Class Configuration
     Private Sub CmdTest_Click(sender As System.Object, e As System.EventArgs) Handles CmdTest.Click
         ' The running test must stop before the boards are shut down and loaded again, as on
         ' closing.
-        If _Plugin._Thread IsNot Nothing Then
-            _Plugin.DoExitThread = True
-            While _Plugin._Thread.IsAlive
-                _Plugin.DoExitThread = True
-                System.Threading.Thread.Sleep(10)
-            End While
-            _Plugin.DoExitThread = False
-        End If
+        StopTest()
 
         If _Plugin.Initialized Then
             _Plugin.LedWiz.Shutdown()
