@@ -145,7 +145,7 @@ Public Class Config
 
     End Sub
 
-    Private Sub Combo_Process_Number_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Combo_Process_Name.SelectedIndexChanged
+    Private Sub Combo_Process_Name_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Combo_Process_Name.SelectedIndexChanged
         ' Check for existing info and display if found...
         Dim Emu_Name As String ' <- Holds the user selected emulator name.
         Dim Emu_Index As Integer ' <- Holds the current emulator index value (used to re-select emulator after user changes while the edit window is open.

@@ -24,7 +24,7 @@ Public Class PinballX
 
         '##### PROPERTY - Returns the Installation/Application folder path
 
-        Public Shared ReadOnly Property PinbalLX_Path() As String
+        Public Shared ReadOnly Property PinballX_Path() As String
             Get
                 Return PinballX_Install_Path
             End Get

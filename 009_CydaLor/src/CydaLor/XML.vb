@@ -65,7 +65,7 @@ Public Class XML
         ' for Launch_Type 0 (Game Start), 1 (Game Exit) or 2 (Interface Exit)
 
         Dim root As XmlElement = Launcher_XML.DocumentElement
-        Dim filepaths As ArrayList = New ArrayList
+        Dim launch_items As ArrayList = New ArrayList
         Dim _nodeList As XmlNodeList = root.SelectNodes("system[@name='" & System_Name & "']/switch")
 
         If _nodeList Is Nothing = False Then
@@ -82,14 +82,14 @@ Public Class XML
                         tmpStr = childNode.ParentNode.SelectSingleNode("exepath").InnerText
                         tmpStr = tmpStr & "|" & childNode.ParentNode.SelectSingleNode("command").InnerText
                         tmpStr = tmpStr & "|" & childNode.ParentNode.Attributes("name").Value
-                        filepaths.Add(tmpStr)
+                        launch_items.Add(tmpStr)
                     End If
                 Next
             Next
 
         End If
         ' Empty results become Nothing, which the event handlers test for.
-        If filepaths.Count > 0 Then Return filepaths
+        If launch_items.Count > 0 Then Return launch_items
 
         Return Nothing
 
@@ -383,21 +383,21 @@ Public Class XML
 
         Dim root As XmlElement
         Dim nodeList As XmlNodeList
-        Dim filepaths As ArrayList
+        Dim switch_names As ArrayList
         Dim node As XmlNode
 
         root = Launcher_XML.DocumentElement
         nodeList = root.SelectNodes("system[@name='" & System_Name & "']/switch")
         If nodeList Is Nothing = False Then
-            filepaths = New ArrayList
+            switch_names = New ArrayList
             For Each node In nodeList
-                If node.Attributes("name").Specified = True Then filepaths.Add(node.Attributes("name").Value)
+                If node.Attributes("name").Specified = True Then switch_names.Add(node.Attributes("name").Value)
             Next
             ' ArrayList.Sort uses the default comparer, which orders strings by the current
             ' culture.
-            filepaths.Sort()
+            switch_names.Sort()
 
-            Return filepaths
+            Return switch_names
         End If
 
         Return Nothing

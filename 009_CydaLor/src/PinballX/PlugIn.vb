@@ -99,7 +99,7 @@ Partial Public Class Plugin
     Public Function Event_GameRun(ByVal InfoPtr As IntPtr) As Boolean
 
         Dim Info As PlugInInfo_1
-        Dim filepaths As ArrayList
+        Dim launch_items As ArrayList
         Dim launcher As Launcher
         Dim tmpStr As String
         Dim tmpStr_Array() As String
@@ -108,11 +108,11 @@ Partial Public Class Plugin
 
         ' A system with no entry in the settings file launches nothing.
         If xml.Check_For_System(Info.SystemName) = True Then
-            filepaths = xml.Get_Launch_Items(Info.SystemName, "0")
+            launch_items = xml.Get_Launch_Items(Info.SystemName, "0")
 
             ' Get_Launch_Items returns Nothing rather than an empty list when no switch matches.
-            If filepaths Is Nothing = False Then
-                For Each tmpStr In filepaths
+            If launch_items Is Nothing = False Then
+                For Each tmpStr In launch_items
                     ' Index 0 is the exe path, 1 the command and 2 the switch name, in the order
                     ' Get_Launch_Items joins them. A "|" inside a stored path or command shifts
                     ' these parts.
@@ -154,7 +154,7 @@ Partial Public Class Plugin
     Public Function Event_Parameters(ByVal InfoPtr As IntPtr) As String
 
         Dim Info As PlugInInfo_1
-        Dim filepaths As ArrayList
+        Dim launch_items As ArrayList
         Dim launcher As Launcher
         Dim tmpStr As String
         Dim tmpStr_Array() As String
@@ -162,10 +162,10 @@ Partial Public Class Plugin
         Info = Marshal.PtrToStructure(InfoPtr, GetType(PlugInInfo_1))
 
         If xml.Check_For_System(Info.SystemName) = True Then
-            filepaths = xml.Get_Launch_Items(Info.SystemName, "2")
+            launch_items = xml.Get_Launch_Items(Info.SystemName, "2")
 
-            If filepaths Is Nothing = False Then
-                For Each tmpStr In filepaths
+            If launch_items Is Nothing = False Then
+                For Each tmpStr In launch_items
                     tmpStr_Array = tmpStr.Split("|"c)
                     tmpStr_Array(0) = ReplaceVariables(tmpStr_Array(0), Info)
                     tmpStr_Array(1) = ReplaceVariables(tmpStr_Array(1), Info)
@@ -190,7 +190,7 @@ Partial Public Class Plugin
     Public Sub Event_GameExit(ByVal InfoPtr As IntPtr)
 
         Dim Info As PlugInInfo_1
-        Dim filepaths As ArrayList
+        Dim launch_items As ArrayList
         Dim launcher As Launcher
         Dim tmpStr As String
         Dim tmpStr_Array() As String
@@ -198,10 +198,10 @@ Partial Public Class Plugin
         Info = Marshal.PtrToStructure(InfoPtr, GetType(PlugInInfo_1))
 
         If xml.Check_For_System(Info.SystemName) = True Then
-            filepaths = xml.Get_Launch_Items(Info.SystemName, "1")
+            launch_items = xml.Get_Launch_Items(Info.SystemName, "1")
 
-            If filepaths Is Nothing = False Then
-                For Each tmpStr In filepaths
+            If launch_items Is Nothing = False Then
+                For Each tmpStr In launch_items
                     tmpStr_Array = tmpStr.Split("|"c)
                     tmpStr_Array(0) = ReplaceVariables(tmpStr_Array(0), Info)
                     tmpStr_Array(1) = ReplaceVariables(tmpStr_Array(1), Info)
