@@ -17,8 +17,7 @@ Public Class Config
 #Region "Configuration EXE"
 
   Private Sub Button_Browse_EXE_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Browse_EXE.Click
-    Dim r As DialogResult = Browse_EXE.ShowDialog()
-    If r = Windows.Forms.DialogResult.OK Then
+    If Browse_EXE.ShowDialog() = Windows.Forms.DialogResult.OK Then
       Text_Xpadder_EXE.Text = Browse_EXE.FileName
       Group_Profiles.Enabled = True
       xml.Write_EXE(Browse_EXE.FileName)
@@ -144,8 +143,7 @@ Public Class Config
 
   Private Sub Button_Browse_P1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Browse_P1.Click
     Dim SystemName As String = Combo_Emulator.SelectedItem.ToString()
-    Dim r As DialogResult = Browse_Profile.ShowDialog()
-    If r = Windows.Forms.DialogResult.OK Then
+    If Browse_Profile.ShowDialog() = Windows.Forms.DialogResult.OK Then
       Text_P1.Text = System.IO.Path.GetFileName(Browse_Profile.FileName)
       xml.Write_Profile(SystemName, 1, Browse_Profile.FileName)
     End If
@@ -153,8 +151,7 @@ Public Class Config
 
   Private Sub Button_Browse_P2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Browse_P2.Click
     Dim SystemName As String = Combo_Emulator.SelectedItem.ToString()
-    Dim r As DialogResult = Browse_Profile.ShowDialog()
-    If r = Windows.Forms.DialogResult.OK Then
+    If Browse_Profile.ShowDialog() = Windows.Forms.DialogResult.OK Then
       Text_P2.Text = System.IO.Path.GetFileName(Browse_Profile.FileName)
       xml.Write_Profile(SystemName, 2, Browse_Profile.FileName)
     End If
@@ -162,8 +159,7 @@ Public Class Config
 
   Private Sub Button_Browse_P3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Browse_P3.Click
     Dim SystemName As String = Combo_Emulator.SelectedItem.ToString()
-    Dim r As DialogResult = Browse_Profile.ShowDialog()
-    If r = Windows.Forms.DialogResult.OK Then
+    If Browse_Profile.ShowDialog() = Windows.Forms.DialogResult.OK Then
       Text_P3.Text = System.IO.Path.GetFileName(Browse_Profile.FileName)
       xml.Write_Profile(SystemName, 3, Browse_Profile.FileName)
     End If
@@ -171,8 +167,7 @@ Public Class Config
 
   Private Sub Button_Browse_P4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Browse_P4.Click
     Dim SystemName As String = Combo_Emulator.SelectedItem.ToString()
-    Dim r As DialogResult = Browse_Profile.ShowDialog()
-    If r = Windows.Forms.DialogResult.OK Then
+    If Browse_Profile.ShowDialog() = Windows.Forms.DialogResult.OK Then
       Text_P4.Text = System.IO.Path.GetFileName(Browse_Profile.FileName)
       xml.Write_Profile(SystemName, 4, Browse_Profile.FileName)
     End If
@@ -181,9 +176,8 @@ Public Class Config
   Private Sub Button_Remove_Profile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Remove_Profile.Click
     'Check for system name
     Dim system_name As String = Combo_Emulator.SelectedItem.ToString()
-    Dim result As Boolean = xml.Remove_Profiles(system_name)
     'If the profiles were removed, refresh the profile boxes of the system...
-    If result Then Combo_Emulator_Changed(sender, e)
+    If xml.Remove_Profiles(system_name) Then Combo_Emulator_Changed(sender, e)
   End Sub
 
   Private Sub Button_Edit_P1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Edit_P1.Click

@@ -50,53 +50,53 @@ Public Class XML
     End Function
 #Region "Settings"
     Function Read_EXE_Path() As String
-        Dim path As XmlNode = Xpadder_XML.DocumentElement
-        Dim p As XmlNode = path.SelectSingleNode("settings/exe")
-        If p IsNot Nothing Then
-            Return p.InnerText
+        Dim root As XmlNode = Xpadder_XML.DocumentElement
+        Dim exe_node As XmlNode = root.SelectSingleNode("settings/exe")
+        If exe_node IsNot Nothing Then
+            Return exe_node.InnerText
         Else
             Return Nothing
         End If
     End Function
     Sub Write_EXE(ByVal Value As String)
-        Dim path As XmlElement = Xpadder_XML.DocumentElement
-        Dim x As XmlElement = Nothing
-        Dim n As XmlNode = path.SelectSingleNode("settings")
-        If n Is Nothing Then
-            x = Xpadder_XML.CreateElement("settings")
+        Dim root As XmlElement = Xpadder_XML.DocumentElement
+        Dim settings_element As XmlElement = Nothing
+        Dim settings_node As XmlNode = root.SelectSingleNode("settings")
+        If settings_node Is Nothing Then
+            settings_element = Xpadder_XML.CreateElement("settings")
         Else
-            x = CType(n, XmlElement)
+            settings_element = CType(settings_node, XmlElement)
         End If
-        Dim d As XmlElement = Nothing
-        Dim a As XmlNode = path.SelectSingleNode("settings/exe")
-        If a Is Nothing Then
-            d = Xpadder_XML.CreateElement("exe")
+        Dim exe_element As XmlElement = Nothing
+        Dim exe_node As XmlNode = root.SelectSingleNode("settings/exe")
+        If exe_node Is Nothing Then
+            exe_element = Xpadder_XML.CreateElement("exe")
         Else
-            d = CType(a, XmlElement)
+            exe_element = CType(exe_node, XmlElement)
         End If
-        d.InnerText = Value
+        exe_element.InnerText = Value
         ' AppendChild on a node already in the tree moves it to the end, so an existing settings
         ' or exe element is reordered, not duplicated.
-        x.AppendChild(d)
-        path.AppendChild(x)
+        settings_element.AppendChild(exe_element)
+        root.AppendChild(settings_element)
     End Sub
 #End Region
 #Region "Profiles"
     Function Remove_Profiles(ByVal System_Name As String) As Boolean
         System_Name = Check_Attribute_For_Illegal_Char(System_Name)
-        Dim path As XmlNode = Xpadder_XML.DocumentElement
-        Dim n As XmlNode = path.SelectSingleNode("system[@name='" & System_Name & "']")
-        If n IsNot Nothing Then
-            n.ParentNode.RemoveChild(n)
+        Dim root As XmlNode = Xpadder_XML.DocumentElement
+        Dim system_node As XmlNode = root.SelectSingleNode("system[@name='" & System_Name & "']")
+        If system_node IsNot Nothing Then
+            system_node.ParentNode.RemoveChild(system_node)
             Return True
         End If
         Return False
     End Function
     Function Check_For_System(ByVal System_Name As String) As Boolean
         System_Name = Check_Attribute_For_Illegal_Char(System_Name)
-        Dim path As XmlNode = Xpadder_XML.DocumentElement
-        Dim n As XmlNode = path.SelectSingleNode("system[@name='" & System_Name & "']")
-        If n IsNot Nothing Then
+        Dim root As XmlNode = Xpadder_XML.DocumentElement
+        Dim system_node As XmlNode = root.SelectSingleNode("system[@name='" & System_Name & "']")
+        If system_node IsNot Nothing Then
             Return True
         End If
         Return False
@@ -106,38 +106,38 @@ Public Class XML
     ''' </summary>
     Function Read_Profile(ByVal System_Name As String, ByVal Profile As Integer) As String
         System_Name = Check_Attribute_For_Illegal_Char(System_Name)
-        Dim path As XmlNode = Xpadder_XML.DocumentElement
-        Dim p As XmlNode = path.SelectSingleNode("system[@name='" & System_Name & "']/profile[@number='" & Profile.ToString & "']")
-        If p IsNot Nothing Then
-            Return p.InnerText
+        Dim root As XmlNode = Xpadder_XML.DocumentElement
+        Dim profile_node As XmlNode = root.SelectSingleNode("system[@name='" & System_Name & "']/profile[@number='" & Profile.ToString & "']")
+        If profile_node IsNot Nothing Then
+            Return profile_node.InnerText
         Else
             Return Nothing
         End If
     End Function
     Sub Write_Profile(ByVal System_Name As String, ByVal Profile As Integer, ByVal Value As String)
         System_Name = Check_Attribute_For_Illegal_Char(System_Name)
-        Dim path As XmlElement = Xpadder_XML.DocumentElement
-        Dim x As XmlElement = Nothing
-        Dim n As XmlNode = path.SelectSingleNode("system[@name='" & System_Name & "']")
-        If n Is Nothing Then
-            x = Xpadder_XML.CreateElement("system")
-            x.SetAttribute("name", System_Name)
+        Dim root As XmlElement = Xpadder_XML.DocumentElement
+        Dim system_element As XmlElement = Nothing
+        Dim system_node As XmlNode = root.SelectSingleNode("system[@name='" & System_Name & "']")
+        If system_node Is Nothing Then
+            system_element = Xpadder_XML.CreateElement("system")
+            system_element.SetAttribute("name", System_Name)
         Else
-            x = CType(n, XmlElement)
+            system_element = CType(system_node, XmlElement)
         End If
-        Dim a As XmlElement = Nothing
-        Dim p As XmlNode = path.SelectSingleNode("system[@name='" & System_Name & "']/profile[@number='" & Profile.ToString & "']")
-        If p Is Nothing Then
-            a = Xpadder_XML.CreateElement("profile")
+        Dim profile_element As XmlElement = Nothing
+        Dim profile_node As XmlNode = root.SelectSingleNode("system[@name='" & System_Name & "']/profile[@number='" & Profile.ToString & "']")
+        If profile_node Is Nothing Then
+            profile_element = Xpadder_XML.CreateElement("profile")
             ' The number is stored as decimal text and matched by string equality.
-            a.SetAttribute("number", Profile.ToString)
+            profile_element.SetAttribute("number", Profile.ToString)
         Else
-            a = CType(p, XmlElement)
+            profile_element = CType(profile_node, XmlElement)
         End If
-        a.InnerText = Value
+        profile_element.InnerText = Value
         ' Existing system and profile nodes move to the end of their parent here, as in Write_EXE.
-        x.AppendChild(a)
-        path.AppendChild(x)
+        system_element.AppendChild(profile_element)
+        root.AppendChild(system_element)
     End Sub
 #End Region
 End Class

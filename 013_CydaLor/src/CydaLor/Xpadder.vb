@@ -21,16 +21,16 @@ Public Class Xpadder
             .UseShellExecute = False
             .WindowStyle = ProcessWindowStyle.Hidden
         End With
-        Dim Start As New Process
-        Start.StartInfo = StartI
-        Start.Start()
+        Dim Xpadder_Process As New Process
+        Xpadder_Process.StartInfo = StartI
+        Xpadder_Process.Start()
         ' Blocks until the started program is waiting for input. A program that has already
         ' exited has nothing to wait for, and WaitForInputIdle throws then.
         Try
-            Start.WaitForInputIdle()
+            Xpadder_Process.WaitForInputIdle()
         Catch ex As InvalidOperationException
         End Try
-        Start.Dispose()
+        Xpadder_Process.Dispose()
     End Sub
     Sub Launch(ByVal System_Name As String)
         Dim Xpadder_EXE As String = xmlStore.Read_EXE_Path()
@@ -64,14 +64,14 @@ Public Class Xpadder
             .UseShellExecute = False
             .WindowStyle = ProcessWindowStyle.Hidden
         End With
-        Dim Start As New Process
-        Start.StartInfo = StartI
-        Start.Start()
+        Dim Xpadder_Process As New Process
+        Xpadder_Process.StartInfo = StartI
+        Xpadder_Process.Start()
         Try
-            Start.WaitForInputIdle()
+            Xpadder_Process.WaitForInputIdle()
         Catch ex As InvalidOperationException
         End Try
-        Start.Dispose()
+        Xpadder_Process.Dispose()
     End Sub
     Sub Close()
         Dim Xpadder_EXE As String = xmlStore.Read_EXE_Path()
@@ -90,14 +90,14 @@ Public Class Xpadder
             .UseShellExecute = False
             .WindowStyle = ProcessWindowStyle.Hidden
         End With
-        Dim Start As New Process
-        Start.StartInfo = StartI
-        Start.Start()
+        Dim Xpadder_Process As New Process
+        Xpadder_Process.StartInfo = StartI
+        Xpadder_Process.Start()
         Try
-            Start.WaitForInputIdle()
+            Xpadder_Process.WaitForInputIdle()
         Catch ex As InvalidOperationException
         End Try
-        Start.Dispose()
+        Xpadder_Process.Dispose()
     End Sub
 End Class
 End Namespace

@@ -94,7 +94,7 @@ Public Class Plugin
     Public Function Event_Input(ByVal Input_Keys() As Boolean, ByVal Input_Buttons() As Boolean, ByVal PinballXStatus As Integer) As Boolean
 
         ' Left shift key
-        If Input_Keys(160) Then
+        If Input_Keys(Keys.LShiftKey) Then
         End If
 
         If Input_Buttons(0) Then
