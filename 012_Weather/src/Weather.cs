@@ -87,7 +87,7 @@ namespace Weather {
                 }
             } catch(WebException webException) {
                 using(StreamReader stream = new StreamReader(webException.Response.GetResponseStream())) {
-                    var message = stream.ReadToEnd();
+                    stream.ReadToEnd();
                 }
                 return false;
             }
