@@ -722,37 +722,37 @@ Module Module1
         End If
     End Function
     Public Function FindFile(Dir As String, S As String, S_Stripped As String, Extension As String) As String
-        Dim br As String = ""
-        Dim a1 As String = Dir
-        If Right(a1, 1) <> "\" Then
-            a1 &= "\"
+        Dim Match As String = ""
+        Dim Folder As String = Dir
+        If Right(Folder, 1) <> "\" Then
+            Folder &= "\"
         End If
         Dim i As Integer
-        Dim b() As String = Split(LCase(Extension), ";")
-        For i = 0 To UBound(b)
-            If Left(b(i), 1) <> "." Then
-                b(i) = "." & b(i)
+        Dim Extensions() As String = Split(LCase(Extension), ";")
+        For i = 0 To UBound(Extensions)
+            If Left(Extensions(i), 1) <> "." Then
+                Extensions(i) = "." & Extensions(i)
             End If
         Next
-        For Each Extension In b
-            If FindFileExists(a1 & S & Extension) Then
-                Return a1 & S & Extension
+        For Each Extension In Extensions
+            If FindFileExists(Folder & S & Extension) Then
+                Return Folder & S & Extension
             End If
         Next
         If EnableFileMatching = False Then Return ""
-        For Each Extension In b
-            If FindFileMatch(a1, S, Extension, br) Then
-                Return br
+        For Each Extension In Extensions
+            If FindFileMatch(Folder, S, Extension, Match) Then
+                Return Match
             End If
         Next
-        For Each Extension In b
-            If FindFileExists(a1 & S_Stripped & Extension) Then
-                Return a1 & S_Stripped & Extension
+        For Each Extension In Extensions
+            If FindFileExists(Folder & S_Stripped & Extension) Then
+                Return Folder & S_Stripped & Extension
             End If
         Next
-        For Each Extension In b
-            If FindFileMatch(a1, Trim(S_Stripped), Extension, br) Then
-                Return br
+        For Each Extension In Extensions
+            If FindFileMatch(Folder, Trim(S_Stripped), Extension, Match) Then
+                Return Match
             End If
         Next
         Return ""
