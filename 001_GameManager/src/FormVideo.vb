@@ -32,8 +32,8 @@ Public Class FormVideo
             Exit Sub
         End If
         ' The front end's argument is Overwrite, as for -createvideos: True only when Skip is unchecked.
-        Dim boolSkipExisting As Boolean = False
-        If chkSkip.Checked = False Then boolSkipExisting = True
+        Dim boolOverwrite As Boolean = False
+        If chkSkip.Checked = False Then boolOverwrite = True
 
         'Get primary and alternate systems
         'Lets figure out our tables. 
@@ -57,7 +57,7 @@ Public Class FormVideo
         fsw.WriteLine(Mid(Application.StartupPath, 1, 2))
         fsw.WriteLine("cd """ & Application.StartupPath & """")
         ' changes for -createmediaall using the params...
-        fsw.WriteLine("""" & Application.StartupPath & "\pinballx.exe"" -createvideosall ""game"" ""description"" """ & strSystemName & """ " & boolSkipExisting.ToString & " """ & strCustomSystemName & """ p" & chkp.Checked.ToString.ToLower & " b" & chkb.Checked.ToString.ToLower & " d" & chkd.Checked.ToString.ToLower & " t" & chkt.Checked.ToString.ToLower)
+        fsw.WriteLine("""" & Application.StartupPath & "\pinballx.exe"" -createvideosall ""game"" ""description"" """ & strSystemName & """ " & boolOverwrite.ToString & " """ & strCustomSystemName & """ p" & chkp.Checked.ToString.ToLower & " b" & chkb.Checked.ToString.ToLower & " d" & chkd.Checked.ToString.ToLower & " t" & chkt.Checked.ToString.ToLower)
         fsw.Flush()
         fsw.Close()
         fsw.Dispose()

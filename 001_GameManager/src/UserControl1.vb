@@ -11,9 +11,9 @@ Public Class UserControl1
     ''' first and restored afterwards. A copy therefore never counts as an unsaved change by itself.
     ''' </summary>
     Public Sub CreateCopy(ByVal C As UserControl1, ByVal Name As String)
-        Dim A As Boolean = ChangesMade
+        Dim SavedChangesMade As Boolean = ChangesMade
         MakeUserControl1Copy(C, Me, Name)
-        ChangesMade = A
+        ChangesMade = SavedChangesMade
     End Sub
 
     Private Sub txtGame_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtGame.TextChanged
