@@ -70,7 +70,7 @@ Public Class Form2
 
 
 ImagesTried:
-            Dim NewPlaylistOnlineUsername As String = Module1.Reg.GetValueString(CRegistry.RootKey.HKEY_CURRENT_USER, "Software\PinballX", "U", "").ToString
+            Dim OnlineUsername As String = Module1.Reg.GetValueString(CRegistry.RootKey.HKEY_CURRENT_USER, "Software\PinballX", "U", "").ToString
 
             Dim PS As SYC = New SYC
             PS.SymmProv(SYC.SymmProvEnum.DES)
@@ -94,7 +94,7 @@ ImagesTried:
             GlobalWC.Headers("Content-Type") = "application/x-www-form-urlencoded"
 
 
-            Dim DataString As String = "user=" & System.Web.HttpUtility.UrlEncode(NewPlaylistOnlineUsername)
+            Dim DataString As String = "user=" & System.Web.HttpUtility.UrlEncode(OnlineUsername)
             DataString = DataString & "&password=" & System.Web.HttpUtility.UrlEncode(PW)
             DataString = DataString & "&folder=" & System.Web.HttpUtility.UrlEncode(LastOnlineFolder)
             DataString = DataString & "&extensions=" & System.Web.HttpUtility.UrlEncode(OnlineExtensions)
@@ -116,7 +116,6 @@ ImagesTried:
                     Dim result As Integer = MsgBox("Your download limit has been exceeded for the day." & vbCrLf & vbCrLf & "Please try again tomorrow or sign up for a package." & vbCrLf & vbCrLf & "Do you want to sign up for a package?", MsgBoxStyle.YesNo, "Bandwidth Exceeded")
 
                     If result = MsgBoxResult.Yes Then
-                        Dim p As New Process()
                         Try
                             Process.Start("http://www.vendor.example/forums/store/")
                         Catch
@@ -173,7 +172,7 @@ ImagesTried:
 
             GlobalWC.Headers("Content-Type") = "application/x-www-form-urlencoded"
 
-            DataString = "user=" & System.Web.HttpUtility.UrlEncode(NewPlaylistOnlineUsername)
+            DataString = "user=" & System.Web.HttpUtility.UrlEncode(OnlineUsername)
             DataString = DataString & "&password=" & System.Web.HttpUtility.UrlEncode(PW)
             DataString = DataString & "&folder=" & System.Web.HttpUtility.UrlEncode(LastOnlineFolder)
             DataString = DataString & "&extensions=" & System.Web.HttpUtility.UrlEncode(OnlineExtensions)
@@ -186,7 +185,6 @@ ImagesTried:
                     Dim result As Integer = MsgBox("Your download limit has been exceeded for the day." & vbCrLf & vbCrLf & "Please try again tomorrow or sign up for a package." & vbCrLf & vbCrLf & "Do you want to sign up for a package?", MsgBoxStyle.YesNo, "Bandwidth Exceeded")
 
                     If result = MsgBoxResult.Yes Then
-                        Dim p As New Process()
                         Try
                             Process.Start("http://www.vendor.example/forums/store/")
                         Catch
@@ -264,19 +262,19 @@ ImagesTried:
 
             Dim realimages(30000) As String
 
-            Dim quit As Boolean = True
+            Dim Keep As Boolean = True
             Dim h As Integer = -1
 
             For i As Integer = 0 To UBound(filelist)
-                quit = True
+                Keep = True
                 If InStr(filelist(i), " ") > 0 Then
 
                     If IsNumeric(Split(filelist(i), " ")(UBound(Split(filelist(i), " ")))) Then
-                        quit = False
+                        Keep = False
                     End If
                 End If
 
-                If quit Then
+                If Keep Then
                     h = h + 1
                     realimages(h) = filelist(i)
                 End If
@@ -306,22 +304,21 @@ ImagesTried:
 
             Array.Sort(filelist)
 
-            Dim templist As New ArrayList
             Dim realimages(30000) As String
 
-            Dim quit As Boolean = True
+            Dim Keep As Boolean = True
             Dim h As Integer = -1
 
             For i As Integer = 0 To UBound(filelist)
-                quit = True
+                Keep = True
                 If InStr(filelist(i), " ") > 0 Then
 
                     If IsNumeric(Split(filelist(i), " ")(UBound(Split(filelist(i), " ")))) Then
-                        quit = False
+                        Keep = False
                     End If
                 End If
 
-                If quit Then
+                If Keep Then
                     h = h + 1
                     realimages(h) = filelist(i)
                 End If
@@ -383,10 +380,10 @@ ImagesTried:
                 Dim filelistFile() As String = IO.Directory.GetFiles(dir)
                 Dim filelistFolder() As String = IO.Directory.GetDirectories(dir)
                 filelist = New String(UBound(filelistFolder) + 1 + UBound(filelistFile) + 1) {}
-                Dim missing As Integer = -1
+                Dim LastIndex As Integer = -1
                 For i As Integer = 0 To UBound(filelistFolder)
-                    missing = missing + 1
-                    filelist(missing) = IO.Path.GetFileName(filelistFolder(i))
+                    LastIndex = LastIndex + 1
+                    filelist(LastIndex) = IO.Path.GetFileName(filelistFolder(i))
                 Next
 
                 For i2 As Integer = 0 To UBound(filelistFile)
@@ -394,27 +391,27 @@ ImagesTried:
                         Case "vbs", "txt", "jpg", "jpeg", "bmp", "png", "gif", "pdf", "mp3", "wav", "ttf"
 
                         Case Else
-                            missing = missing + 1
-                            filelist(missing) = IO.Path.GetFileNameWithoutExtension(filelistFile(i2))
+                            LastIndex = LastIndex + 1
+                            filelist(LastIndex) = IO.Path.GetFileNameWithoutExtension(filelistFile(i2))
 
                     End Select
 
                 Next
 
-                ReDim Preserve filelist(missing)
+                ReDim Preserve filelist(LastIndex)
                 Array.Sort(filelist)
                 Dim laste As String = ""
                 Dim temp(70000) As String
-                Dim quit As Boolean = True
+                Dim Keep As Boolean = True
                 Dim h As Integer = -1
 
                 For i As Integer = 0 To UBound(filelist)
-                    quit = True
+                    Keep = True
                     If laste = LCase(filelist(i)) Then
-                        quit = False
+                        Keep = False
                     End If
 
-                    If quit Then
+                    If Keep Then
                         h = h + 1
                         temp(h) = filelist(i)
                     End If
