@@ -807,19 +807,19 @@ Module Module1
         Return Lst.ToArray(GetType(String))
     End Function
     Public Sub ValidateGame(ByVal rom As String, ByVal game As String, ref As UserControl1)
-        Dim sr As String = rom
-        Dim sn As String = game
-        If InStr(sr, "(") > 1 Then
-            sr = Trim(Mid(sr, 1, InStr(sr, "(") - 1))
+        Dim StrippedRom As String = rom
+        Dim StrippedGame As String = game
+        If InStr(StrippedRom, "(") > 1 Then
+            StrippedRom = Trim(Mid(StrippedRom, 1, InStr(StrippedRom, "(") - 1))
         End If
-        If InStr(sr, "[") > 1 Then
-            sr = Trim(Mid(sr, 1, InStr(sr, "[") - 1))
+        If InStr(StrippedRom, "[") > 1 Then
+            StrippedRom = Trim(Mid(StrippedRom, 1, InStr(StrippedRom, "[") - 1))
         End If
-        If InStr(sn, "(") > 1 Then
-            sn = Trim(Mid(sn, 1, InStr(sn, "(") - 1))
+        If InStr(StrippedGame, "(") > 1 Then
+            StrippedGame = Trim(Mid(StrippedGame, 1, InStr(StrippedGame, "(") - 1))
         End If
-        If InStr(sn, "[") > 1 Then
-            sn = Trim(Mid(sn, 1, InStr(sn, "[") - 1))
+        If InStr(StrippedGame, "[") > 1 Then
+            StrippedGame = Trim(Mid(StrippedGame, 1, InStr(StrippedGame, "[") - 1))
         End If
 
         Dim missingstr As String = ""
@@ -831,24 +831,24 @@ Module Module1
 
         If DesktopMode = True Then
             MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Table Videos Desktop\"
-            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp4;.f4v")
-            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp4;.f4v")
+            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp4;.f4v")
+            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp4;.f4v")
             If tmpMatchFullPath = "" Then
                 MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Table Images Desktop\"
-                tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.jpg")
-                If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.jpg")
+                tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.jpg")
+                If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.jpg")
                 If tmpMatchFullPath = "" Then
                     missingstr &= "Playfield, "
                 End If
             End If
         Else
             MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Table Videos\"
-            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp4;.f4v")
-            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp4;.f4v")
+            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp4;.f4v")
+            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp4;.f4v")
             If tmpMatchFullPath = "" Then
                 MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Table Images\"
-                tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.jpg")
-                If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.jpg")
+                tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.jpg")
+                If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.jpg")
                 If tmpMatchFullPath = "" Then
                     missingstr &= "Playfield, "
                 End If
@@ -856,65 +856,65 @@ Module Module1
         End If
 
         MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Backglass Videos\"
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp4;.f4v")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp4;.f4v")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp4;.f4v")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp4;.f4v")
         If tmpMatchFullPath = "" Then
             MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Backglass Images\"
-            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.jpg")
-            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.jpg")
+            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.jpg")
+            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.jpg")
             If tmpMatchFullPath = "" Then
                 missingstr &= "Backglass, "
             End If
         End If
 
         MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Table Audio\"
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp3;.ogg;.wav")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp3;.ogg;.wav")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp3;.ogg;.wav")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp3;.ogg;.wav")
         If tmpMatchFullPath = "" Then
             missingstr &= "Audio, "
         End If
 
 
         MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Launch Audio\"
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp3;.ogg;.wav")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp3;.ogg;.wav")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp3;.ogg;.wav")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp3;.ogg;.wav")
         If tmpMatchFullPath = "" Then
             missingstr &= "Launch Audio, "
         End If
 
         MediaTypeFolder = Application.StartupPath & "\MEDIA\Flyer Images\Front"
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.jpg")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.jpg")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.jpg")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.jpg")
         If tmpMatchFullPath = "" Then
             missingstr &= "Flyer, "
         End If
 
         MediaTypeFolder = Application.StartupPath & "\MEDIA\Instruction Cards"
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.swf")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.swf")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.swf")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.swf")
         If tmpMatchFullPath = "" Then
             missingstr &= "Instructions, "
         End If
 
         MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\DMD Videos\"
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp4;.f4v")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp4;.f4v")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp4;.f4v")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp4;.f4v")
         If tmpMatchFullPath = "" Then
             MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\DMD Images\"
-            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.jpg")
-            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.jpg")
+            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.jpg")
+            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.jpg")
             If tmpMatchFullPath = "" Then
                 missingstr &= "DMD, "
             End If
         End If
 
         MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Topper Videos\"
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp4;.f4v")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp4;.f4v")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp4;.f4v")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp4;.f4v")
         If tmpMatchFullPath = "" Then
             MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Topper Images\"
-            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.jpg")
-            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.jpg")
+            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.jpg")
+            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.jpg")
             If tmpMatchFullPath = "" Then
                 missingstr &= "Topper, "
             End If
@@ -925,16 +925,16 @@ Module Module1
         Else
             MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Real DMD Videos\"
         End If
-        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".mp4;.f4v;.avi")
-        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".mp4;.f4v;.avi")
+        tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".mp4;.f4v;.avi")
+        If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".mp4;.f4v;.avi")
         If tmpMatchFullPath = "" Then
             If XDMD_EnableColor = True Then
                 MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Real DMD Color Images\"
             Else
                 MediaTypeFolder = Application.StartupPath & "\MEDIA\" & LastSysSection & "\Real DMD Images\"
             End If
-            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, sr, ".png;.jpg")
-            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, sn, ".png;.jpg")
+            tmpMatchFullPath = FindFile(MediaTypeFolder, rom, StrippedRom, ".png;.jpg")
+            If tmpMatchFullPath = "" Then tmpMatchFullPath = FindFile(MediaTypeFolder, game, StrippedGame, ".png;.jpg")
             If tmpMatchFullPath = "" Then
                 missingstr &= "Real DMD, "
             End If
@@ -1208,25 +1208,25 @@ Module Module1
                 Catch
                 End Try
                 Extract7ZIP(INI.ReadString(GameList(GameID).System, "tablepath") & "\" & Table, Path.GetTempPath & "Unzipped7-Zip", True)
-                Dim FoundAltExe As String = ""
+                Dim ExtractedFile As String = ""
                 Dim dirfiles() As String = Directory.GetFiles(Path.GetTempPath & "Unzipped7-Zip")
-                For Each FoundAltExe In dirfiles
+                For Each ExtractedFile In dirfiles
                     Try
-                        Select Case LCase(Replace(Path.GetExtension(FoundAltExe), ".", ""))
+                        Select Case LCase(Replace(Path.GetExtension(ExtractedFile), ".", ""))
                             Case "vpt", "vpx", "fpt", "upt"
-                                AltFile = Path.GetFileName(FoundAltExe)
+                                AltFile = Path.GetFileName(ExtractedFile)
                                 AltDir = Path.GetTempPath & "Unzipped7-Zip"
                         End Select
                     Catch
                     End Try
                 Next
                 If InStr(LCase(AltFile), "beta") > 0 Then
-                    For Each FoundAltExe In dirfiles
+                    For Each ExtractedFile In dirfiles
                         Try
-                            Select Case LCase(Replace(Path.GetExtension(FoundAltExe), ".", ""))
+                            Select Case LCase(Replace(Path.GetExtension(ExtractedFile), ".", ""))
                                 Case "vpt", "vpx", "fpt", "upt"
-                                    If InStr(LCase(FoundAltExe), "beta") = 0 Then
-                                        AltFile = Path.GetFileName(FoundAltExe)
+                                    If InStr(LCase(ExtractedFile), "beta") = 0 Then
+                                        AltFile = Path.GetFileName(ExtractedFile)
                                         AltDir = Path.GetTempPath & "Unzipped7-Zip"
                                     End If
                             End Select
