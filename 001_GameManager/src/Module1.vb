@@ -223,9 +223,9 @@ Module Module1
                         If LCase(AssetType) = LCase("Wheel") Then
                             Dim DesFileMatched As String = ""
                             Dim SrcDir As String = Application.StartupPath & "\Media\" & LastSysSection & "\Wheel Images\"
-                            Dim s1 As String = ReplaceInvalidFileChars(Ref.txtDesc.Text)
-                            DesFileMatched = FindFile(SrcDir, s1, s1, ".png")
-                            If DesFileMatched = "" Then DesFileMatched = FindFile(SrcDir, s1, s1, ".png")
+                            Dim WheelName As String = ReplaceInvalidFileChars(Ref.txtDesc.Text)
+                            DesFileMatched = FindFile(SrcDir, WheelName, WheelName, ".png")
+                            If DesFileMatched = "" Then DesFileMatched = FindFile(SrcDir, WheelName, WheelName, ".png")
                             If DesFileMatched <> "" Then
                                 Try
                                     Dim oImg As Bitmap = New Bitmap(New MemoryStream(File.ReadAllBytes(DesFileMatched)))
