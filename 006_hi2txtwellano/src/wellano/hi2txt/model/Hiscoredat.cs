@@ -1,10 +1,7 @@
 using hi2txt.wellano.common.utils;
-using hi2txt.wellano.hi2txt.filters;
-using hi2txt.wellano.hi2txt.messages;
 using hi2txt.java.lang;
 using hi2txt.langx.io;
 using hi2txt.langx.util;
-using hi2txt.javax.lang.model;
 
 using System;
 using System.Collections.Generic;

@@ -1,6 +1,5 @@
 using hi2txt.java.lang;
 using hi2txt.langx.util;
-using hi2txt.javax.lang.model;
 
 using System;
 using System.Collections.Generic;

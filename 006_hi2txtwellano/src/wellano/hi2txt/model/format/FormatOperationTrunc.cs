@@ -1,9 +1,6 @@
-using hi2txt.wellano.hi2txt.filters;
-using hi2txt.wellano.hi2txt.messages.operations;
 using hi2txt.wellano.hi2txt.model;
 using hi2txt.java.lang;
 using hi2txt.langx.util;
-using hi2txt.javax.lang.model;
 
 using System.Collections.Generic;
 
