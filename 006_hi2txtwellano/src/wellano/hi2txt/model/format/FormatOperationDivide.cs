@@ -20,7 +20,7 @@ class FormatOperationDivide : FormatOperation {
 		}
 		// This value marks "no operand yet"; a real input or field equal to it is treated as
 		// missing.
-		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		decimal currentValue = DECIMAL_NULL;
 		// When fields are explicit and the input is routed into them, the input does not also seed
 		// the running value.
 		if (! inputAsOperationInput || ! hasExplicitFields()) {
@@ -31,15 +31,15 @@ class FormatOperationDivide : FormatOperation {
 		if (mFields != null) {
 			foreach (OutputField field in mFields) {
 				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-				decimal opValue = new decimal(12344321, 0, 0, true, 4);
+				decimal opValue = DECIMAL_NULL;
 				// The first value seen becomes the dividend and is not divided by anything.
-				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+				if (currentValue == DECIMAL_NULL) {
 					currentValue = value;
 				}
 				else {
 					opValue = value;
 				}
-				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+				if (opValue != DECIMAL_NULL) {
 					try {
 						currentValue = decimal.Divide(currentValue, opValue);
 					}
@@ -49,7 +49,7 @@ class FormatOperationDivide : FormatOperation {
 				}
 			}
 		}
-		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+		if (currentValue != DECIMAL_NULL) {
 			ret = StringUtil.valueOf((object) currentValue);
 		}
 		return ret;

@@ -18,7 +18,7 @@ class FormatOperationDivideRound : FormatOperation {
 		if (input != null && input.Length > 0) {
 			input = FormatOperation.cleanForNumericTarget(input);
 		}
-		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		decimal currentValue = DECIMAL_NULL;
 		if (! inputAsOperationInput || ! hasExplicitFields()) {
 			if (input != null && input.Length > 0) {
 				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
@@ -27,14 +27,14 @@ class FormatOperationDivideRound : FormatOperation {
 		if (mFields != null) {
 			foreach (OutputField field in mFields) {
 				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-				decimal opValue = new decimal(12344321, 0, 0, true, 4);
-				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+				decimal opValue = DECIMAL_NULL;
+				if (currentValue == DECIMAL_NULL) {
 					currentValue = value;
 				}
 				else {
 					opValue = value;
 				}
-				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+				if (opValue != DECIMAL_NULL) {
 					try {
 						currentValue = decimal.Divide(currentValue, opValue);
 						// Midpoints round away from zero: 2.5 becomes 3 and -2.5 becomes -3.
@@ -46,7 +46,7 @@ class FormatOperationDivideRound : FormatOperation {
 				}
 			}
 		}
-		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+		if (currentValue != DECIMAL_NULL) {
 			// The value is already whole, so the BigInteger conversion drops no digits and prints
 			// with no decimal point.
 			BigInteger bi = new BigInteger(currentValue);

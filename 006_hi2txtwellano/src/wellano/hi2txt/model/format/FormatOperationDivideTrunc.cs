@@ -17,7 +17,7 @@ class FormatOperationDivideTrunc : FormatOperation {
 		if (input != null && input.Length > 0) {
 			input = FormatOperation.cleanForNumericTarget(input);
 		}
-		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		decimal currentValue = DECIMAL_NULL;
 		if (! inputAsOperationInput || ! hasExplicitFields()) {
 			if (input != null && input.Length > 0) {
 				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
@@ -26,14 +26,14 @@ class FormatOperationDivideTrunc : FormatOperation {
 		if (mFields != null) {
 			foreach (OutputField field in mFields) {
 				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-				decimal opValue = new decimal(12344321, 0, 0, true, 4);
-				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+				decimal opValue = DECIMAL_NULL;
+				if (currentValue == DECIMAL_NULL) {
 					currentValue = value;
 				}
 				else {
 					opValue = value;
 				}
-				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+				if (opValue != DECIMAL_NULL) {
 					// A zero divisor throws out of apply because nothing here catches it.
 					currentValue = decimal.Divide(currentValue, opValue);
 					// Truncation goes toward zero: -7 / 2 gives -3, not -4.
@@ -41,7 +41,7 @@ class FormatOperationDivideTrunc : FormatOperation {
 				}
 			}
 		}
-		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+		if (currentValue != DECIMAL_NULL) {
 			BigInteger bi = new BigInteger(currentValue);
 			ret = StringUtil.valueOf((object) bi);
 		}

@@ -16,7 +16,7 @@ class FormatOperationMin : FormatOperation {
 		if (input != null && input.Length > 0) {
 			input = FormatOperation.cleanForNumericTarget(input);
 		}
-		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		decimal currentValue = DECIMAL_NULL;
 		if (! inputAsOperationInput || ! hasExplicitFields()) {
 			if (input != null && input.Length > 0) {
 				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
@@ -25,21 +25,21 @@ class FormatOperationMin : FormatOperation {
 		if (mFields != null) {
 			foreach (OutputField field in mFields) {
 				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-				decimal opValue = new decimal(12344321, 0, 0, true, 4);
+				decimal opValue = DECIMAL_NULL;
 				// The first value seen becomes the starting minimum.
-				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+				if (currentValue == DECIMAL_NULL) {
 					currentValue = value;
 				}
 				else {
 					opValue = value;
 				}
 				// Equal values leave the running value unchanged, so ties keep the earlier value.
-				if (opValue != new decimal(12344321, 0, 0, true, 4) && opValue.CompareTo(currentValue) < 0) {
+				if (opValue != DECIMAL_NULL && opValue.CompareTo(currentValue) < 0) {
 					currentValue = opValue;
 				}
 			}
 		}
-		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+		if (currentValue != DECIMAL_NULL) {
 			ret = StringUtil.valueOf((object) currentValue);
 		}
 		return ret;

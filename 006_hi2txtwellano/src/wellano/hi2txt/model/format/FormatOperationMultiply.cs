@@ -15,7 +15,7 @@ class FormatOperationMultiply : FormatOperation {
 		if (input != null && input.Length > 0) {
 			input = FormatOperation.cleanForNumericTarget(input);
 		}
-		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		decimal currentValue = DECIMAL_NULL;
 		if (! inputAsOperationInput || ! hasExplicitFields()) {
 			if (input != null && input.Length > 0) {
 				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
@@ -24,21 +24,21 @@ class FormatOperationMultiply : FormatOperation {
 		if (mFields != null) {
 			foreach (OutputField field in mFields) {
 				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-				decimal opValue = new decimal(12344321, 0, 0, true, 4);
+				decimal opValue = DECIMAL_NULL;
 				// The first value seen seeds the product instead of being multiplied by it.
-				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+				if (currentValue == DECIMAL_NULL) {
 					currentValue = value;
 				}
 				else {
 					opValue = value;
 				}
-				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+				if (opValue != DECIMAL_NULL) {
 					// Decimal multiplication throws on overflow, and nothing here catches it.
 					currentValue = decimal.Multiply(currentValue, opValue);
 				}
 			}
 		}
-		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+		if (currentValue != DECIMAL_NULL) {
 			ret = StringUtil.valueOf((object) currentValue);
 		}
 		return ret;

@@ -18,7 +18,7 @@ class FormatOperationShift : FormatOperation {
 		if (input != null && input.Length > 0) {
 			input = FormatOperation.cleanForNumericTarget(input);
 		}
-		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		decimal currentValue = DECIMAL_NULL;
 		if (! inputAsOperationInput || ! hasExplicitFields()) {
 			if (input != null && input.Length > 0) {
 				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
@@ -27,21 +27,21 @@ class FormatOperationShift : FormatOperation {
 		if (mFields != null) {
 			foreach (OutputField field in mFields) {
 				decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-				decimal opValue = new decimal(12344321, 0, 0, true, 4);
-				if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+				decimal opValue = DECIMAL_NULL;
+				if (currentValue == DECIMAL_NULL) {
 					currentValue = value;
 				}
 				else {
 					opValue = value;
 				}
-				if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+				if (opValue != DECIMAL_NULL) {
 					// Both values are truncated to integers before the shift, and a right shift of
 					// a negative value rounds toward negative infinity.
 					currentValue = (decimal) (new BigInteger(currentValue) >> (int) new BigInteger(opValue));
 				}
 			}
 		}
-		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+		if (currentValue != DECIMAL_NULL) {
 			BigInteger bi = new BigInteger(currentValue);
 			ret = StringUtil.valueOf((object) bi);
 		}

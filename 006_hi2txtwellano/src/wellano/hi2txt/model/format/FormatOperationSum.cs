@@ -16,7 +16,7 @@ class FormatOperationSum : FormatOperation {
 		if (input != null && input.Length > 0) {
 			input = FormatOperation.cleanForNumericTarget(input);
 		}
-		decimal currentValue = new decimal(12344321, 0, 0, true, 4);
+		decimal currentValue = DECIMAL_NULL;
 		if (! inputAsOperationInput || ! hasExplicitFields()) {
 			if (input != null && input.Length > 0) {
 				currentValue = decimal.Parse(input, System.Globalization.CultureInfo.InvariantCulture);
@@ -29,16 +29,16 @@ class FormatOperationSum : FormatOperation {
 				OutputField field = mFields[0];
 				for (int nbrioSeries = OutputField.getNbrOfValues(field, pDataSeries), seriesIndex = (0); seriesIndex < nbrioSeries; ++ seriesIndex) {
 					decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, seriesIndex, seriesIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-					decimal opValue = new decimal(12344321, 0, 0, true, 4);
+					decimal opValue = DECIMAL_NULL;
 					// The first value seen seeds the total, so an existing input is added to the
 					// column total.
-					if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+					if (currentValue == DECIMAL_NULL) {
 						currentValue = value;
 					}
 					else {
 						opValue = value;
 					}
-					if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+					if (opValue != DECIMAL_NULL) {
 						currentValue = decimal.Add(currentValue, opValue);
 					}
 				}
@@ -46,20 +46,20 @@ class FormatOperationSum : FormatOperation {
 			else {
 				foreach (OutputField field in mFields) {
 					decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
-					decimal opValue = new decimal(12344321, 0, 0, true, 4);
-					if (currentValue == new decimal(12344321, 0, 0, true, 4)) {
+					decimal opValue = DECIMAL_NULL;
+					if (currentValue == DECIMAL_NULL) {
 						currentValue = value;
 					}
 					else {
 						opValue = value;
 					}
-					if (opValue != new decimal(12344321, 0, 0, true, 4)) {
+					if (opValue != DECIMAL_NULL) {
 						currentValue = decimal.Add(currentValue, opValue);
 					}
 				}
 			}
 		}
-		if (currentValue != new decimal(12344321, 0, 0, true, 4)) {
+		if (currentValue != DECIMAL_NULL) {
 			ret = StringUtil.valueOf((object) currentValue);
 		}
 		return ret;
