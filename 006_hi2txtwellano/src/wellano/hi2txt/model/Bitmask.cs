@@ -25,7 +25,7 @@ namespace hi2txt.wellano.hi2txt.model
 		}
 
 		public bool loadDescription(XmlNode pXML) {
-			mId = XMLTags.readAttribute(pXML, "bitmask", "id", (string)null, XMLTags.Presence.MANDATORY);
+			mId = XMLTags.readAttribute(pXML, "bitmask", "id", null, XMLTags.Presence.MANDATORY);
 			mByteCompletion = XMLTags.readAttributeAsBoolean(pXML, "character", "byte-completion", mByteCompletion, XMLTags.Presence.OPTIONAL);
 			List<XmlNode> characters = XMLFactory.getChildrenByTagName(pXML, "character");
 			if (characters != null) {

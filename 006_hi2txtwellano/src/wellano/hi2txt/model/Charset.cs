@@ -46,7 +46,7 @@ namespace hi2txt.wellano.hi2txt.model
 		}
 
 		public bool loadDescription(XmlNode pXML) {
-			setId(XMLTags.readAttribute(pXML, "charset", "id", (string)null, XMLTags.Presence.MANDATORY));
+			setId(XMLTags.readAttribute(pXML, "charset", "id", null, XMLTags.Presence.MANDATORY));
 			List<XmlNode> chars = XMLFactory.getChildrenByTagName(pXML, "char");
 			if (chars != null) {
 				for (int i = 0; i < chars.Count; i++) {

@@ -53,8 +53,8 @@ namespace hi2txt.wellano.hi2txt.model
 		}
 
 		public bool loadDescription(XmlNode pXML) {
-			setSrc(XMLTags.readAttribute(pXML, "char", "src", (string)null, XMLTags.Presence.MANDATORY));
-			setDst(XMLTags.readAttribute(pXML, "char", "dst", (string)null, XMLTags.Presence.OPTIONAL, XMLTags.Content.EMPTY_ALLOWED));
+			setSrc(XMLTags.readAttribute(pXML, "char", "src", null, XMLTags.Presence.MANDATORY));
+			setDst(XMLTags.readAttribute(pXML, "char", "dst", null, XMLTags.Presence.OPTIONAL, XMLTags.Content.EMPTY_ALLOWED));
 			setDefault(XMLTags.readAttributeAsBoolean(pXML, "char", "default", DEFAULT_DEFAULT, XMLTags.Presence.OPTIONAL));
 			return true;
 		}

@@ -25,7 +25,7 @@ namespace hi2txt.wellano.hi2txt.model
 		 */
 		public static IList<HiscoredatEntry> read(FileInfo datfile)
 		{
-			return read(datfile, (string)null);
+			return read(datfile, null);
 		}
 
 		/**

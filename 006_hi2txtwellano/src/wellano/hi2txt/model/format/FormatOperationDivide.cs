@@ -50,7 +50,7 @@ class FormatOperationDivide : FormatOperation {
 			}
 		}
 		if (currentValue != DECIMAL_NULL) {
-			ret = StringUtil.valueOf((object) currentValue);
+			ret = StringUtil.valueOf(currentValue);
 		}
 		return ret;
 	}

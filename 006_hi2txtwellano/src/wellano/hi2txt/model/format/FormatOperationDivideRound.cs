@@ -50,7 +50,7 @@ class FormatOperationDivideRound : FormatOperation {
 			// The value is already whole, so the BigInteger conversion drops no digits and prints
 			// with no decimal point.
 			BigInteger bi = new BigInteger(currentValue);
-			ret = StringUtil.valueOf((object) bi);
+			ret = StringUtil.valueOf(bi);
 		}
 		return ret;
 	}

@@ -40,7 +40,7 @@ class FormatOperationMax : FormatOperation {
 			}
 		}
 		if (currentValue != DECIMAL_NULL) {
-			ret = StringUtil.valueOf((object) currentValue);
+			ret = StringUtil.valueOf(currentValue);
 		}
 		return ret;
 	}

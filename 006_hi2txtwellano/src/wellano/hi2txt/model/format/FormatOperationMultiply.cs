@@ -39,7 +39,7 @@ class FormatOperationMultiply : FormatOperation {
 			}
 		}
 		if (currentValue != DECIMAL_NULL) {
-			ret = StringUtil.valueOf((object) currentValue);
+			ret = StringUtil.valueOf(currentValue);
 		}
 		return ret;
 	}

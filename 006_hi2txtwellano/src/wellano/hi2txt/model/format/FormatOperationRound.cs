@@ -37,7 +37,7 @@ class FormatOperationRound : FormatOperation {
 		 }
 		// If rounding fails, the unrounded text is returned.
 		if (rounded) {
-			ret = StringUtil.valueOf((object) retField);
+			ret = StringUtil.valueOf(retField);
 		}
 		return ret;
 	}

@@ -43,7 +43,7 @@ class FormatOperationShift : FormatOperation {
 		}
 		if (currentValue != DECIMAL_NULL) {
 			BigInteger bi = new BigInteger(currentValue);
-			ret = StringUtil.valueOf((object) bi);
+			ret = StringUtil.valueOf(bi);
 		}
 		return ret;
 	}

@@ -38,7 +38,7 @@ class FormatOperationSubstract : FormatOperation {
 			}
 		}
 		if (currentValue != DECIMAL_NULL) {
-			ret = StringUtil.valueOf((object) currentValue);
+			ret = StringUtil.valueOf(currentValue);
 		}
 		return ret;
 	}

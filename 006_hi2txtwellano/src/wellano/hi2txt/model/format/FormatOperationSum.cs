@@ -60,7 +60,7 @@ class FormatOperationSum : FormatOperation {
 			}
 		}
 		if (currentValue != DECIMAL_NULL) {
-			ret = StringUtil.valueOf((object) currentValue);
+			ret = StringUtil.valueOf(currentValue);
 		}
 		return ret;
 	}
