@@ -22,7 +22,7 @@ namespace hi2txt.wellano.common.html {
             // Null and empty input are returned as given.
             if (content != null && StringUtil.length(content) > 0) {
                 bool lStringChanged = false;
-                System.Text.StringBuilder lEnoded = new System.Text.StringBuilder(StringUtil.length(content));
+                System.Text.StringBuilder lEncoded = new System.Text.StringBuilder(StringUtil.length(content));
 
                 for (int i = 0, n = StringUtil.length(content); i < n; i++) {
                     String lChar = StringUtil.substring(content, i, (i + 1));
@@ -35,17 +35,17 @@ namespace hi2txt.wellano.common.html {
                         }
                     }
                     if (lLocationCharInEscapeChars > -1) {
-                        lEnoded.Append(ESCAPE_STRINGS[lLocationCharInEscapeChars]);
+                        lEncoded.Append(ESCAPE_STRINGS[lLocationCharInEscapeChars]);
                         lStringChanged = true;
                     } else {
-                        lEnoded.Append(lChar);
+                        lEncoded.Append(lChar);
                     }
                 }
 
                 // When nothing needed escaping, the original instance is returned instead of a
                 // copy.
                 if (lStringChanged) {
-                    returnValue = lEnoded.ToString();
+                    returnValue = lEncoded.ToString();
                 }
             }
 
@@ -57,7 +57,7 @@ namespace hi2txt.wellano.common.html {
 
             if (content != null && StringUtil.length(content) > 0) {
                 bool lStringChanged = false;
-                System.Text.StringBuilder lEnoded = new System.Text.StringBuilder(StringUtil.length(content));
+                System.Text.StringBuilder lEncoded = new System.Text.StringBuilder(StringUtil.length(content));
 
 
                 for (int i = 0, n = StringUtil.length(content); i < n; i++) {
@@ -66,16 +66,16 @@ namespace hi2txt.wellano.common.html {
                     // Compares by ordinal, so only characters above U+007F become numeric
                     // references; for example 'é' becomes "&#233;".
                     if (StringX.compareTo(lChar, UNICODE_HIGH) < 1) {
-                        lEnoded.Append(lChar);
+                        lEncoded.Append(lChar);
                     } else {
                         // Each UTF-16 unit is written on its own, so a surrogate pair yields two
                         // references.
-                        lEnoded.Append("&#").Append((int) StringUtil.charAt(lChar, 0)).Append(";");
+                        lEncoded.Append("&#").Append((int) StringUtil.charAt(lChar, 0)).Append(";");
                         lStringChanged = true;
                     }
                 }
                 if (lStringChanged) {
-                    returnValue = lEnoded.ToString();
+                    returnValue = lEncoded.ToString();
                 }
             }
 

@@ -20,7 +20,7 @@ namespace hi2txt.wellano.common.io {
         /// <summary>
         /// The order argument is ignored; mBitOrder stays LITTLE_ENDIAN.
         /// </summary>
-        public BitInputStream(InputStream aIs, short biteOrder) {
+        public BitInputStream(InputStream aIs, short bitOrder) {
             iIs = aIs;
         }
 

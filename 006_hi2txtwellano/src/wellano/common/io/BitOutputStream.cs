@@ -19,7 +19,7 @@ namespace hi2txt.wellano.common.io {
         /// <summary>
         /// The order argument is ignored; mBitOrder stays LITTLE_ENDIAN.
         /// </summary>
-        public BitOutputStream(OutputStream aOs, short biteOrder) {
+        public BitOutputStream(OutputStream aOs, short bitOrder) {
             iOs = aOs;
         }
 

@@ -12,10 +12,10 @@ class FormatOperationCapitalize : FormatOperation
 {
     public override string apply(string input, IDictionary<string,IList<object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
         string output = null;
-        string lineToCapite = null;
+        string lineToCapitalize = null;
         if (!inputAsOperationInput || !hasExplicitFields()) {
             if (input != null) {
-                lineToCapite = input;
+                lineToCapitalize = input;
             }
         }
         if (mFields != null) {
@@ -23,15 +23,15 @@ class FormatOperationCapitalize : FormatOperation
                 IList<OutputField> fields = mFields;
                 for (int fieldIndex = 0; fieldIndex < fields.Count; fieldIndex++) {
                     OutputField pField = fields[fieldIndex];
-                    lineToCapite = StringUtil.valueOf(OutputField.getValue(pField, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
+                    lineToCapitalize = StringUtil.valueOf(OutputField.getValue(pField, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
                 }
             }
         }
-        if (lineToCapite != null) {
-            lineToCapite = capitalize(lineToCapite);
+        if (lineToCapitalize != null) {
+            lineToCapitalize = capitalize(lineToCapitalize);
         }
-        if (lineToCapite != null) {
-            output = lineToCapite;
+        if (lineToCapitalize != null) {
+            output = lineToCapitalize;
         }
         return output;
     }
