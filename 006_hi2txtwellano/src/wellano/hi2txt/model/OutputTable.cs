@@ -24,7 +24,7 @@ namespace hi2txt.wellano.hi2txt.model
 				mValue = value;
 			}
 
-			public decimal getValueAsInteger(IList<Format> formats)
+			public decimal getValueAsDecimal(IList<Format> formats)
 			{
 				return decimal.Parse(InputData.format(mValue, formats), System.Globalization.CultureInfo.InvariantCulture);
 			}
@@ -62,7 +62,7 @@ namespace hi2txt.wellano.hi2txt.model
 					// Values are compared as decimals after the sort formats are applied, with
 					// ties broken by original index. If either value fails to parse, the pair is
 					// compared as invariant-culture strings instead.
-					r = i1.getValueAsInteger(mFormats).CompareTo(i2.getValueAsInteger(mFormats));
+					r = i1.getValueAsDecimal(mFormats).CompareTo(i2.getValueAsDecimal(mFormats));
 					if (r == 0)
 					{
 						r = i1.getIndex().CompareTo(i2.getIndex());
@@ -203,15 +203,15 @@ namespace hi2txt.wellano.hi2txt.model
 					string[] k_v = StringUtil.split(kv, ":");
 					if (k_v.Length > 1)
 					{
-						string mKeepKey = k_v[0];
-						string mKeepValue = k_v[1];
-						OutputField keepF = MapUtil.get(this, mKeepKey);
+						string keepKey = k_v[0];
+						string keepValue = k_v[1];
+						OutputField keepF = MapUtil.get(this, keepKey);
 						if (keepF != null)
 						{
 							object fvalue = OutputField.getValue(keepF, pDataSeries, pLineIndex, pOrderedLineIndex, pParentValue);
 							fvalue = fvalue == null ? "" : fvalue;
 							string str = StringUtil.valueOf(fvalue);
-							if (!StringUtil.equalsIgnoreCase(str, mKeepValue))
+							if (!StringUtil.equalsIgnoreCase(str, keepValue))
 							{
 								return true;
 							}

@@ -91,9 +91,9 @@ public class Format
         // A run of cases at the end of the element has no later operation to flush it, so it is
         // flushed here.
         if (cases.Count > 0) {
-            FormatOperation operationCase_1 = FormatOperationSwitch.createAndLoadDescription(cases, pFormats, pRoot);
-            if (operationCase_1 != null) {
-                addOperation(operationCase_1);
+            FormatOperation lastOperationCase = FormatOperationSwitch.createAndLoadDescription(cases, pFormats, pRoot);
+            if (lastOperationCase != null) {
+                addOperation(lastOperationCase);
             }
             cases.Clear();
         }
@@ -187,7 +187,7 @@ public class Format
                     }
                 }
             }
-            catch (System.FormatException exc_1) {
+            catch (System.FormatException exc) {
                 Log.err("Unable to format the data '" + input + "' with formatter value '" + mFormatter + "'");
             }
         }
@@ -293,14 +293,14 @@ public class Format
                                     else {
                                         if (StringUtil.toLowerCase(pFormatId).StartsWith(StringUtil.toLowerCase(FORMAT_TRIM_RIGHT))
                                          && StringUtil.length(pFormatId) > 5) {
-                                            string implicitFieldValue_1 = StringUtil.substring(pFormatId, 5);
-                                            format.addOperation(new FormatOperationTrim().addAttribute("direction", "right").addImplicitField(pFormatId, "trim", implicitFieldValue_1));
+                                            string implicitFieldValue = StringUtil.substring(pFormatId, 5);
+                                            format.addOperation(new FormatOperationTrim().addAttribute("direction", "right").addImplicitField(pFormatId, "trim", implicitFieldValue));
                                         }
                                         else {
                                             if (StringUtil.toLowerCase(pFormatId).StartsWith(StringUtil.toLowerCase(FORMAT_TRIM))
                                              && StringUtil.length(pFormatId) > 4) {
-                                                string implicitFieldValue_2 = StringUtil.substring(pFormatId, 4);
-                                                format.addOperation(new FormatOperationTrim().addAttribute("direction", "both").addImplicitField(pFormatId, "trim", implicitFieldValue_2));
+                                                string implicitFieldValue = StringUtil.substring(pFormatId, 4);
+                                                format.addOperation(new FormatOperationTrim().addAttribute("direction", "both").addImplicitField(pFormatId, "trim", implicitFieldValue));
                                             }
                                             else {
                                                 // The layout is padl, then the width, then a single
@@ -314,8 +314,8 @@ public class Format
                                                     string maxLength = StringUtil.substring(pFormatId, 4, StringUtil.length(pFormatId) - 1);
                                                     try {
                                                         BigIntegerUtil.valueOf(maxLength);
-                                                        string implicitFieldValue_3 = StringUtil.substring(pFormatId, StringUtil.length(pFormatId) - 1);
-                                                        format.addOperation(new FormatOperationPad().addAttribute("direction", "left").addAttribute("max", maxLength).addImplicitField(pFormatId, "pad", implicitFieldValue_3));
+                                                        string implicitFieldValue = StringUtil.substring(pFormatId, StringUtil.length(pFormatId) - 1);
+                                                        format.addOperation(new FormatOperationPad().addAttribute("direction", "left").addAttribute("max", maxLength).addImplicitField(pFormatId, "pad", implicitFieldValue));
                                                     }
                                                     catch (System.FormatException exc) {
                                                         Log.err("Unable to automatically decode the format id '" + pFormatId + "' as an implicit format, as '" + maxLength + "' cannot be converted as an integer");
@@ -323,25 +323,25 @@ public class Format
                                                 }
                                                 else {
                                                     if (StringUtil.startsWith(StringUtil.toLowerCase(pFormatId), "padr") && StringUtil.length(pFormatId) > 5) {
-                                                        string maxLength_1 = StringUtil.substring(pFormatId, 4, StringUtil.length(pFormatId) - 1);
+                                                        string maxLength = StringUtil.substring(pFormatId, 4, StringUtil.length(pFormatId) - 1);
                                                         try {
-                                                            BigIntegerUtil.valueOf(maxLength_1);
-                                                            string implicitFieldValue_4 = StringUtil.substring(pFormatId, StringUtil.length(pFormatId) - 1);
-                                                            format.addOperation(new FormatOperationPad().addAttribute("direction", "right").addAttribute("max", maxLength_1).addImplicitField(pFormatId, "pad", implicitFieldValue_4));
+                                                            BigIntegerUtil.valueOf(maxLength);
+                                                            string implicitFieldValue = StringUtil.substring(pFormatId, StringUtil.length(pFormatId) - 1);
+                                                            format.addOperation(new FormatOperationPad().addAttribute("direction", "right").addAttribute("max", maxLength).addImplicitField(pFormatId, "pad", implicitFieldValue));
                                                         }
-                                                        catch (System.FormatException exc_1) {
-                                                            Log.err("Unable to automatically decode the format id '" + pFormatId + "' as an implicit format, as '" + maxLength_1 + "' cannot be converted as an integer");
+                                                        catch (System.FormatException exc) {
+                                                            Log.err("Unable to automatically decode the format id '" + pFormatId + "' as an implicit format, as '" + maxLength + "' cannot be converted as an integer");
                                                         }
                                                     }
                                                     else {
                                                         if (StringUtil.startsWith(StringUtil.toLowerCase(pFormatId), "suffix") && StringUtil.length(pFormatId) > 6) {
-                                                            string implicitFieldValue_5 = StringUtil.substring(pFormatId, 6);
-                                                            format.addOperation(new FormatOperationSuffix().addImplicitField(pFormatId, "suffix", implicitFieldValue_5));
+                                                            string implicitFieldValue = StringUtil.substring(pFormatId, 6);
+                                                            format.addOperation(new FormatOperationSuffix().addImplicitField(pFormatId, "suffix", implicitFieldValue));
                                                         }
                                                         else {
                                                             if (StringUtil.startsWith(StringUtil.toLowerCase(pFormatId), "prefix") && StringUtil.length(pFormatId) > 6) {
-                                                                string implicitFieldValue_6 = StringUtil.substring(pFormatId, 6);
-                                                                format.addOperation(new FormatOperationPrefix().addImplicitField(pFormatId, "prefix", implicitFieldValue_6));
+                                                                string implicitFieldValue = StringUtil.substring(pFormatId, 6);
+                                                                format.addOperation(new FormatOperationPrefix().addImplicitField(pFormatId, "prefix", implicitFieldValue));
                                                             }
                                                             else {
                                                                 // Single-character operator followed by a number.
@@ -352,7 +352,7 @@ public class Format
                                                                 if (StringUtil.length(pFormatId) > 1) {
                                                                     string charOperation = StringUtil.substring(pFormatId, 0, 1);
                                                                     string operationValue = StringUtil.substring(pFormatId, 1);
-                                                                    System.Exception exc_2 = null;
+                                                                    System.Exception parseError = null;
                                                                     try {
                                                                         System.Decimal.Parse(operationValue, System.Globalization.CultureInfo.InvariantCulture);
                                                                         switch (charOperation) {
@@ -386,7 +386,7 @@ public class Format
                                                                         }
                                                                     }
                                                                     catch (System.FormatException ex) {
-                                                                        exc_2 = ex;
+                                                                        parseError = ex;
                                                                     }
                                                                     // An empty format here means no numeric code
                                                                     // matched, so the whole id is tried as a script
@@ -396,9 +396,9 @@ public class Format
                                                                             format.addOperation(new FormatOperationScript().addImplicitField(pFormatId, "script", pFormatId));
                                                                         }
                                                                         else {
-                                                                            if (exc_2 != null) {
+                                                                            if (parseError != null) {
                                                                                 Log.err("Unable to automatically decode the format id '" + pFormatId + "' as an implicit format, as '" + operationValue + "' cannot be converted as a number");
-                                                                                Log.err(exc_2.Message);
+                                                                                Log.err(parseError.Message);
                                                                             }
                                                                             else {
                                                                                 Log.err("Unable to automatically decode the format id '" + pFormatId + "' as an implicit format");

@@ -22,14 +22,14 @@ class FormatOperationSuffix : FormatOperation {
 				ret = input;
 			}
 		}
-		String field1 = null;
+		String suffix = null;
 		if (mFields != null) {
 			// Fields are read from last to first: the last one is the suffix, and any earlier
 			// field replaces the value.
 			for (int i = mFields.Count - 1; i >= 0; i --) {
 				OutputField field = mFields[i];
-				if (field1 == null) {
-					field1 = StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
+				if (suffix == null) {
+					suffix = StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
 				}
 				else {
 					ret = StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
@@ -37,8 +37,8 @@ class FormatOperationSuffix : FormatOperation {
 			}
 		}
 		if (! isEmpty(ret)) {
-			if (field1 != null && ! StringUtil.isEmpty(field1)) {
-				ret += field1;
+			if (suffix != null && ! StringUtil.isEmpty(suffix)) {
+				ret += suffix;
 			}
 		}
 		else if (XMLTags.isAttributeTrue(getAttribute("consume"))) {
