@@ -61,13 +61,12 @@ namespace hi2txt.wellano.hi2txt.model
 				return false;
 			}
 
-			string s;
-			if ((s = pRequestedDisplay) != null)
+			if (pRequestedDisplay != null)
 			{
 				// Levels nest: "always" shows only fields marked always, "extra" adds extra, and
 				// "debug" adds debug. An unmarked field shows at extra and debug, and at always
 				// too, since the null check falls through to true.
-				switch (s)
+				switch (pRequestedDisplay)
 				{
 					case "always":
 						if (!string.ReferenceEquals(mDisplay, null))

@@ -141,10 +141,9 @@ namespace hi2txt.wellano.hi2txt.model
 
 		public bool mustDisplay(string pRequestedDisplay)
 		{
-			string s;
-			if ((s = pRequestedDisplay) != null)
+			if (pRequestedDisplay != null)
 			{
-				switch (s)
+				switch (pRequestedDisplay)
 				{
 					case "always":
 						if (mDisplay != null)
@@ -237,10 +236,9 @@ namespace hi2txt.wellano.hi2txt.model
 						{
 							ignOp = "==";
 						}
-						string s;
-						if ((s = ignOp) != null)
+						if (ignOp != null)
 						{
-							switch (s)
+							switch (ignOp)
 							{
 								case "<":
 									try
@@ -322,11 +320,10 @@ namespace hi2txt.wellano.hi2txt.model
 		/// </summary>
 		public int getMaxLines(IDictionary<string, IList<object>> pDataSeries)
 		{
-			OutputTable t = this;
 			int max = 0;
-			foreach (string key in t.Keys)
+			foreach (string key in Keys)
 			{
-				OutputField f = t[key];
+				OutputField f = this[key];
 				int of = OutputField.getNbrOfValues(f, pDataSeries);
 				if (of > 0)
 				{
