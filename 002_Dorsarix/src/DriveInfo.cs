@@ -35,11 +35,10 @@ namespace Dorsarix
 
         private unsafe void DisposeNativeResources()
         {
-            CDriveInfo* driveInfo = m_driveInfo;
-            // A null pointer means no native data is held, so Module1.ahd is skipped.
-            if (driveInfo != null)
+            // A null pointer means no native data is held, so Module1.__delDtor is skipped.
+            if (m_driveInfo != null)
             {
-                Module1.ahd(driveInfo, 1U);
+                Module1.__delDtor(m_driveInfo, 1U);
             }
         }
 

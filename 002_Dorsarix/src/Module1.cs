@@ -12,7 +12,7 @@ internal static unsafe class Module1
     }
 
     /// <summary>Deleting destructor: releases the native drive list, then frees its block when bit 0 of flags is set.</summary>
-    public static void* ahd(CDriveInfo* driveInfo, uint flags)
+    public static void* __delDtor(CDriveInfo* driveInfo, uint flags)
     {
         driveInfo->Release();
         if ((flags & 1) != 0) Marshal.FreeHGlobal((IntPtr)driveInfo);
