@@ -322,7 +322,7 @@ public partial class DVD : IDisposable
     }
 
     /// <summary>
-    /// Allocates 728 bytes of native storage and hands it to Module1.aoj together with id and the
+    /// Allocates 728 bytes of native storage and hands it to Module1.Construct together with id and the
     /// current module handle; m_dvd ends up null if the allocation returned null.
     /// </summary>
     public unsafe DVD(long id)
@@ -331,14 +331,14 @@ public partial class DVD : IDisposable
         CDVD* created;
         HINSTANCE__* moduleHandleW = Module1.GetModuleHandleW(null);
         CDVD* ptr = (CDVD*)Module1.@new(728u);
-        // The flag is set only after construction returns, so a throw from aoj leaves it false and
+        // The flag is set only after construction returns, so a throw from Construct leaves it false and
         // the finally block frees the raw allocation instead of leaking it.
         bool flag = false;
         try
         {
             if (ptr != null)
             {
-                created = Module1.aoj(ptr, id, moduleHandleW, null);
+                created = Module1.Construct(ptr, id, moduleHandleW, null);
                 flag = true;
             }
             else
@@ -360,10 +360,10 @@ public partial class DVD : IDisposable
 
     public unsafe int SetDirectory(string directory)
     {
-        // The string is passed as a BSTR and freed as soon as aqj returns, so the native side must
+        // The string is passed as a BSTR and freed as soon as the native call returns, so the native side must
         // not keep the pointer after the call.
         IntPtr intPtr = Marshal.StringToBSTR(directory);
-        bool succeeded = Module1.aqj(m_dvd, (char*)intPtr.ToPointer());
+        bool succeeded = Module1.SetDirectory(m_dvd, (char*)intPtr.ToPointer());
         Marshal.FreeBSTR(intPtr);
         // The native bool is mapped to 1 for success and 0 for failure.
         return succeeded ? 1 : 0;
@@ -371,81 +371,81 @@ public partial class DVD : IDisposable
 
     public unsafe int Play()
     {
-        return Module1.aph(m_dvd);
+        return Module1.Play(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool GetSPAttributes()
     {
-        return Module1.aqy(m_dvd);
+        return Module1.GetSPAttributes(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool GetVideoAttributes()
     {
-        return Module1.aqx(m_dvd);
+        return Module1.GetVideoAttributes(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool GetAudioAttributes()
     {
-        return Module1.aqw(m_dvd);
+        return Module1.GetAudioAttributes(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool GetDvdText()
     {
-        return Module1.aqu(m_dvd);
+        return Module1.GetDvdText(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool PlayTime(tagDVD_HMSF_TIMECODE time)
     {
-        return Module1.aqn(m_dvd, time);
+        return Module1.PlayTime(m_dvd, time);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool PlayChapterInTitle(uint ulTitle, uint ulChapter)
     {
-        return Module1.aqm(m_dvd, ulTitle, ulChapter);
+        return Module1.PlayChapterInTitle(m_dvd, ulTitle, ulChapter);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool PlayChapter(uint ulChap)
     {
-        return Module1.aql(m_dvd, ulChap);
+        return Module1.PlayChapter(m_dvd, ulChap);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool FrameStep()
     {
-        return Module1.aqk(m_dvd);
+        return Module1.FrameStep(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool SetParentalLevel(uint ulLevel)
     {
-        return Module1.aqh(m_dvd, ulLevel);
+        return Module1.SetParentalLevel(m_dvd, ulLevel);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool RestoreBookmark()
     {
-        return Module1.apx(m_dvd);
+        return Module1.RestoreBookmark(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool SaveBookmark()
     {
-        return Module1.apw(m_dvd);
+        return Module1.SaveBookmark(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool SetVideoWindowTitle(string pszTitle)
     {
-        // Same BSTR lifetime rule as SetDirectory: the pointer is valid only during the apv call.
+        // Same BSTR lifetime rule as SetDirectory: the pointer is valid only during the native call.
         IntPtr intPtr = Marshal.StringToBSTR(pszTitle);
-        bool result = Module1.apv(m_dvd, (char*)intPtr.ToPointer());
+        bool result = Module1.SetVideoWindowTitle(m_dvd, (char*)intPtr.ToPointer());
         Marshal.FreeBSTR(intPtr);
         return result;
     }
@@ -453,72 +453,72 @@ public partial class DVD : IDisposable
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool EnableCaptions([MarshalAs(UnmanagedType.U1)] bool bOn)
     {
-        return Module1.apu(m_dvd, bOn);
+        return Module1.EnableCaptions(m_dvd, bOn);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool TitleMenu()
     {
-        return Module1.apt(m_dvd);
+        return Module1.TitleMenu(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool ToggleFullScreen()
     {
-        return Module1.aps(m_dvd);
+        return Module1.ToggleFullScreen(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool RootMenu()
     {
-        return Module1.apr(m_dvd);
+        return Module1.RootMenu(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool Pause()
     {
-        return Module1.apq(m_dvd);
+        return Module1.Pause(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool FastForward()
     {
-        return Module1.app(m_dvd);
+        return Module1.FastForward(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool Rewind()
     {
-        return Module1.apo(m_dvd);
+        return Module1.Rewind(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool Stop()
     {
-        return Module1.apn(m_dvd);
+        return Module1.Stop(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool PrevChapter()
     {
-        return Module1.apm(m_dvd);
+        return Module1.PrevChapter(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool NextChapter()
     {
-        return Module1.apl(m_dvd);
+        return Module1.NextChapter(m_dvd);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool ToggleVMR9AndRebuildGraph()
     {
-        return Module1.aqz(m_dvd);
+        return Module1.ToggleVMR9AndRebuildGraph(m_dvd);
     }
 
     public unsafe uint GetParentalLevel()
     {
-        return Module1.aqg(m_dvd);
+        return Module1.GetParentalLevel(m_dvd);
     }
 
     public unsafe GRAPH_STATE GetState()
@@ -544,12 +544,12 @@ public partial class DVD : IDisposable
 
     public unsafe void SelectAtPosition(double widthRatio, double heightRatio)
     {
-        Module1.apa(m_dvd, widthRatio, heightRatio);
+        Module1.SelectAtPosition(m_dvd, widthRatio, heightRatio);
     }
 
     public unsafe void ActivateAtPosition(double widthRatio, double heightRatio)
     {
-        Module1.apb(m_dvd, widthRatio, heightRatio);
+        Module1.ActivateAtPosition(m_dvd, widthRatio, heightRatio);
     }
 
     /// <summary>
@@ -558,27 +558,27 @@ public partial class DVD : IDisposable
     /// </summary>
     public unsafe int OnMouseTimer(int wParam, int lParam)
     {
-        return Module1.aqe(m_dvd, (uint)wParam, lParam);
+        return Module1.OnMouseTimer(m_dvd, (uint)wParam, lParam);
     }
 
     public unsafe int OnSize(int wParam, int lParam)
     {
-        return Module1.aqf(m_dvd, (uint)wParam, lParam);
+        return Module1.OnSize(m_dvd, (uint)wParam, lParam);
     }
 
     public unsafe int OnKeyEvent(int wParam, int lParam)
     {
-        return Module1.aqc(m_dvd, (uint)wParam, lParam);
+        return Module1.OnKeyEvent(m_dvd, (uint)wParam, lParam);
     }
 
     public unsafe int OnDvdEvent(int uMessage, int wParam, int lParam)
     {
-        return Module1.aqa(m_dvd, (uint)uMessage, (uint)wParam, lParam);
+        return Module1.OnDvdEvent(m_dvd, (uint)uMessage, (uint)wParam, lParam);
     }
 
     public unsafe int OnMouseEvent(int uMessage, int wParam, int lParam)
     {
-        return Module1.aqb(m_dvd, (uint)uMessage, (uint)wParam, lParam);
+        return Module1.OnMouseEvent(m_dvd, (uint)uMessage, (uint)wParam, lParam);
     }
 
     /// <summary>
@@ -586,7 +586,7 @@ public partial class DVD : IDisposable
     /// </summary>
     public unsafe int OnClose(int uMessage, int wParam, int lParam)
     {
-        return Module1.aqs(m_dvd);
+        return Module1.OnClose(m_dvd);
     }
 
     /// <summary>

@@ -29,7 +29,7 @@ internal static unsafe class Module1
 
     public static void delete(void* block) => Marshal.FreeHGlobal((IntPtr)block);
 
-    public static CDVD* aoj(CDVD* dvd, long id, HINSTANCE__* instance, void* reserved)
+    public static CDVD* Construct(CDVD* dvd, long id, HINSTANCE__* instance, void* reserved)
     {
         DvdNavigator.Create(dvd);
         return dvd;
@@ -48,76 +48,76 @@ internal static unsafe class Module1
 
     public static string GetVideoSPDecoderName(CDVD* dvd, int index) => DvdNavigator.VideoSPDecoders[index];
 
-    public static bool aqj(CDVD* dvd, char* directory) => DvdNavigator.Of(dvd).SetDirectory(new string(directory));
+    public static bool SetDirectory(CDVD* dvd, char* directory) => DvdNavigator.Of(dvd).SetDirectory(new string(directory));
 
-    public static int aph(CDVD* dvd) => DvdNavigator.Of(dvd).Play();
+    public static int Play(CDVD* dvd) => DvdNavigator.Of(dvd).Play();
 
-    public static bool aqy(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
+    public static bool GetSPAttributes(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
 
-    public static bool aqx(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
+    public static bool GetVideoAttributes(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
 
-    public static bool aqw(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
+    public static bool GetAudioAttributes(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
 
-    public static bool aqu(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
+    public static bool GetDvdText(CDVD* dvd) => DvdNavigator.Of(dvd).HasDisc();
 
-    public static bool aqn(CDVD* dvd, tagDVD_HMSF_TIMECODE time) => DvdNavigator.Of(dvd).PlayTime(time);
+    public static bool PlayTime(CDVD* dvd, tagDVD_HMSF_TIMECODE time) => DvdNavigator.Of(dvd).PlayTime(time);
 
-    public static bool aqm(CDVD* dvd, uint title, uint chapter) => DvdNavigator.Of(dvd).PlayChapterInTitle(title, chapter);
+    public static bool PlayChapterInTitle(CDVD* dvd, uint title, uint chapter) => DvdNavigator.Of(dvd).PlayChapterInTitle(title, chapter);
 
-    public static bool aql(CDVD* dvd, uint chapter) => DvdNavigator.Of(dvd).PlayChapter(chapter);
+    public static bool PlayChapter(CDVD* dvd, uint chapter) => DvdNavigator.Of(dvd).PlayChapter(chapter);
 
-    public static bool aqk(CDVD* dvd) => DvdNavigator.Of(dvd).FrameStep();
+    public static bool FrameStep(CDVD* dvd) => DvdNavigator.Of(dvd).FrameStep();
 
-    public static bool aqh(CDVD* dvd, uint level) => DvdNavigator.Of(dvd).SetParentalLevel(level);
+    public static bool SetParentalLevel(CDVD* dvd, uint level) => DvdNavigator.Of(dvd).SetParentalLevel(level);
 
-    public static uint aqg(CDVD* dvd) => DvdNavigator.Of(dvd).GetParentalLevel();
+    public static uint GetParentalLevel(CDVD* dvd) => DvdNavigator.Of(dvd).GetParentalLevel();
 
-    public static bool apx(CDVD* dvd) => DvdNavigator.Of(dvd).RestoreBookmark();
+    public static bool RestoreBookmark(CDVD* dvd) => DvdNavigator.Of(dvd).RestoreBookmark();
 
-    public static bool apw(CDVD* dvd) => DvdNavigator.Of(dvd).SaveBookmark();
+    public static bool SaveBookmark(CDVD* dvd) => DvdNavigator.Of(dvd).SaveBookmark();
 
-    public static bool apv(CDVD* dvd, char* title) => true;
+    public static bool SetVideoWindowTitle(CDVD* dvd, char* title) => true;
 
-    public static bool apu(CDVD* dvd, bool on) => DvdNavigator.Of(dvd).HasDisc();
+    public static bool EnableCaptions(CDVD* dvd, bool on) => DvdNavigator.Of(dvd).HasDisc();
 
-    public static bool apt(CDVD* dvd) => DvdNavigator.Of(dvd).Menu(false);
+    public static bool TitleMenu(CDVD* dvd) => DvdNavigator.Of(dvd).Menu(false);
 
     /// <summary>There is no video window or renderer to switch.</summary>
-    public static bool aps(CDVD* dvd) => false;
+    public static bool ToggleFullScreen(CDVD* dvd) => false;
 
-    public static bool apr(CDVD* dvd) => DvdNavigator.Of(dvd).Menu(true);
+    public static bool RootMenu(CDVD* dvd) => DvdNavigator.Of(dvd).Menu(true);
 
-    public static bool apq(CDVD* dvd) => DvdNavigator.Of(dvd).Pause();
+    public static bool Pause(CDVD* dvd) => DvdNavigator.Of(dvd).Pause();
 
-    public static bool app(CDVD* dvd) => DvdNavigator.Of(dvd).Scan();
+    public static bool FastForward(CDVD* dvd) => DvdNavigator.Of(dvd).Scan();
 
-    public static bool apo(CDVD* dvd) => DvdNavigator.Of(dvd).Scan();
+    public static bool Rewind(CDVD* dvd) => DvdNavigator.Of(dvd).Scan();
 
-    public static bool apn(CDVD* dvd) => DvdNavigator.Of(dvd).Stop();
+    public static bool Stop(CDVD* dvd) => DvdNavigator.Of(dvd).Stop();
 
-    public static bool apm(CDVD* dvd) => DvdNavigator.Of(dvd).PrevChapter();
+    public static bool PrevChapter(CDVD* dvd) => DvdNavigator.Of(dvd).PrevChapter();
 
-    public static bool apl(CDVD* dvd) => DvdNavigator.Of(dvd).NextChapter();
+    public static bool NextChapter(CDVD* dvd) => DvdNavigator.Of(dvd).NextChapter();
 
-    public static bool aqz(CDVD* dvd) => false;
+    public static bool ToggleVMR9AndRebuildGraph(CDVD* dvd) => false;
 
     /// <summary>Menu buttons are not drawn, so a position selects or activates nothing.</summary>
-    public static void apa(CDVD* dvd, double widthRatio, double heightRatio) { }
+    public static void SelectAtPosition(CDVD* dvd, double widthRatio, double heightRatio) { }
 
-    public static void apb(CDVD* dvd, double widthRatio, double heightRatio) { }
+    public static void ActivateAtPosition(CDVD* dvd, double widthRatio, double heightRatio) { }
 
     /// <summary>The window messages have no video window to act on; 0 is the handled result.</summary>
-    public static int aqe(CDVD* dvd, uint wParam, int lParam) => 0;
+    public static int OnMouseTimer(CDVD* dvd, uint wParam, int lParam) => 0;
 
-    public static int aqf(CDVD* dvd, uint wParam, int lParam) => 0;
+    public static int OnSize(CDVD* dvd, uint wParam, int lParam) => 0;
 
-    public static int aqc(CDVD* dvd, uint wParam, int lParam) => 0;
+    public static int OnKeyEvent(CDVD* dvd, uint wParam, int lParam) => 0;
 
-    public static int aqa(CDVD* dvd, uint message, uint wParam, int lParam) => 0;
+    public static int OnDvdEvent(CDVD* dvd, uint message, uint wParam, int lParam) => 0;
 
-    public static int aqb(CDVD* dvd, uint message, uint wParam, int lParam) => 0;
+    public static int OnMouseEvent(CDVD* dvd, uint message, uint wParam, int lParam) => 0;
 
-    public static int aqs(CDVD* dvd)
+    public static int OnClose(CDVD* dvd)
     {
         DvdNavigator.Of(dvd).Stop();
         return 0;
