@@ -329,29 +329,29 @@ public partial class DVD : IDisposable
     {
         m_isDisposed = false;
         CDVD* created;
-        HINSTANCE__* moduleHandleW = Module1.GetModuleHandleW(null);
-        CDVD* ptr = (CDVD*)Module1.@new(728u);
-        // The flag is set only after construction returns, so a throw from Construct leaves it false and
+        HINSTANCE__* moduleHandle = Module1.GetModuleHandleW(null);
+        CDVD* block = (CDVD*)Module1.@new(728u);
+        // constructed is set only after construction returns, so a throw from Construct leaves it false and
         // the finally block frees the raw allocation instead of leaking it.
-        bool flag = false;
+        bool constructed = false;
         try
         {
-            if (ptr != null)
+            if (block != null)
             {
-                created = Module1.Construct(ptr, id, moduleHandleW, null);
-                flag = true;
+                created = Module1.Construct(block, id, moduleHandle, null);
+                constructed = true;
             }
             else
             {
                 created = null;
-                flag = true;
+                constructed = true;
             }
         }
         finally
         {
-            if (!flag)
+            if (!constructed)
             {
-                Module1.delete(ptr);
+                Module1.delete(block);
             }
         }
         m_dvd = created;
@@ -362,9 +362,9 @@ public partial class DVD : IDisposable
     {
         // The string is passed as a BSTR and freed as soon as the native call returns, so the native side must
         // not keep the pointer after the call.
-        IntPtr intPtr = Marshal.StringToBSTR(directory);
-        bool succeeded = Module1.SetDirectory(m_dvd, (char*)intPtr.ToPointer());
-        Marshal.FreeBSTR(intPtr);
+        IntPtr bstr = Marshal.StringToBSTR(directory);
+        bool succeeded = Module1.SetDirectory(m_dvd, (char*)bstr.ToPointer());
+        Marshal.FreeBSTR(bstr);
         // The native bool is mapped to 1 for success and 0 for failure.
         return succeeded ? 1 : 0;
     }
@@ -444,9 +444,9 @@ public partial class DVD : IDisposable
     public unsafe bool SetVideoWindowTitle(string pszTitle)
     {
         // Same BSTR lifetime rule as SetDirectory: the pointer is valid only during the native call.
-        IntPtr intPtr = Marshal.StringToBSTR(pszTitle);
-        bool result = Module1.SetVideoWindowTitle(m_dvd, (char*)intPtr.ToPointer());
-        Marshal.FreeBSTR(intPtr);
+        IntPtr bstr = Marshal.StringToBSTR(pszTitle);
+        bool result = Module1.SetVideoWindowTitle(m_dvd, (char*)bstr.ToPointer());
+        Marshal.FreeBSTR(bstr);
         return result;
     }
 
@@ -692,9 +692,9 @@ public partial class DVD : IDisposable
     }
 
     [HandleProcessCorruptedStateExceptions]
-    protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool b)
+    protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
     {
-        if (b)
+        if (disposing)
         {
             DisposeManaged();
             return;
