@@ -525,7 +525,7 @@ public partial class DVD : IDisposable
     {
         // Reads the native object's field at byte offset 640 directly. The offset must match the
         // native layout exactly, or this returns unrelated memory.
-        return *(GRAPH_STATE*)(int*)((byte*)m_dvd + 640L);
+        return *(GRAPH_STATE*)((byte*)m_dvd + 640L);
     }
 
     public unsafe uint GetTitle()
@@ -671,23 +671,19 @@ public partial class DVD : IDisposable
     /// </summary>
     public unsafe void TextureAllocated(IDirect3DDevice9* pDevice, IDirect3DTexture9* pTexture)
     {
-        IntPtr value1 = (IntPtr)pTexture;
-        IntPtr value0 = (IntPtr)pDevice;
         TextureAllocatedEvent onTextureAllocated = m_onTextureAllocated;
         if (onTextureAllocated != null)
         {
-            onTextureAllocated(value0, value1);
+            onTextureAllocated((IntPtr)pDevice, (IntPtr)pTexture);
         }
     }
 
     public unsafe void DisplayChanged(IDirect3DDevice9* pDevice, HMONITOR__* pMonitor)
     {
-        IntPtr value1 = (IntPtr)pMonitor;
-        IntPtr value0 = (IntPtr)pDevice;
         DisplayChangedEvent onDisplayChanged = m_onDisplayChanged;
         if (onDisplayChanged != null)
         {
-            onDisplayChanged(value0, value1);
+            onDisplayChanged((IntPtr)pDevice, (IntPtr)pMonitor);
         }
     }
 
