@@ -195,12 +195,12 @@ public partial class DVD : IDisposable
     }
 
     [SpecialName]
-    protected void raise_OnDvdTime(TimeCode value0)
+    protected void raise_OnDvdTime(TimeCode timeCode)
     {
         DvdTimeEvent onDvdTime = m_onDvdTime;
         if (onDvdTime != null)
         {
-            onDvdTime(value0);
+            onDvdTime(timeCode);
         }
     }
 
@@ -219,12 +219,12 @@ public partial class DVD : IDisposable
     }
 
     [SpecialName]
-    protected void raise_OnOverDvdButton([MarshalAs(UnmanagedType.U1)] bool value0)
+    protected void raise_OnOverDvdButton([MarshalAs(UnmanagedType.U1)] bool isOverButton)
     {
         OverDvdButtonEvent onOverDvdButton = m_onOverDvdButton;
         if (onOverDvdButton != null)
         {
-            onOverDvdButton(value0);
+            onOverDvdButton(isOverButton);
         }
     }
 
@@ -243,12 +243,12 @@ public partial class DVD : IDisposable
     }
 
     [SpecialName]
-    protected void raise_OnDvdError(Dvd_Error value0)
+    protected void raise_OnDvdError(Dvd_Error dvdError)
     {
         DvdErrorEvent onDvdError = m_onDvdError;
         if (onDvdError != null)
         {
-            onDvdError(value0);
+            onDvdError(dvdError);
         }
     }
 
@@ -267,12 +267,12 @@ public partial class DVD : IDisposable
     }
 
     [SpecialName]
-    protected void raise_OnTextureAllocated(IntPtr value0, IntPtr value1)
+    protected void raise_OnTextureAllocated(IntPtr pDevice, IntPtr pTexture)
     {
         TextureAllocatedEvent onTextureAllocated = m_onTextureAllocated;
         if (onTextureAllocated != null)
         {
-            onTextureAllocated(value0, value1);
+            onTextureAllocated(pDevice, pTexture);
         }
     }
 
@@ -291,12 +291,12 @@ public partial class DVD : IDisposable
     }
 
     [SpecialName]
-    protected void raise_OnDisplayChanged(IntPtr value0, IntPtr value1)
+    protected void raise_OnDisplayChanged(IntPtr pDevice, IntPtr pMonitor)
     {
         DisplayChangedEvent onDisplayChanged = m_onDisplayChanged;
         if (onDisplayChanged != null)
         {
-            onDisplayChanged(value0, value1);
+            onDisplayChanged(pDevice, pMonitor);
         }
     }
 
