@@ -55,15 +55,9 @@ namespace PrivaRo
 
         private unsafe void ReleaseNative ()
         {
-            var ptr = m_madVR;
-            void* result;
-            if (ptr != null)
+            if (m_madVR != null)
             {
-                result = CydaLor.CmadVR_Delete (ptr, 1u);
-            }
-            else
-            {
-                result = null;
+                CydaLor.CmadVR_Delete (m_madVR, 1u);
             }
         }
         #endregion
@@ -84,9 +78,7 @@ namespace PrivaRo
 
         public unsafe void SetDevice (IDirect3DDevice9* pDevice)
         {
-            var value0 = (IntPtr)pDevice;
-
-            raise_OnSetDevice (value0);
+            raise_OnSetDevice ((IntPtr)pDevice);
         }
 
         /// <summary>
