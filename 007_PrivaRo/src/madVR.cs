@@ -85,9 +85,9 @@ namespace PrivaRo
         /// Dispose() passes true, which guards against repeats. False releases the native renderer
         /// without touching the flag.
         /// </summary>
-        protected virtual void Dispose ([MarshalAs (UnmanagedType.U1)] bool value0)
+        protected virtual void Dispose ([MarshalAs (UnmanagedType.U1)] bool disposing)
         {
-            if (value0)
+            if (disposing)
             {
                 DisposeManaged ();
             }
@@ -114,13 +114,13 @@ namespace PrivaRo
 
         public event SetDeviceEvent OnSetDevice;
 
-        protected void raise_OnSetDevice (IntPtr value0)
+        protected void raise_OnSetDevice (IntPtr pDevice)
         {
             // Copying to a local means a subscriber removed on another thread cannot turn the
             // invocation null between the check and the call.
             var handler = OnSetDevice;
             if (handler != null)
-                handler (value0);
+                handler (pDevice);
         }
 
         [UnmanagedFunctionPointer (CallingConvention.Cdecl)]
@@ -132,11 +132,11 @@ namespace PrivaRo
 
         public event ClearBackgroundEvent OnClearBackground;
 
-        protected void raise_OnClearBackground (string value0, long value1, Rect value2, Rect value3)
+        protected void raise_OnClearBackground (string name, long frameStart, Rect fullOutputRect, Rect activeVideoRect)
         {
             var handler = OnClearBackground;
             if (handler != null)
-                handler (value0, value1, value2, value3);
+                handler (name, frameStart, fullOutputRect, activeVideoRect);
         }
 
         /// <summary>
@@ -152,11 +152,11 @@ namespace PrivaRo
 
         public event RenderOsdEvent OnRenderOsd;
 
-        protected void raise_OnRenderOsd (string value0, long value1, Rect value2, Rect value3)
+        protected void raise_OnRenderOsd (string name, long frameStart, Rect fullOutputRect, Rect activeVideoRect)
         {
             var handler = OnRenderOsd;
             if (handler != null)
-                handler (value0, value1, value2, value3);
+                handler (name, frameStart, fullOutputRect, activeVideoRect);
         }
 
         [UnmanagedFunctionPointer (CallingConvention.Cdecl)]
