@@ -194,19 +194,18 @@ Public Class inireadernet
 
             If UBound(INI) < 0 Then Return defVal
 
-            Dim tmpS2 As String
-            Dim tmpS3 As String
+            Dim header As String
             Dim pos As Integer = -1
-            Dim ret2 As String
-            Dim key2 As String
+            Dim value As String
+            Dim keyPrefix As String
 
             Dim i As Integer
             Dim j As Integer
 
             section = section.Trim.ToLower
-            tmpS3 = "[" & section & "]"
+            header = "[" & section & "]"
             For i = 0 To Sections.Count - 1
-                If tmpS3 = Sections.Item(i).ToString Then
+                If header = Sections.Item(i).ToString Then
                     pos = SectionsSeek(i)
                     Exit For
                 End If
@@ -218,20 +217,20 @@ Public Class inireadernet
             End If
 
             key = key.Trim.ToLower
-            key2 = key & "="
+            keyPrefix = key & "="
 
             ' i still indexes the matched section here. Because the sentinel is always the last
             ' entry, i + 1 is in range whenever pos was set. The scan stops before the next header.
             For j = pos To SectionsSeek(i + 1) - 2
                 ' The key is only trimmed and lowercased, while INI2 has inner spaces removed, so
                 ' a key passed with inner spaces never matches.
-                If INI2(j).IndexOf(key2) = 0 Then
+                If INI2(j).IndexOf(keyPrefix) = 0 Then
 
                     ' The value comes from the original line, taking everything after the first
                     ' "=". Later "=" characters stay in the value, so "Path = a=b" gives "a=b".
-                    ret2 = Me.RemoveDoubleQuotes(Mid$(INI(j), InStr(INI(j), "=") + 1).Trim)
+                    value = Me.RemoveDoubleQuotes(Mid$(INI(j), InStr(INI(j), "=") + 1).Trim)
                     Me.Dispose()
-                    Return ret2
+                    Return value
                 End If
             Next
 
@@ -242,17 +241,17 @@ Public Class inireadernet
 
             If UBound(INI) < 0 Then Return defVal
 
-            Dim tmpS2 As String
-            Dim tmpS3 As String
+            Dim header As String
+            Dim keyPrefix As String
             Dim pos As Integer = -1
 
             Dim i As Integer
             Dim j As Integer
 
             section = (" " & section).Trim.ToLower
-            tmpS3 = "[" & section & "]"
+            header = "[" & section & "]"
             For i = 0 To Sections.Count - 1
-                If tmpS3 = Sections.Item(i).ToString Then
+                If header = Sections.Item(i).ToString Then
                     pos = SectionsSeek(i)
                     Exit For
                 End If
@@ -261,9 +260,9 @@ Public Class inireadernet
             If pos = -1 Then Return defVal
 
             key = key.Trim.ToLower
-            tmpS2 = key & "="
+            keyPrefix = key & "="
             For j = pos To SectionsSeek(i + 1) - 2
-                If INI2(j).IndexOf(tmpS2) = 0 Then
+                If INI2(j).IndexOf(keyPrefix) = 0 Then
                     Return Me.RemoveDoubleQuotes(Mid$(INI(j), InStr(INI(j), "=") + 1).Trim)
                 End If
             Next
@@ -296,11 +295,11 @@ Public Class inireadernet
     ''' </summary>
     ''' <param name="section"></param>
     ''' <param name="key"></param>
-    ''' <param name="defVal"></param>
+    ''' <param name="value"></param>
     ''' <returns></returns>
     Public Function WriteString(ByVal section As String, _
                                 ByVal key As String, _
-                                ByVal defVal As String) As Boolean
+                                ByVal value As String) As Boolean
         ' Nothing in this class sets Locked. These loops only poll every 5 ms while a caller holds
         ' it True.
         Do While Me.Locked = True
@@ -334,7 +333,7 @@ Public Class inireadernet
         ' case and spacing. INI2 stays valid because the key part does not change.
         For keyLine = line To SectionsSeek(i + 1) - 2
             If InStr(INI2(keyLine), key & "=") = 1 Then
-                INI(keyLine) = key & "=" & defVal
+                INI(keyLine) = key & "=" & value
                 Me.Modified = True
                 Return True
             End If
@@ -355,7 +354,7 @@ Public Class inireadernet
                 ' an empty last element, so the key lands before that empty element.
                 If i = UBound(INI, 1) Or (Left(INI2(i), 1) = "[" And Right(INI2(i), 1) = "]") Then
                     added = True
-                    str(j) = key & "=" & defVal
+                    str(j) = key & "=" & value
                     j += 1
                     str(j) = INI(i)
                 Else
@@ -403,9 +402,9 @@ Public Class inireadernet
     ''' <param name="key"></param>
     ''' <param name="defVal"></param>
     ''' <returns></returns>
-    Public Function ReadStringLongManuall_(ByVal section As String, _
-                                           ByVal key As String, _
-                                           ByVal defVal As String) As String
+    Public Function ReadStringFromFile(ByVal section As String, _
+                                      ByVal key As String, _
+                                      ByVal defVal As String) As String
         Dim fileContent As String
         Dim linesInFile() As String
 
@@ -786,8 +785,8 @@ Public Class inireadernet
     Public Function GetIniAsString() As String
         Dim fromLine As Integer
         Dim toLine As Integer
-        Dim tmpS2 As String
-        Dim tmpS3 As String
+        Dim sectionHeader As String
+        Dim lowerHeader As String
 
         Dim str As New StringBuilder
 
@@ -795,16 +794,16 @@ Public Class inireadernet
         ' merely contains one of these words, such as "[mycache]", is also left out. Headers come
         ' out lowercase because Sections stores them that way.
         For i As Integer = 0 To Sections.Count - 2
-            tmpS2 = Me.Sections.Item(i)
-            tmpS3 = tmpS2.ToLower
-            If tmpS3.Contains("plugin_") Then Continue For
-            If tmpS3.Contains("internal") Then Continue For
-            If tmpS3.Contains("listtype_") Then Continue For
-            If tmpS3.Contains("list_type") Then Continue For
-            If tmpS3.Contains("setupwizard") Then Continue For
-            If tmpS3.Contains("setup_wizard") Then Continue For
-            If tmpS3.Contains("list_") Then Continue For
-            If tmpS3.Contains("cache") Then Continue For
+            sectionHeader = Me.Sections.Item(i)
+            lowerHeader = sectionHeader.ToLower
+            If lowerHeader.Contains("plugin_") Then Continue For
+            If lowerHeader.Contains("internal") Then Continue For
+            If lowerHeader.Contains("listtype_") Then Continue For
+            If lowerHeader.Contains("list_type") Then Continue For
+            If lowerHeader.Contains("setupwizard") Then Continue For
+            If lowerHeader.Contains("setup_wizard") Then Continue For
+            If lowerHeader.Contains("list_") Then Continue For
+            If lowerHeader.Contains("cache") Then Continue For
 
             fromLine = SectionsSeek(i)
             If i < Sections.Count - 2 Then
@@ -814,7 +813,7 @@ Public Class inireadernet
                 toLine = UBound(INI2)
             End If
 
-            str.Append(tmpS2 & vbCrLf)
+            str.Append(sectionHeader & vbCrLf)
             For j As Integer = fromLine To toLine
                 ' Only key lines are copied; comments and any line without "=" after its first
                 ' character are dropped.
