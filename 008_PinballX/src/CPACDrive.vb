@@ -38,9 +38,9 @@ Class CPACDrive
         m_pacDrive.Shutdown()
     End Sub
 
-    Public Sub SetSingleLEDState(id As Integer, port As Integer, state__1 As Boolean)
+    Public Sub SetSingleLEDState(id As Integer, port As Integer, isOn As Boolean)
         If port > 15 Then Exit Sub
-        State(id)(port) = state__1
+        State(id)(port) = isOn
         SetLEDState(id, State(id))
     End Sub
 
@@ -53,9 +53,9 @@ Class CPACDrive
     ''' <summary>
     ''' Only changes the buffer; SetLEDStateCommit sends it.
     ''' </summary>
-    Public Sub SetSingleLEDStateBuffer(id As Integer, port As Integer, state__1 As Boolean)
+    Public Sub SetSingleLEDStateBuffer(id As Integer, port As Integer, isOn As Boolean)
         If port > 15 Then Exit Sub
-        State(id)(port) = state__1
+        State(id)(port) = isOn
     End Sub
 
     Public Sub SetLEDStateAll(state As Boolean)
@@ -69,15 +69,15 @@ Class CPACDrive
     ''' output is disabled nothing happens; otherwise the buffer is updated, but only ids below
     ''' NumDevices reach the board.
     ''' </summary>
-    Public Sub SetLEDState(id As Integer, state__1() As Boolean)
+    Public Sub SetLEDState(id As Integer, portStates() As Boolean)
         If Not Enabled Then Exit Sub
 
         Dim values As UShort = 0
 
-        For x As Integer = 0 To state__1.Length - 1
+        For x As Integer = 0 To portStates.Length - 1
             If x = 16 Then Exit For
-            If state__1(x) = True Then values = values Or CUShort(1 << x)
-            State(id)(x) = state__1(x)
+            If portStates(x) = True Then values = values Or CUShort(1 << x)
+            State(id)(x) = portStates(x)
         Next
 
         If id < NumDevices Then

@@ -106,9 +106,9 @@ Public Class Plugin
 
         ' Highest accepted port is 31, or 15 as soon as any PacDrive device is present. That limit
         ' then applies to every device, so with a PacDrive attached "0;7;20" keeps only 0 and 7.
-        Dim nMinPchip As Integer = 31
+        Dim MaxPort As Integer = 31
         If PDrive.NumDevices > 0 Then
-            nMinPchip = 15
+            MaxPort = 15
         End If
 
         Dim CommandType As Integer
@@ -152,7 +152,7 @@ Public Class Plugin
 
                 End Try
 
-                If CPort >= 0 AndAlso CPort <= nMinPchip Then
+                If CPort >= 0 AndAlso CPort <= MaxPort Then
                     ReDim Preserve LEDCommandArr(UBound(LEDCommandArr)).Ports(UBound(LEDCommandArr(UBound(LEDCommandArr)).Ports) + 1)
                     LEDCommandArr(UBound(LEDCommandArr)).Ports(UBound(LEDCommandArr(UBound(LEDCommandArr)).Ports)) = CPort
                 End If
