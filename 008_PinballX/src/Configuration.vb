@@ -121,7 +121,6 @@ Public Class Configuration
             UC = Nothing
         Next
 
-        Dim Height As Integer = 31
         Dim Top As Integer = 0
         For i As Integer = 1 To 50
             Dim CMD As Integer = _Plugin.Ini.ReadInteger(Section & "_" & i.ToString, "CMD", -1)
@@ -176,8 +175,7 @@ Public Class Configuration
     End Sub
 
     Private Sub CMDAddCMD_Click(sender As System.Object, e As System.EventArgs) Handles CMDAddCMD.Click
-        Dim p = Panel1.AutoScrollPosition
-        Dim Top As Integer = p.Y
+        Dim Top As Integer = Panel1.AutoScrollPosition.Y
         For Each c As UC_CMD In Panel1.Controls
             c.Top = Top
             Top = Top + c.Height
