@@ -11,7 +11,7 @@ Public Class Form1
 
     Private Shared PosX As Integer
     Private Shared PosY As Integer
-    Private Shared Hide As Boolean
+    Private Shared Hidden As Boolean
     Private Shared UseRealDMDSize As Boolean
 
     Private Shared Table As String
@@ -21,15 +21,15 @@ Public Class Form1
         InitializeComponent()
         ' In VB, Nothing compares equal to "", so a path that was never set skips the backglass.
         If TablePath <> "" Then
-            Dim B2S As New cb2s(0, "", Table, TablePath, Hide, PosX, PosY)
+            Dim B2S As New cb2s(0, "", Table, TablePath, Hidden, PosX, PosY)
 
-            Dim CW As New Integer
-            CW = 0
+            Dim Passes As Integer
+            Passes = 0
 
             ' An empty ROM means backglass-only mode. The form stays alive, hidden, until it is
             ' closed.
             If ROM <> "" Then
-                Dim Game As New VPinMAME(0, ROM, Hide, PosX, PosY, False)
+                Dim Game As New VPinMAME(0, ROM, Hidden, PosX, PosY, False)
                 ' The switches are set again on every pass, so they stay held for the whole game.
                 While Game.IsControllerRunning = True
 
@@ -44,8 +44,8 @@ Public Class Form1
 
                     ' The first 500 passes poll every 12 ms, about 6 s (500 × 12 ms), and after
                     ' that every 20 ms.
-                    If CW < 500 Then
-                        CW += 1
+                    If Passes < 500 Then
+                        Passes += 1
                         Thread.Sleep(12)
                     Else
                         Thread.Sleep(20)
@@ -94,10 +94,10 @@ Public Class Form1
                 System.Windows.Forms.Application.DoEvents()
             End If
 
-            Dim Game As New VPinMAME(0, ROM, Hide, PosX, PosY, UseRealDMDSize)
+            Dim Game As New VPinMAME(0, ROM, Hidden, PosX, PosY, UseRealDMDSize)
 
-            Dim CW As New Integer
-            CW = 0
+            Dim Passes As Integer
+            Passes = 0
             While Game.IsControllerRunning = True
 
                 If Not Game.LastRom.Contains("cw_") Then
@@ -108,8 +108,8 @@ Public Class Form1
                     Game.controller.Switch(82) = True
                 End If
 
-                If CW < 500 Then
-                    CW += 1
+                If Passes < 500 Then
+                    Passes += 1
                     Thread.Sleep(12)
                 Else
                     Thread.Sleep(20)
@@ -133,7 +133,7 @@ Public Class Form1
                 PosX = CmdArgs(1)
                 PosY = CmdArgs(2)
 
-                Hide = CmdArgs(3)
+                Hidden = CmdArgs(3)
 
                 ' With exactly five arguments the fifth is the DMD size flag. With six or more,
                 ' the fifth is the table file and the sixth its path, so the flag can't be
