@@ -47,7 +47,7 @@ namespace SetupWizard
                 // Slot lines are numbered from 1 to match the section names "Emulator_1" through
                 // "Emulator_255". A slot with no StartPageName still gets a line, so the position
                 // in the list stays equal to the slot number minus one.
-                for (int count = 0; count < 255; count++)
+                for (int count = 0; count < NumberOfEmulators; count++)
                 {
                     systemList.Add((count + 1).ToString() + ": " + Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read("Emulator_" + (count + 1).ToString(), "StartPageName"));
                 }
@@ -60,7 +60,7 @@ namespace SetupWizard
         {
             // Deletes every key in Emulator_1 through Emulator_255, but leaves the section names
             // in place.
-            for (int count = 0; count < 255; count++)
+            for (int count = 0; count < NumberOfEmulators; count++)
             {
                 string systemSection = string.Format("Emulator_{0}", count + 1);
                 List<string> keyList = null;
@@ -79,7 +79,7 @@ namespace SetupWizard
 
             // Each fixed-size list below keeps one line per slot, empty or not, so a list index
             // plus 1 always equals the slot number used in the INI key.
-            for (int count = 0; count < 30; count++)
+            for (int count = 0; count < NumberOfGroups; count++)
             {
                 emulatorList.Add((count + 1).ToString()  + ": " + Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read("EmulatorGroup_" + (count + 1).ToString(), "StartPageName"));
             }

@@ -365,7 +365,7 @@ namespace SetupWizard
             {
                 // Classic mode always shows 255 rows, one per Emulator_N slot, including empty
                 // ones.
-                itemArray = new ListViewItem[255]; 
+                itemArray = new ListViewItem[RalveRix.NumberOfEmulators]; 
             }
             m_lvwDestSystemProfiles.Items.Clear();
             for (int i = 0; i < itemArray.Length; i++)
@@ -787,11 +787,11 @@ namespace SetupWizard
             {
                 // Classic mode has a fixed 255 slots, Emulator_1 to Emulator_255, matching the 255
                 // rows shown.
-                int[] srcArray = new int[255];
-                int[] destArray = new int[255];
-                List<SystemProfileSortIndex> systemProfileSortIndexList = new List<SystemProfileSortIndex>(255);
-                List<IniKeyNode>[] keyValueArray = new List<IniKeyNode>[255];
-                for (int i = 0; i < 255; i++)
+                int[] srcArray = new int[RalveRix.NumberOfEmulators];
+                int[] destArray = new int[RalveRix.NumberOfEmulators];
+                List<SystemProfileSortIndex> systemProfileSortIndexList = new List<SystemProfileSortIndex>(RalveRix.NumberOfEmulators);
+                List<IniKeyNode>[] keyValueArray = new List<IniKeyNode>[RalveRix.NumberOfEmulators];
+                for (int i = 0; i < RalveRix.NumberOfEmulators; i++)
                 {
                     string emuSection = string.Format(@"Emulator_{0}", i + 1);
                     string text = null;
@@ -1155,7 +1155,7 @@ namespace SetupWizard
             // Groups are EmulatorGroup_1 to EmulatorGroup_30. Each "Emulators" value is a
             // ';'-separated list of 1-based emulator numbers. Groups without that key are left
             // alone.
-            for (int i = 0; i < 30; i++)
+            for (int i = 0; i < RalveRix.NumberOfGroups; i++)
             {
                 string emuGroupSection = string.Format(@"EmulatorGroup_{0}", i + 1);
                 string emuIndex = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read(emuGroupSection, @"Emulators");

@@ -144,7 +144,7 @@ namespace SetupWizard
 	          // The log is cleared on every start, so it only ever holds the current run. FileName
 	          // must be assigned before this call.
 	          LogFile.ClearLog();
-            LogFile.WriteLine(String.Format("Setup Wizard {0}", "3.1.5"));
+            LogFile.WriteLine(String.Format("Setup Wizard {0}", MySettings.Options.Version));
 
             // RepositoryListXml lives in TempFolder, so the folder has to exist before the
             // download in frmMain_Load writes to it.
@@ -349,8 +349,8 @@ namespace SetupWizard
             TopMost = false;
 
             // Change title bar of form
-            this.Text = this.Text.Replace("[APPNAME]", "RalveRix");
-            this.Text = this.Text.Replace("[VERSION]", "3.1.5");
+            this.Text = this.Text.Replace("[APPNAME]", MySettings.Options.AppName);
+            this.Text = this.Text.Replace("[VERSION]", MySettings.Options.Version);
 
             // Setup Globals
             Globals.LeftPanel = pnlLeft;
