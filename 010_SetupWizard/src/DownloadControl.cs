@@ -99,7 +99,7 @@ namespace SetupWizard
 
             string text = string.Format("No {0}s available!", buttonText.ToLower());
             Size sizeSmall = FormControls.GetDefaultTextSize(Dorsarix.FrontEnd.Globals.MainForm, "Select All", Settings.SetupWizard.FontSize);
-            Size sizeSmall1 = FormControls.GetDefaultTextSize(Dorsarix.FrontEnd.Globals.MainForm, "Clear All", Settings.SetupWizard.FontSize);
+            Size sizeClearAll = FormControls.GetDefaultTextSize(Dorsarix.FrontEnd.Globals.MainForm, "Clear All", Settings.SetupWizard.FontSize);
             Size sizeMedium = FormControls.GetDefaultTextSize(Dorsarix.FrontEnd.Globals.MainForm, buttonText, Settings.SetupWizard.FontSize);
             Size sizeLarge = FormControls.GetDefaultTextSize(Dorsarix.FrontEnd.Globals.MainForm, text, Settings.SetupWizard.FontSize);
 
@@ -107,18 +107,18 @@ namespace SetupWizard
             // skips adding the path label, text box and browse button.
             if (m_repoList.Count == 0)
             {
-                Label label1 = new Label();
-                label1.SuspendLayout();
-                label1.Font = new Font("Verdana", 8f * Settings.SetupWizard.FontSize, FontStyle.Regular, GraphicsUnit.Point);
-                label1.ForeColor = MySettings.SetupWizard.TextColor;
-                label1.Location = new Point(8, top + 16);
-                label1.Name = "NoDownloadsLabel";
-                label1.Size = new Size(width - 17, sizeLarge.Height);
-                label1.Text = text;
-                label1.TextAlign = ContentAlignment.TopLeft;
-                label1.Anchor = (AnchorStyles.Top | AnchorStyles.Left);
-                label1.ResumeLayout();
-                Globals.MainPanel.Controls.Add(label1);
+                Label noDownloadsLabel = new Label();
+                noDownloadsLabel.SuspendLayout();
+                noDownloadsLabel.Font = new Font("Verdana", 8f * Settings.SetupWizard.FontSize, FontStyle.Regular, GraphicsUnit.Point);
+                noDownloadsLabel.ForeColor = MySettings.SetupWizard.TextColor;
+                noDownloadsLabel.Location = new Point(8, top + 16);
+                noDownloadsLabel.Name = "NoDownloadsLabel";
+                noDownloadsLabel.Size = new Size(width - 17, sizeLarge.Height);
+                noDownloadsLabel.Text = text;
+                noDownloadsLabel.TextAlign = ContentAlignment.TopLeft;
+                noDownloadsLabel.Anchor = (AnchorStyles.Top | AnchorStyles.Left);
+                noDownloadsLabel.ResumeLayout();
+                Globals.MainPanel.Controls.Add(noDownloadsLabel);
                 return;
             }
             else
@@ -175,7 +175,7 @@ namespace SetupWizard
                 this.m_butClearAll.FlatStyle = FlatStyle.System;
                 this.m_butClearAll.Location = new Point(16 + m_butSelectAll.Width + 8, m_lvwFileList.Top + m_lvwFileList.Height + 8);
                 this.m_butClearAll.Name = "butClearAll";
-                this.m_butClearAll.Size = new Size(sizeSmall1.Width, sizeSmall1.Height);
+                this.m_butClearAll.Size = new Size(sizeClearAll.Width, sizeClearAll.Height);
                 this.m_butClearAll.Text = "Clear All";
                 this.m_butClearAll.Click += new EventHandler(this.butClearAll_Click);
 
@@ -422,14 +422,14 @@ namespace SetupWizard
                         // named from the profile's working path.
                         fileNode.ExtractionFolder = Path.Combine(m_destinationFolder, fileNode.Folder);
 
-                        DownloadFileNode ymlFileNode = null;
+                        DownloadFileNode databaseFileNode = null;
                         // The emulator's profile database is queued ahead of the emulator itself.
                         // If none is found the emulator still downloads.
-                        if (!GXRepoAPI.TryGetDatabaseDownloadFileNode(repoDownloadNode.Id, Settings.Folders.SystemProfiles, out ymlFileNode))
+                        if (!GXRepoAPI.TryGetDatabaseDownloadFileNode(repoDownloadNode.Id, Settings.Folders.SystemProfiles, out databaseFileNode))
                         {
                             break;
                         }
-                        downloadFileNodeList.Add(ymlFileNode);
+                        downloadFileNodeList.Add(databaseFileNode);
                         break;
                     case "Databases":
                         if (!GXRepoAPI.TryCheckLogin(false))

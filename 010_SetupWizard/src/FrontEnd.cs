@@ -51,17 +51,17 @@ namespace SetupWizard
 		{
 			// The progress state must be the same dictionary passed in args, carrying the form
 			// under [FORM_PROCESSING].
-			Dictionary<string, object> d = (Dictionary<string, object>)e.UserState;
-			Control c = (Control)d["[CONTROL]"];
-			string textMessage = (string)d["[TEXT_MESSAGE]"];
-			frmProcessing frmProcessing = (frmProcessing)d["[FORM_PROCESSING]"];
+			Dictionary<string, object> variableDictionary = (Dictionary<string, object>)e.UserState;
+			Control control = (Control)variableDictionary["[CONTROL]"];
+			string textMessage = (string)variableDictionary["[TEXT_MESSAGE]"];
+			frmProcessing frmProcessing = (frmProcessing)variableDictionary["[FORM_PROCESSING]"];
 			frmProcessing.UpdateProgressBar(e.ProgressPercentage, textMessage);
 		}
 
-		private static void OnLoadMAMEDataCompleted(object sender, RunWorkerCompletedEventArgs e, Dictionary<string, object> d)
+		private static void OnLoadMAMEDataCompleted(object sender, RunWorkerCompletedEventArgs e, Dictionary<string, object> variableDictionary)
 		{
-			Control c = (Control)d["[CONTROL]"];
-			frmProcessing frmProcessing = (frmProcessing)d["[FORM_PROCESSING]"];
+			Control control = (Control)variableDictionary["[CONTROL]"];
+			frmProcessing frmProcessing = (frmProcessing)variableDictionary["[FORM_PROCESSING]"];
 			frmProcessing.Close();
 			Globals.MainForm.Cursor = Cursors.Default;
 			if (e.Error != null)

@@ -1166,13 +1166,13 @@ namespace SetupWizard
          if (loaded)
          {
             // save all changed values of the previous selection
-            foreach (XmlSetting xmlSetting2 in m_xmlSection.XmlSettingList)
+            foreach (XmlSetting xmlSetting in m_xmlSection.XmlSettingList)
             {
-               if (xmlSetting2 != comboBox.Tag && xmlSetting2.IniValueChanged())
+               if (xmlSetting != comboBox.Tag && xmlSetting.IniValueChanged())
                {
                   // Every changed value goes to the RalveRix INI file here, even for input sections,
                   // unlike SaveIniValues.
-                  Dorsarix.FrontEnd.Globals.RalveRixIniFile.Write(xmlSetting2.IniSection, xmlSetting2.IniName, xmlSetting2.IniValue);
+                  Dorsarix.FrontEnd.Globals.RalveRixIniFile.Write(xmlSetting.IniSection, xmlSetting.IniName, xmlSetting.IniValue);
                }
             }
          }

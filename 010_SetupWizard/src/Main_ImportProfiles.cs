@@ -107,7 +107,7 @@ namespace SetupWizard
                 }
 
                 // Get a temporary system profile
-                SystemProfile tempSystemProfile = systemProfileList[i];
+                SystemProfile systemProfile = systemProfileList[i];
                 int selectedIndex;
 
                 // Check the wizard type
@@ -115,17 +115,17 @@ namespace SetupWizard
                 {
                     // This wizard type adds the profile directly without the ini slot handling
                     // below.
-                    SystemProfileDialog.AddSystemProfile(tempSystemProfile, false, false, false);
+                    SystemProfileDialog.AddSystemProfile(systemProfile, false, false, false);
                 }
                 else
                 {
                     selectedIndex = 0;
 
                     // Does it exist?
-                    if (SystemProfileManager.SystemProfileExists(Globals.RalveRixIniFile, tempSystemProfile, ref selectedIndex))
+                    if (SystemProfileManager.SystemProfileExists(Globals.RalveRixIniFile, systemProfile, ref selectedIndex))
                     {
                         // Ask to overwrite; No skips only this profile
-                        if ((DialogResult)control.Invoke(new Func<DialogResult>(() => MessageBox.Show(frmProcessing, String.Format("The {0} Profile Already Exists\nOverwrite?", tempSystemProfile.Name), "Overwrite", MessageBoxButtons.YesNo))) != DialogResult.Yes)
+                        if ((DialogResult)control.Invoke(new Func<DialogResult>(() => MessageBox.Show(frmProcessing, String.Format("The {0} Profile Already Exists\nOverwrite?", systemProfile.Name), "Overwrite", MessageBoxButtons.YesNo))) != DialogResult.Yes)
                         {
                             continue;
                         }
@@ -136,13 +136,13 @@ namespace SetupWizard
 
                     // Add more profiles if needed and make the profile file
                     selectedIndex = SystemProfileManager.GetEmptySystemProfileSlot(Globals.RalveRixIniFile);
-                    string profileFile = Path.Combine(Settings.Folders.SystemProfiles, tempSystemProfile.Name + ".ini");
+                    string profileFile = Path.Combine(Settings.Folders.SystemProfiles, systemProfile.Name + ".ini");
                     SystemProfileDialog.AddSystemProfile(Globals.RalveRixIniFile, selectedIndex, profileFile, false, false, false);
                 }
 
                 // Update the progress bar
                 int progressValue = (int)((float)i / (float)systemProfileList.Count * 100.0f);
-                if (!TryUpdateProgress(backgroundWorker, variableDictionary, progressValue, String.Format("Processing {0}", tempSystemProfile.Name)))
+                if (!TryUpdateProgress(backgroundWorker, variableDictionary, progressValue, String.Format("Processing {0}", systemProfile.Name)))
                 {
                     return;
                 }

@@ -66,9 +66,9 @@ namespace SetupWizard
                 List<string> keyList = null;
                 Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryGetKeyList(systemSection, ref keyList);
                 // The key list is used without checking the result of TryGetKeyList.
-                for (int count2 = 0; count2 < keyList.Count; count2++)
+                for (int keyIndex = 0; keyIndex < keyList.Count; keyIndex++)
                 {
-                    Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryDeleteKey(systemSection, keyList[count2]);
+                    Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryDeleteKey(systemSection, keyList[keyIndex]);
                 }
             }
         }
@@ -378,16 +378,16 @@ namespace SetupWizard
             // Rows are sized to the download count before filling, so an empty result gives a
             // zero-length array, not null.
             columnArray = new string[downloadList.Count][];
-            for (int count2 = 0; count2 < downloadList.Count; count2++)
+            for (int index = 0; index < downloadList.Count; index++)
             {
-                string id = downloadList[count2].Id;
-                string name = downloadList[count2].Name;
-                string version = downloadList[count2].Version;
-                string author = downloadList[count2].Author;
-                string category = downloadList[count2].Category;
-                string description = StringTools.StripHTML(downloadList[count2].Description);
+                string id = downloadList[index].Id;
+                string name = downloadList[index].Name;
+                string version = downloadList[index].Version;
+                string author = downloadList[index].Author;
+                string category = downloadList[index].Category;
+                string description = StringTools.StripHTML(downloadList[index].Description);
                 RepoNode repoNode = new RepoNode(id, name, null, null, version, author, category, description);
-                columnArray[count2] = new string[] { "", name, version, author, description };
+                columnArray[index] = new string[] { "", name, version, author, description };
                 repoList.Add(repoNode);
             }
             return true;
@@ -402,16 +402,16 @@ namespace SetupWizard
             List<RepoDownloadNode> downloadList = GXRepoAPI.GetUpdatedList(filterText);
 
             columnArray = new string[downloadList.Count][];
-            for (int count2 = 0; count2 < downloadList.Count; count2++)
+            for (int index = 0; index < downloadList.Count; index++)
             {
-                string id = downloadList[count2].Id;
-                string name = downloadList[count2].Name;
-                string version = downloadList[count2].Version;
-                string author = downloadList[count2].Author;
-                string category = downloadList[count2].Category;
-                string description = StringTools.StripHTML(downloadList[count2].Description);
+                string id = downloadList[index].Id;
+                string name = downloadList[index].Name;
+                string version = downloadList[index].Version;
+                string author = downloadList[index].Author;
+                string category = downloadList[index].Category;
+                string description = StringTools.StripHTML(downloadList[index].Description);
                 RepoNode repoNode = new RepoNode(id, name, null, null, version, author, category, description);
-                columnArray[count2] = new string[] { "", name, version, author, category, description };
+                columnArray[index] = new string[] { "", name, version, author, category, description };
                 repoList.Add(repoNode);
             }
             return true;
@@ -420,7 +420,6 @@ namespace SetupWizard
         public static string[] GetCustomBackArray()
         {
             List<string> result = new List<string>();
-            string themeName = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read("General", "Theme");
             string themePath = RalveRix.GetThemeMediaFolder();
             List<string> mediaList = FileIO.GetFileNameList(themePath, "*.png");
             // As with the other lists, the first entry is empty to mean no custom background.
@@ -435,7 +434,6 @@ namespace SetupWizard
         public static string[] GetLogoArray()
         {
             List<string> result = new List<string>();
-            string themeName = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read("General", "Theme");
             string themePath = RalveRix.GetThemeMediaFolder();
             string mediaPath = Path.Combine(themePath, @"LOGOS");
             result.Add(@"");
@@ -624,13 +622,13 @@ namespace SetupWizard
                 // "Name_" plus index + 1 while the section is left alone.
                 if (iniKey.LastIndexOf("_") != -1)
                 {
-                    int pos2 = iniKey.LastIndexOf("_");
-                    int length2 = iniKey.Length;
-                    string section2 = iniKey.Substring(0, pos2 + 1);
-                    string number2 = iniKey.Substring(pos2 + 1, length2 - pos2 - 1);
-                    if (number2 == string.Empty || StringTools.IsInteger(number2))
+                    int keyPos = iniKey.LastIndexOf("_");
+                    int keyLength = iniKey.Length;
+                    string keyPrefix = iniKey.Substring(0, keyPos + 1);
+                    string keyNumber = iniKey.Substring(keyPos + 1, keyLength - keyPos - 1);
+                    if (keyNumber == string.Empty || StringTools.IsInteger(keyNumber))
                     {
-                        setting.IniName = section2 + (index + 1).ToString();
+                        setting.IniName = keyPrefix + (index + 1).ToString();
                     }
                 }
             }

@@ -1158,21 +1158,21 @@ namespace SetupWizard
             for (int i = 0; i < RalveRix.NumberOfGroups; i++)
             {
                 string emuGroupSection = string.Format(@"EmulatorGroup_{0}", i + 1);
-                string emuIndex = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read(emuGroupSection, @"Emulators");
-                if (emuIndex != null)
+                string emulators = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read(emuGroupSection, @"Emulators");
+                if (emulators != null)
                 {
-                    string[] emuArray = emuIndex.Split(new char[] { ';' });
+                    string[] emuArray = emulators.Split(new char[] { ';' });
                     for (int j = 0; j < emuArray.Length; j++)
                     {
-                        int num = StringTools.FromString<int>(emuArray[j]);
-                        if (num == srcNumber)
+                        int emuNumber = StringTools.FromString<int>(emuArray[j]);
+                        if (emuNumber == srcNumber)
                         {
                             emuArray[j] = destNumber.ToString();
                         }
                     }
                     // The list is rejoined and written back even when no entry matched.
-                    emuIndex = string.Join(";", emuArray);
-                    Dorsarix.FrontEnd.Globals.RalveRixIniFile.Write(emuGroupSection, @"Emulators", emuIndex);
+                    emulators = string.Join(";", emuArray);
+                    Dorsarix.FrontEnd.Globals.RalveRixIniFile.Write(emuGroupSection, @"Emulators", emulators);
                 }
             }
         }

@@ -26,22 +26,22 @@ namespace SetupWizard
             Control_EventHandler = new EventHandler(Control_SelectedItemChanged);
             // Folder names are compared with this value ignoring case, so the combo box starts on
             // the installed folder's own spelling. With no match, matchItem stays null.
-            string cTheme = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read("General", "Theme");
+            string currentTheme = Dorsarix.FrontEnd.Globals.RalveRixIniFile.Read("General", "Theme");
             List<string> propertyList = new List<string>();
             string matchItem = null;
 
-            DirectoryInfo di1 = new DirectoryInfo(Path.Combine(Application.StartupPath, "THEMES"));
+            DirectoryInfo themesFolder = new DirectoryInfo(Path.Combine(Application.StartupPath, "THEMES"));
             // Any failure while listing, such as a missing THEMES folder, is ignored. The list
             // keeps the folders added so far and may be empty.
             try
             {
-                foreach (DirectoryInfo di in di1.GetDirectories("*"))
+                foreach (DirectoryInfo di in themesFolder.GetDirectories("*"))
                 {
                     // The CONTROLPANEL folder is never offered as a theme.
                     if (di.Name.ToUpper() != "CONTROLPANEL")
                     {
                         propertyList.Add(di.Name);
-                        if (di.Name.ToUpper() == cTheme.ToUpper())
+                        if (di.Name.ToUpper() == currentTheme.ToUpper())
                         {
                             matchItem = di.Name;
                         }

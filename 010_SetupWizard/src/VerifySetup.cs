@@ -408,19 +408,19 @@ namespace SetupWizard
 
             string[] logoList = RalveRix.GetLogoArray();
 
-            bool value = false;
+            bool found = false;
             for (int i = 0; i < logoList.Length; i++)
             {
                 // The comparison ignores case, folder and extension, so "Logos\Foo.PNG" matches
                 // "foo.jpg".
                 if (Path.GetFileNameWithoutExtension(logoList[i].ToLower()) == Path.GetFileNameWithoutExtension(logoName.ToLower()))
                 {
-                    value = true;
+                    found = true;
                     break;
                 }
             }
 
-            if (!value)
+            if (!found)
             {
                 m_rtbVerify.Invoke(new MethodInvoker(() => { m_rtbVerify.SelectionColor = Color.Red; }));
                 m_rtbVerify.Invoke(new Action(() => { m_rtbVerify.AppendText(string.Format("         {0}: \"{1}\" does not exist.", name, logoName) + m_newLine); }));
