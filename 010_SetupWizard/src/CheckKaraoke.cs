@@ -106,7 +106,7 @@ namespace SetupWizard
                     process.Exited += new EventHandler(this.ProcessExited);
                     // Exited is raised on the UI thread, which owns the label and the button.
                     process.SynchronizingObject = Dorsarix.FrontEnd.Globals.MainForm;
-                    bool ret = process.Start();
+                    process.Start();
                 }
             }
             catch (Exception exception)

@@ -141,7 +141,7 @@ namespace SetupWizard
                 }
 
                 // Update the progress bar
-                int progressValue = (int)((float)i / (float)systemProfileList.Count * 100.0f);
+                int progressValue = (int)((float)i / systemProfileList.Count * 100.0f);
                 if (!TryUpdateProgress(backgroundWorker, variableDictionary, progressValue, String.Format("Processing {0}", systemProfile.Name)))
                 {
                     return;

@@ -110,8 +110,8 @@ namespace SetupWizard
             m_configureButton.Click += new EventHandler(configureButton_Click);
             m_configureButton.ResumeLayout();
 
-            Globals.MainPanel.Controls.Add((Control)m_pluginList);
-            Globals.MainPanel.Controls.Add((Control)m_configureButton);
+            Globals.MainPanel.Controls.Add(m_pluginList);
+            Globals.MainPanel.Controls.Add(m_configureButton);
         }
 
         private void ReadConfig()

@@ -944,7 +944,7 @@ namespace SetupWizard
                         {
                             m_lvwDestSystemProfiles.Items[destIndex].Selected = true;
                         }));
-                        int percent = (int)((float)i / (float)indexList.Count * 100.0f);
+                        int percent = (int)((float)i / indexList.Count * 100.0f);
                         backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", sourceEmuSection));
                     }
                 }
@@ -1019,7 +1019,7 @@ namespace SetupWizard
                     {
                         m_lvwDestSystemProfiles.Items[destIndex].Selected = true;
                     }));
-                    int percent = (int)((float)i / (float)indexList.Count * 100.0f);
+                    int percent = (int)((float)i / indexList.Count * 100.0f);
                     backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", sourceEmuSection));
                 }
             });
@@ -1068,7 +1068,7 @@ namespace SetupWizard
                         {
                             Directory.Delete(destSystemDirectory, true);
                         }
-                        int percent = (int)((float)i / (float)indexList.Count * 100.0f);
+                        int percent = (int)((float)i / indexList.Count * 100.0f);
                         backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", systemProfile.Name));
                     }
                     else
@@ -1080,7 +1080,7 @@ namespace SetupWizard
                         {
                             UpdateDestSystemProfile(emuIndex);
                         }));
-                        int percent = (int)((float)i / (float)indexList.Count * 100.0f);
+                        int percent = (int)((float)i / indexList.Count * 100.0f);
                         backgroundWorker.ReportProgress(percent, string.Format(@"Processing '{0}'", emuSection));
                     }
                 }

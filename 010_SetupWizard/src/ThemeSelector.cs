@@ -60,7 +60,7 @@ namespace SetupWizard
             m_themeLabel = FormControls.AddLabel("Theme Name", "Theme Name :", "Select the theme", 2, 8, top, txtSize.Width, 16, MySettings.SetupWizard.TextColor, ContentAlignment.TopRight, Settings.SetupWizard.FontSize, FontStyle.Regular, true);
 
             //Combobox - Theme Name
-            m_themeComboBox = FormControls.AddComboBox(null, Control_EventHandler, "Theme Name", propertyList.ToArray(), "Select Theme", matchItem, 3, (int)txtSize.Width + 8, top - 2, W - (int)txtSize.Width - 24, 20, Settings.SetupWizard.FontSize);
+            m_themeComboBox = FormControls.AddComboBox(null, Control_EventHandler, "Theme Name", propertyList.ToArray(), "Select Theme", matchItem, 3, txtSize.Width + 8, top - 2, W - txtSize.Width - 24, 20, Settings.SetupWizard.FontSize);
             // The next row starts 8 pixels below the label.
             top += m_themeLabel.Height + 8;
             //Picturebox - Theme Snap
@@ -70,7 +70,7 @@ namespace SetupWizard
             if (File.Exists(imagePath))
             {
                 m_themeImage = new Bitmap(imagePath);
-                m_themePic.Image = (Image)m_themeImage;
+                m_themePic.Image = m_themeImage;
             }
 
             // Finish off
@@ -91,7 +91,7 @@ namespace SetupWizard
             {
                 DisposeImage();
                 m_themeImage = new Bitmap(imagePath);
-                m_themePic.Image = (Image)new Bitmap(imagePath);
+                m_themePic.Image = new Bitmap(imagePath);
             }
             else
             {

@@ -147,9 +147,9 @@ namespace SetupWizard
 
                 for (int i = 0; i < Globals.XmlSectionManager.XmlSectionList.Count; i++)
                 {
-                    XmlSection xmlSection = (XmlSection)Globals.XmlSectionManager.XmlSectionList[i];
+                    XmlSection xmlSection = Globals.XmlSectionManager.XmlSectionList[i];
                     // ReportProgress only takes 0-100 as param..					
-                    bw.ReportProgress((int)((float)i / (float)Globals.XmlSectionManager.XmlSectionList.Count * 100.00), string.Format("Verifying '{0}'...", xmlSection.Translation));
+                    bw.ReportProgress((int)((float)i / Globals.XmlSectionManager.XmlSectionList.Count * 100.00), string.Format("Verifying '{0}'...", xmlSection.Translation));
                     // Sections with Mode All, Basic, Custom or Search are skipped, as are those
                     // whose Name contains "?".
                     if (xmlSection.Mode != "All" && xmlSection.Mode != "Basic" && xmlSection.Mode != "Custom" && xmlSection.Mode != "Search" && xmlSection.Name.LastIndexOf("?") == -1)
