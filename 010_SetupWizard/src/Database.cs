@@ -46,10 +46,9 @@ namespace SetupWizard
 					vals.Clear();
 					// Each source number is first moved to dest + 10000, so a renumbered row can
 					// never land on a number a later source still has; a swap of 1 and 2 goes
-					// 1→10001, 2→10002, then 10001→1... wait order is dest-based: 1→10002,
-					// 2→10001.
+					// 1→10002 and 2→10001, and the second pass turns these into 2 and 1.
 					vals.Add((destArray[i] + 10000).ToString());
-					updated &= DB_UpdateOLEDBRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + srcArray[i].ToString());
+					updated &= UpdateRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + srcArray[i].ToString());
 				}
 
 				for(int i = 0; i < srcArray.Length; ++i)
@@ -58,7 +57,7 @@ namespace SetupWizard
 					vals.Add(destArray[i].ToString());
 					// The second pass strips the offset, e.g. 10002 becomes 2; this only works
 					// while no real entry already sits at 10000 or above.
-					updated &= DB_UpdateOLEDBRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + (destArray[i] + 10000).ToString());
+					updated &= UpdateRecord(m_sqlLiteConnection, "DATA", cols, vals, "EmuNumber=" + (destArray[i] + 10000).ToString());
 				}
 
 				// A failed update undoes the whole renumbering, so no row is left at an offset number.
@@ -77,7 +76,7 @@ namespace SetupWizard
 		/// Values are bound as parameters, but table, field names and the where text go straight
 		/// into the SQL; both lists are trimmed in place and must have equal counts.
 		/// </summary>
-		public bool DB_UpdateOLEDBRecord(SQLiteConnection sqlLiteConnection, string table, List<string> fieldArray, List<string> valueArray, string where)
+		public bool UpdateRecord(SQLiteConnection sqlLiteConnection, string table, List<string> fieldArray, List<string> valueArray, string where)
 		{
 			string strSQL = "";
 
