@@ -505,14 +505,14 @@ namespace SetupWizard
         }
         #endregion
         #region Clear Methods
-        private void ClearDestSystemProfile(string emuName)
+        private void ClearDestSystemProfile(string emuSection)
         {
             List<string> keyList = null;
-            if (Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryGetKeyList(emuName, ref keyList))
+            if (Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryGetKeyList(emuSection, ref keyList))
             {
                 foreach (string key in keyList)
                 {
-                    Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryDeleteKey(emuName, key);
+                    Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryDeleteKey(emuSection, key);
                 }
             }
         }
@@ -541,8 +541,7 @@ namespace SetupWizard
             // The Text of a source row is its Name column, and the profile is expected at
             // "<Name>.ini" in the source folder.
             string emuTxt = m_lvwSourceSystemProfiles.Items[sourceIndex].Text;
-            string emuFile = Path.Combine(m_sourceSystemProfileDirectory, emuTxt + @".ini");
-            return emuFile;
+            return Path.Combine(m_sourceSystemProfileDirectory, emuTxt + @".ini");
         }
         private string GetSourceProfileEmuSection()
         {
@@ -590,7 +589,7 @@ namespace SetupWizard
                 e.NewValue = e.CurrentValue;
                 return;
             }
-            bool enabled = e.NewValue == CheckState.Checked ? true : false;
+            bool enabled = e.NewValue == CheckState.Checked;
             if (MySettings.Options.WizardType == WizardType.RalveRixEvo)
             {
                 // Rows past the loaded profile list have no file behind them.
@@ -691,11 +690,11 @@ namespace SetupWizard
             {
                 string startpageName = String.Empty;
                 string destEmuSection = string.Format(@"Emulator_{0}", destIndex + 1);
-                List<IniKeyNode> IniKeyNodeList = null;
-                Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryGetKeyList(destEmuSection, ref IniKeyNodeList);
+                List<IniKeyNode> keyList = null;
+                Dorsarix.FrontEnd.Globals.RalveRixIniFile.TryGetKeyList(destEmuSection, ref keyList);
                 List<string> textList = new List<string>();
                 textList.Add(@"[Emulator]");
-                foreach (IniKeyNode node in IniKeyNodeList)
+                foreach (IniKeyNode node in keyList)
                 {
                     // StartPageName, matched without regard to case, becomes the suggested file
                     // name. The exported file has a single [Emulator] section.
