@@ -112,7 +112,7 @@ namespace SetupWizard
             }
 
             // 
-            // m_lvwSystemProfiles
+            // m_lvwDestSystemProfiles items
             // 
             GetDestSystemProfileList();
             m_lvwDestSystemProfiles.ResumeLayout();
@@ -161,7 +161,7 @@ namespace SetupWizard
             }
 
             // 
-            // m_lvwSystemProfiles
+            // m_lvwSourceSystemProfiles items
             // 
             GetSourceSystemProfileList();
             m_lvwSourceSystemProfiles.ResumeLayout();

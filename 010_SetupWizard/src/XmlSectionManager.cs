@@ -48,8 +48,8 @@ namespace SetupWizard
 				LogFile.WriteLine(error);
 				return;
 			}
-			int resultantWidth;
-			List<Control> controlList = FormControls.AddTitle(Globals.MainPanel, 8, 8, "An Error Has Occured!", error, false, Settings.SetupWizard.FontSize, MySettings.SetupWizard.TextColor, out resultantWidth);
+			int bottom;
+			List<Control> controlList = FormControls.AddTitle(Globals.MainPanel, 8, 8, "An Error Has Occured!", error, false, Settings.SetupWizard.FontSize, MySettings.SetupWizard.TextColor, out bottom);
 
 			Globals.MainPanel.Controls.AddRange(controlList.ToArray());
 		}
