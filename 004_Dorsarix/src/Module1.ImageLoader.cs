@@ -14,7 +14,7 @@ internal unsafe struct CImage
 internal partial class Module1
 {
     /// <summary>The GDI+ start-up token that ShutdownGdiplus hands back.</summary>
-    internal static ulong adk;
+    internal static ulong gdiplusToken;
 
     internal static unsafe void _onexit_m(delegate*<int> function)
     {
@@ -29,7 +29,7 @@ internal partial class Module1
         Gdiplus.GdiplusStartupOutput output;
         ulong token;
         if (GdiplusStartup(&token, &input, &output) == Gdiplus.Status.Ok)
-            adk = token;
+            gdiplusToken = token;
     }
 
     internal static void Terminate() => ShutdownGdiplus();

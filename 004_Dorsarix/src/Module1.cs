@@ -1102,11 +1102,11 @@ internal partial class Module1 {
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     internal static bool ShutdownGdiplus()
     {
-        // adk is passed to GdiplusShutdown as the startup token. A zero value skips the call and
+        // gdiplusToken is passed to GdiplusShutdown as the startup token. A zero value skips the call and
         // returns false.
-        if (adk == 0UL)
+        if (gdiplusToken == 0UL)
             return false;
-        GdiplusShutdown(adk);
+        GdiplusShutdown(gdiplusToken);
         return true;
     }
 

@@ -83,8 +83,7 @@ namespace Dorsarix
         public static int OnExit()
         {
             Module1.Terminate();
-            int r = 0;
-            return r;
+            return 0;
         }
 
         public static void Init(int threadCount)
@@ -157,8 +156,7 @@ namespace Dorsarix
         {
             get
             {
-                Int32 width = Module1.Image_GetWidth(m_image);
-                return width;
+                return Module1.Image_GetWidth(m_image);
             }
         }
 
@@ -166,8 +164,7 @@ namespace Dorsarix
         {
             get
             {
-                Int32 height = Module1.Image_GetHeight(m_image);
-                return height;
+                return Module1.Image_GetHeight(m_image);
             }
         }
 
@@ -179,8 +176,7 @@ namespace Dorsarix
         {
             get
             {
-                Int32 stride = Module1.Image_GetStride(m_image);
-                return stride;
+                return Module1.Image_GetStride(m_image);
             }
         }
 
@@ -189,8 +185,7 @@ namespace Dorsarix
             get
             {
             // The native call returns an integer; any nonzero value means true.
-            bool b = Module1.Image_IsLoaded(m_image) != 0;
-                return b;
+            return Module1.Image_IsLoaded(m_image) != 0;
             }
         }
 
@@ -198,8 +193,7 @@ namespace Dorsarix
         {
             get
             {
-                bool b = Module1.Image_HasQuit(m_image) != 0;
-                return b;
+                return Module1.Image_HasQuit(m_image) != 0;
             }
         }
 
