@@ -4,19 +4,19 @@ internal partial class Module1 {
     /// native code can hold pointers to them.
     /// </summary>
     [System.Runtime.CompilerServices.FixedAddressValueType]
-    internal static e.Progress.State vtablesInitState;
+    internal static CrtImplementationDetails.Progress.State vtablesInitState;
     [System.Runtime.CompilerServices.FixedAddressValueType]
     internal static bool isDefaultDomain;
     [System.Runtime.CompilerServices.FixedAddressValueType]
-    internal static e.Progress.State perAppDomainInitState;
+    internal static CrtImplementationDetails.Progress.State perAppDomainInitState;
     [System.Runtime.CompilerServices.FixedAddressValueType]
-    internal static e.Progress.State nativeInitState;
+    internal static CrtImplementationDetails.Progress.State nativeInitState;
     [System.Runtime.CompilerServices.FixedAddressValueType]
     internal static int moduleUninitialized;
     [System.Runtime.CompilerServices.FixedAddressValueType]
     internal static int moduleInitialized;
     [System.Runtime.CompilerServices.FixedAddressValueType]
-    internal static e.Progress.State perProcessInitState;
+    internal static CrtImplementationDetails.Progress.State perProcessInitState;
     [System.Runtime.CompilerServices.FixedAddressValueType]
     internal static ulong __exit_list_size_app_domain;
     /// <summary>
@@ -521,14 +521,14 @@ internal partial class Module1 {
     }
 
     /// <summary>
-    /// True when bru() holds and qp is false, or when brv() holds, qs is false and native startup
+    /// True when HasPerProcess() holds and initializedPerProcess is false, or when HasNative() holds, initializedNative is false and native startup
     /// is still __uninitialized.
     /// </summary>
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static bool NeedsInitialization() => (bru() && !qp || brv() && !qs && __native_startup_state == __enative_startup_state.__uninitialized) ? true : false;
+    internal static bool NeedsInitialization() => (HasPerProcess() && !initializedPerProcess || HasNative() && !initializedNative && __native_startup_state == __enative_startup_state.__uninitialized) ? true : false;
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static bool NeedsUninitialization() => qr != false;
+    internal static bool NeedsUninitialization() => entered != false;
 
     /// <summary>
     /// The Reset helpers only overwrite state fields. They release no handle, list or lock, so
@@ -540,28 +540,28 @@ internal partial class Module1 {
 
     internal static void ResetIsDefaultDomain() => isDefaultDomain = false;
 
-    internal static void ResetVtablesState() => vtablesInitState = e.Progress.State.__uninitialized;
+    internal static void ResetVtablesState() => vtablesInitState = CrtImplementationDetails.Progress.State.__uninitialized;
 
-    internal static void ResetNativeState() => nativeInitState = e.Progress.State.__uninitialized;
+    internal static void ResetNativeState() => nativeInitState = CrtImplementationDetails.Progress.State.__uninitialized;
 
-    internal static void ResetPerProcessState() => perProcessInitState = e.Progress.State.__uninitialized;
+    internal static void ResetPerProcessState() => perProcessInitState = CrtImplementationDetails.Progress.State.__uninitialized;
 
-    internal static void ResetPerAppDomainState() => perAppDomainInitState = e.Progress.State.__uninitialized;
+    internal static void ResetPerAppDomainState() => perAppDomainInitState = CrtImplementationDetails.Progress.State.__uninitialized;
 
     /// <summary>
-    /// Stores the message for this stage before bry() runs, so GetGcRoot returns it if the stage
+    /// Stores the message for this stage before InitializeDefaultAppDomainCore() runs, so GetGcRoot returns it if the stage
     /// fails.
     /// </summary>
-    internal static unsafe void InitializeDefaultAppDomain(e.LanguageSupport* self)
+    internal static unsafe void InitializeDefaultAppDomain(CrtImplementationDetails.LanguageSupport* self)
     {
-        AssignGcRoot((q*)self, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
-        bry();
+        AssignGcRoot((GcRoot*)self, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
+        InitializeDefaultAppDomainCore();
     }
 
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe void InitializeUninitializer(e.LanguageSupport* self)
+    internal static unsafe void InitializeUninitializer(CrtImplementationDetails.LanguageSupport* self)
     {
-        AssignGcRoot((q*)self, "The C++ module failed to load during registration for the unload events.\n");
+        AssignGcRoot((GcRoot*)self, "The C++ module failed to load during registration for the unload events.\n");
         // DomainUnload is the handler registered here, which is why it has to tolerate being
         // raised more than once.
         RegisterModuleUninitializer(new System.EventHandler(DomainUnload));
@@ -570,22 +570,22 @@ internal partial class Module1 {
     internal static void UninitializeAppDomain() => _app_exit_callback();
 
     /// <summary>
-    /// Runs the exit callbacks and clears qp and qs so a later start finds the module
+    /// Runs the exit callbacks and clears initializedPerProcess and initializedNative so a later start finds the module
     /// uninitialized. Returns 0 on every path.
     /// </summary>
     internal static unsafe int UninitializeDefaultDomain(void* cookie)
     {
         _exit_callback();
-        qp = false;
-        // rb guards _cexit, so the C runtime exit work runs at most once. The native startup state
+        initializedPerProcess = false;
+        // initializedNativeFromCctor guards _cexit, so the C runtime exit work runs at most once. The native startup state
         // goes back to __uninitialized only together with that call.
-        if (rb)
+        if (initializedNativeFromCctor)
         {
             _cexit();
             __native_startup_state = __enative_startup_state.__uninitialized;
-            rb = false;
+            initializedNativeFromCctor = false;
         }
-        qs = false;
+        initializedNative = false;
         return 0;
     }
 
@@ -602,28 +602,28 @@ internal partial class Module1 {
         // several threads at once.
         if (moduleInitialized != 0 && System.Threading.Interlocked.Exchange(ref moduleUninitialized, 1) == 0)
         {
-            // The result of the decrement is captured before _app_exit_callback, but bsp runs
-            // after it. The last domain to leave still runs its own exit callbacks before bsp.
-            bool flag = System.Threading.Interlocked.Decrement(ref qt) == 0;
+            // The result of the decrement is captured before _app_exit_callback, but UninitializeInDefaultDomain runs
+            // after it. The last domain to leave still runs its own exit callbacks before UninitializeInDefaultDomain.
+            bool flag = System.Threading.Interlocked.Decrement(ref allDomainsCount) == 0;
             _app_exit_callback();
             if (flag)
-                bsp();
+                UninitializeInDefaultDomain();
         }
     }
 
     [System.Runtime.ConstrainedExecution.ReliabilityContract(System.Runtime.ConstrainedExecution.Consistency.WillNotCorruptState, System.Runtime.ConstrainedExecution.Cer.Success)]
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe void Cleanup(e.LanguageSupport* self, System.Exception innerException)
+    internal static unsafe void Cleanup(CrtImplementationDetails.LanguageSupport* self, System.Exception innerException)
     {
         try
         {
-            // Whichever caller brings qt down to zero calls bsp, and only after
+            // Whichever caller brings allDomainsCount down to zero calls UninitializeInDefaultDomain, and only after
             // UninitializeAppDomain has run. The per-domain exit callbacks therefore always finish
-            // before bsp.
-            bool flag = System.Threading.Interlocked.Decrement(ref qt) == 0;
+            // before UninitializeInDefaultDomain.
+            bool flag = System.Threading.Interlocked.Decrement(ref allDomainsCount) == 0;
             UninitializeAppDomain();
             if (flag)
-                bsp();
+                UninitializeInDefaultDomain();
         }
         catch (System.Exception ex1)
         {
@@ -637,60 +637,60 @@ internal partial class Module1 {
 
     [System.Runtime.ConstrainedExecution.ReliabilityContract(System.Runtime.ConstrainedExecution.Consistency.WillNotCorruptState, System.Runtime.ConstrainedExecution.Cer.Success)]
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe void Initialize(e.LanguageSupport* self)
+    internal static unsafe void Initialize(CrtImplementationDetails.LanguageSupport* self)
     {
         bool flag = false;
         // The outer constrained region has the runtime prepare the catch handlers below ahead of
-        // time, so a failure in bsm can still be reported and undone while memory is short.
+        // time, so a failure in InitializeCore can still be reported and undone while memory is short.
         System.Runtime.CompilerServices.RuntimeHelpers.PrepareConstrainedRegions();
         try
         {
             // The message is stored before any work runs, so either catch handler can pass it to
             // ThrowModuleLoadException through GetGcRoot. self must already own a handle from
             // Construct.
-            AssignGcRoot((q*)self, "The C++ module failed to load.\n");
+            AssignGcRoot((GcRoot*)self, "The C++ module failed to load.\n");
             System.Runtime.CompilerServices.RuntimeHelpers.PrepareConstrainedRegions();
-            // The increment of qt and the setting of flag sit together in the finally block of a
+            // The increment of allDomainsCount and the setting of flag sit together in the finally block of a
             // constrained region, where a thread abort cannot split them. flag is true exactly
-            // when qt was raised, so Cleanup lowers qt only to match an increment that really
+            // when allDomainsCount was raised, so Cleanup lowers allDomainsCount only to match an increment that really
             // happened.
             try
             { }
             finally
             {
-                System.Threading.Interlocked.Increment(ref qt);
+                System.Threading.Interlocked.Increment(ref allDomainsCount);
                 flag = true;
             }
-            // bsm runs only after qt has been counted, so any exception from it reaches a handler
+            // InitializeCore runs only after allDomainsCount has been counted, so any exception from it reaches a handler
             // that knows Cleanup is owed.
-            bsm(self);
+            InitializeCore(self);
         }
         catch (System.Exception ex1)
         {
-            // Cleanup undoes the qt increment first, and only then is the load failure raised with
+            // Cleanup undoes the allDomainsCount increment first, and only then is the load failure raised with
             // the stored message and the original exception.
             if (flag)
                 Cleanup(self, ex1);
-            ThrowModuleLoadException(GetGcRoot((q*)self), ex1);
+            ThrowModuleLoadException(GetGcRoot((GcRoot*)self), ex1);
         }
         catch
         {
             if (flag)
                 Cleanup(self, (System.Exception)null);
-            ThrowModuleLoadException(GetGcRoot((q*)self), (System.Exception)null);
+            ThrowModuleLoadException(GetGcRoot((GcRoot*)self), (System.Exception)null);
         }
     }
 
-    internal static unsafe e.LanguageSupport* Construct(e.LanguageSupport* self)
+    internal static unsafe CrtImplementationDetails.LanguageSupport* Construct(CrtImplementationDetails.LanguageSupport* self)
     {
-        Construct((q*)self);
+        Construct((GcRoot*)self);
         return self;
     }
 
-    internal static unsafe void Destroy(e.LanguageSupport* self) => Destroy((q*)self);
+    internal static unsafe void Destroy(CrtImplementationDetails.LanguageSupport* self) => Destroy((GcRoot*)self);
 
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe q* Construct(q* self)
+    internal static unsafe GcRoot* Construct(GcRoot* self)
     {
         // GCHandle.Alloc with a null target makes a normal (strong) handle that AssignGcRoot later
         // points at a string. The handle is kept in the first pointer-sized field of self. Every
@@ -701,7 +701,7 @@ internal partial class Module1 {
     }
 
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe void Destroy(q* self)
+    internal static unsafe void Destroy(GcRoot* self)
     {
         // The field is read as a 64-bit value, matching the pointer-sized write in Construct.
         System.IntPtr ptr = new System.IntPtr(*(long*)self);
@@ -713,7 +713,7 @@ internal partial class Module1 {
     }
 
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe q* AssignGcRoot(q* self, string t)
+    internal static unsafe GcRoot* AssignGcRoot(GcRoot* self, string t)
     {
         System.IntPtr ptr = new System.IntPtr(*(long*)self);
         System.Runtime.InteropServices.GCHandle gcHandle = (System.Runtime.InteropServices.GCHandle)ptr;
@@ -723,7 +723,7 @@ internal partial class Module1 {
         return self;
     }
 
-    internal static unsafe string GetGcRoot(q* self)
+    internal static unsafe string GetGcRoot(GcRoot* self)
     {
         System.IntPtr ptr = new System.IntPtr(*(long*)self);
         System.Runtime.InteropServices.GCHandle gcHandle = (System.Runtime.InteropServices.GCHandle)ptr;
@@ -747,15 +747,15 @@ internal partial class Module1 {
     [System.Diagnostics.DebuggerStepThrough]
     internal static unsafe void SetLockObject(object value)
     {
-        // lockHandle is cleared before btc runs, so no earlier pointer remains next to the new
+        // lockHandle is cleared before StoreLockObject runs, so no earlier pointer remains next to the new
         // lock object.
         lockHandle = null;
-        btc(value);
+        StoreLockObject(value);
     }
 
     [System.Diagnostics.DebuggerStepThrough]
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static bool IsLockInitialized() => btd() != null;
+    internal static bool IsLockInitialized() => GetLockObject() != null;
 
     [System.Diagnostics.DebuggerStepThrough]
     internal static unsafe void AddLockRef()
@@ -766,7 +766,7 @@ internal partial class Module1 {
         {
             object value = new object();
             lockHandle = null;
-            btc(value);
+            StoreLockObject(value);
             lockRefCount = 0;
         }
         ++lockRefCount;
@@ -775,22 +775,22 @@ internal partial class Module1 {
     [System.Diagnostics.DebuggerStepThrough]
     internal static void RemoveLockRef()
     {
-        // bte runs when the count reaches 0. Every AddLockRef needs one RemoveLockRef or
+        // DestroyLockObject runs when the count reaches 0. Every AddLockRef needs one RemoveLockRef or
         // ReleaseLockRef, and those two behave the same.
         --lockRefCount;
         if (lockRefCount == 0)
-            bte();
+            DestroyLockObject();
     }
 
     /// <summary>
-    /// EnterLock and ExitLock hand btd() straight to Monitor, and Monitor throws
+    /// EnterLock and ExitLock hand GetLockObject() straight to Monitor, and Monitor throws
     /// ArgumentNullException for a null object. Call them only while IsLockInitialized is true.
     /// </summary>
     [System.Diagnostics.DebuggerStepThrough]
-    internal static void EnterLock() => System.Threading.Monitor.Enter(btd());
+    internal static void EnterLock() => System.Threading.Monitor.Enter(GetLockObject());
 
     [System.Diagnostics.DebuggerStepThrough]
-    internal static void ExitLock() => System.Threading.Monitor.Exit(btd());
+    internal static void ExitLock() => System.Threading.Monitor.Exit(GetLockObject());
 
     [System.Diagnostics.DebuggerStepThrough]
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
@@ -802,7 +802,7 @@ internal partial class Module1 {
         // entering thread to exit.
         if (IsLockInitialized())
         {
-            System.Threading.Monitor.Enter(btd());
+            System.Threading.Monitor.Enter(GetLockObject());
             flag = true;
         }
         return flag;
@@ -815,7 +815,7 @@ internal partial class Module1 {
         bool flag = false;
         if (IsLockInitialized())
         {
-            System.Threading.Monitor.Exit(btd());
+            System.Threading.Monitor.Exit(GetLockObject());
             flag = true;
         }
         return flag;
@@ -836,7 +836,7 @@ internal partial class Module1 {
     {
         --lockRefCount;
         if (lockRefCount == 0)
-            bte();
+            DestroyLockObject();
     }
 
     [System.Diagnostics.DebuggerStepThrough]
@@ -846,14 +846,14 @@ internal partial class Module1 {
         int num = 0;
         if (AddLockRefAndCheck() == flag)
         {
-            // 256 bytes hold 32 function pointers of 8 bytes each, which is why so is set to 32.
-            // The list starts empty, with sp and sq equal.
+            // 256 bytes hold 32 function pointers of 8 bytes each, which is why __exit_list_size is set to 32.
+            // The list starts empty, with __onexitbegin_m and __onexitend_m equal.
             System.IntPtr hglobal = System.Runtime.InteropServices.Marshal.AllocHGlobal(256);
             // The pointer is stored in the encoded form returned by _encode_pointer, so readers
             // have to decode it before use.
-            sp = (delegate*<void>*)_encode_pointer(hglobal.ToPointer());
-            sq = sp;
-            so = 32UL;
+            __onexitbegin_m = (delegate*<void>*)_encode_pointer(hglobal.ToPointer());
+            __onexitend_m = __onexitbegin_m;
+            __exit_list_size = 32UL;
             num = 1;
         }
         // Returns 1 only when the lock check passed and the list was allocated, and 0 otherwise.
@@ -906,13 +906,13 @@ internal partial class Module1 {
                 LockitLock(eh_state);
                 locked = true;
             }
-            while (vj != null)
+            while (facetListHead != null)
             {
                 // The head is unlinked before it is deleted. The next pointer lives in the node's
                 // first field and is no longer readable once DeletingDestroy has freed the node.
-                std._Fac_node* node = vj;
-                vj = *(std._Fac_node**)vj;
-                // Flag 1 both destroys and frees each node. The loop ends with vj null.
+                std._Fac_node* node = facetListHead;
+                facetListHead = *(std._Fac_node**)facetListHead;
+                // Flag 1 both destroys and frees each node. The loop ends with facetListHead null.
                 DeletingDestroy(node, 1U);
             }
         }
@@ -940,14 +940,14 @@ internal partial class Module1 {
     internal static unsafe std.bl* Assign(std.bl* self, std.bl* other) => self;
 
     [System.Diagnostics.DebuggerStepThrough]
-    internal static System.ModuleHandle GetThisModuleHandle() => typeof(e.ThisModule).Module.ModuleHandle;
+    internal static System.ModuleHandle GetThisModuleHandle() => typeof(CrtImplementationDetails.ThisModule).Module.ModuleHandle;
 
     [System.Diagnostics.DebuggerStepThrough]
     internal static unsafe delegate*<void*> ResolveFunctionPointer(delegate*<void*> methodToken)
     {
         System.ModuleHandle moduleHandle = GetThisModuleHandle();
         // methodToken carries a metadata token, not a code address. It is narrowed to int and
-        // resolved against the module of e.ThisModule, so only methods defined in that module can
+        // resolved against the module of CrtImplementationDetails.ThisModule, so only methods defined in that module can
         // be resolved.
         System.RuntimeMethodHandle methodHandle = moduleHandle.ResolveMethodHandle((int)(nint)methodToken);
         System.IntPtr functionPointer = methodHandle.GetFunctionPointer();

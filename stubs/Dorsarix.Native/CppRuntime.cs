@@ -1,13 +1,13 @@
 // Stand-in declarations for the Microsoft C/C++ runtime and C++/CLI support types (msvcrt, msvcp,
 // msvcm: std containers and iterators, exceptions, locale, module start-up) that the native half
 // of 004_Dorsarix names. All are opaque: only code that no job reaches uses them.
-internal struct q { }
+internal struct GcRoot { }
 internal struct _iobuf { }
 internal struct _s__ThrowInfo { }
 internal struct _SETJMP_FLOAT128 { }
 internal enum __enative_startup_state { __uninitialized }
 
-namespace e
+namespace CrtImplementationDetails
 {
     internal struct LanguageSupport { }
     internal struct ThisModule { }

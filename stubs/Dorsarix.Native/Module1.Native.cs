@@ -5,23 +5,23 @@ internal partial class Module1
 {
     internal static uint __native_dllmain_reason = uint.MaxValue, __native_vcclrit_reason = uint.MaxValue;
     internal static __enative_startup_state __native_startup_state;
-    internal static bool qp, qr, qs, rb;
-    internal static int qt;
-    internal static ulong so;
-    internal static unsafe delegate*<void>* sp, sq;
-    internal static unsafe std._Fac_node* vj;
+    internal static bool initializedPerProcess, entered, initializedNative, initializedNativeFromCctor;
+    internal static int allDomainsCount;
+    internal static ulong __exit_list_size;
+    internal static unsafe delegate*<void>* __onexitbegin_m, __onexitend_m;
+    internal static unsafe std._Fac_node* facetListHead;
 
     internal static extern void _app_exit_callback();
     internal static extern void _exit_callback();
     internal static extern unsafe int _atexit_m_appdomain(delegate*<void> pf);
-    internal static extern bool bru();
-    internal static extern bool brv();
-    internal static extern void bry();
-    internal static extern unsafe void bsm(e.LanguageSupport* self);
-    internal static extern void bsp();
-    internal static extern void btc(object value);
-    internal static extern object btd();
-    internal static extern void bte();
+    internal static extern bool HasPerProcess();
+    internal static extern bool HasNative();
+    internal static extern void InitializeDefaultAppDomainCore();
+    internal static extern unsafe void InitializeCore(CrtImplementationDetails.LanguageSupport* self);
+    internal static extern void UninitializeInDefaultDomain();
+    internal static extern void StoreLockObject(object value);
+    internal static extern object GetLockObject();
+    internal static extern void DestroyLockObject();
     internal static extern unsafe void bug(std._Fac_node* self);
     internal static extern unsafe void buy(CImage* self);
     internal static extern unsafe void bvm(std.ed* self);
