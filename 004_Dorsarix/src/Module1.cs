@@ -82,13 +82,13 @@ internal partial class Module1 {
     public static extern unsafe std.locale.facet* LocaleFacetCopy(std.locale.facet* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "StringConstruct", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe std.ap* StringConstruct(std.ap* p0, std.ap* p1);
+    public static extern unsafe std.String* StringConstruct(std.String* p0, std.String* p1);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "StringDestroy", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe void StringDestroy(std.ap* p0);
+    public static extern unsafe void StringDestroy(std.String* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "StringCStr", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe sbyte* StringCStr(std.ap* p0);
+    public static extern unsafe sbyte* StringCStr(std.String* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcrt", EntryPoint = "new", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
     public static extern unsafe void* @new(ulong p0);
@@ -118,7 +118,7 @@ internal partial class Module1 {
     public static extern unsafe int __FrameUnwindFilter(_EXCEPTION_POINTERS* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "StringConstruct", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe std.ap* StringConstruct(std.ap* p0, sbyte* p1);
+    public static extern unsafe std.String* StringConstruct(std.String* p0, sbyte* p1);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "ExceptionWhat", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
     public static extern unsafe sbyte* ExceptionWhat(std.exception* p0);
@@ -237,13 +237,13 @@ internal partial class Module1 {
     public static extern unsafe void EnterCriticalSection(_RTL_CRITICAL_SECTION* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "WStringCStr", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe char* WStringCStr(std.ek* p0);
+    public static extern unsafe char* WStringCStr(std.WString* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "WStringDestroy", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe void WStringDestroy(std.ek* p0);
+    public static extern unsafe void WStringDestroy(std.WString* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "WStringAssign", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe std.ek* WStringAssign(std.ek* p0, std.ek* p1);
+    public static extern unsafe std.WString* WStringAssign(std.WString* p0, std.WString* p1);
 
     [System.Runtime.InteropServices.DllImport("msvcrt", EntryPoint = "_invalid_parameter_noinfo", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
     public static extern void _invalid_parameter_noinfo();
@@ -472,16 +472,16 @@ internal partial class Module1 {
     public static extern unsafe Gdiplus.Status GdipClonePath(Gdiplus.GpPath* p0, Gdiplus.GpPath** p1);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "WStringConstruct", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe std.ek* WStringConstruct(std.ek* p0, char* p1);
+    public static extern unsafe std.WString* WStringConstruct(std.WString* p0, char* p1);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "WStringConstruct", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe std.ek* WStringConstruct(std.ek* p0, std.ek* p1);
+    public static extern unsafe std.WString* WStringConstruct(std.WString* p0, std.WString* p1);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "WStringConstruct", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe std.ek* WStringConstruct(std.ek* p0);
+    public static extern unsafe std.WString* WStringConstruct(std.WString* p0);
 
     [System.Runtime.InteropServices.DllImport("msvcp90", EntryPoint = "WStringSwap", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
-    public static extern unsafe void WStringSwap(std.ek* p0, std.ek* p1);
+    public static extern unsafe void WStringSwap(std.WString* p0, std.WString* p1);
 
     [System.Runtime.InteropServices.DllImport("kernel32", EntryPoint = "ResetEvent", SetLastError = true, CallingConvention = System.Runtime.InteropServices.CallingConvention.Cdecl), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Unmanaged), System.Security.SuppressUnmanagedCodeSecurity]
     public static extern unsafe int ResetEvent(void* p0);
@@ -984,66 +984,66 @@ internal partial class Module1 {
 
     internal static unsafe void Destroy(std.ec* self) => bvr((std.ee*)self);
 
-    internal static unsafe std.dv* Construct(std.dv* self) => self;
+    internal static unsafe std.ThreadAllocator* Construct(std.ThreadAllocator* self) => self;
 
     [System.Runtime.CompilerServices.SpecialName]
-    internal static unsafe std.dv* Assign(std.dv* self, std.dv* other) => self;
+    internal static unsafe std.ThreadAllocator* Assign(std.ThreadAllocator* self, std.ThreadAllocator* other) => self;
 
-    internal static unsafe std.dz* Construct(std.dz* self) => self;
+    internal static unsafe std.ThreadNodeAllocator* Construct(std.ThreadNodeAllocator* self) => self;
 
     [System.Runtime.CompilerServices.SpecialName]
-    internal static unsafe std.dz* Assign(std.dz* self, std.dz* other) => self;
+    internal static unsafe std.ThreadNodeAllocator* Assign(std.ThreadNodeAllocator* self, std.ThreadNodeAllocator* other) => self;
 
     /// <summary>
     /// count is ignored and the storage is released with delete. Each Allocate has to be released
     /// by the Deallocate of the same allocator type.
     /// </summary>
-    internal static unsafe void Deallocate(std.dv* self, Thread** _Ptr, ulong count)
+    internal static unsafe void Deallocate(std.ThreadAllocator* self, Thread** _Ptr, ulong count)
     {
         delete((void*)_Ptr);
     }
 
-    internal static unsafe Thread** Allocate(std.dv* self, ulong _Count) => bwm(_Count, 0);
+    internal static unsafe Thread** Allocate(std.ThreadAllocator* self, ulong _Count) => AllocateThreadPointers(_Count, 0);
 
-    internal static unsafe void Deallocate(std.ef* self, std._Aux_cont* _Ptr, ulong count)
+    internal static unsafe void Deallocate(std.AuxContainerAllocator* self, std._Aux_cont* _Ptr, ulong count)
     {
         delete((void*)_Ptr);
     }
 
-    internal static unsafe void Deallocate(std.dz* self, ThreadNode** _Ptr, ulong count)
+    internal static unsafe void Deallocate(std.ThreadNodeAllocator* self, ThreadNode** _Ptr, ulong count)
     {
         delete((void*)_Ptr);
     }
 
-    internal static unsafe ThreadNode** Allocate(std.dz* self, ulong _Count) => bwp(_Count, 0);
+    internal static unsafe ThreadNode** Allocate(std.ThreadNodeAllocator* self, ulong _Count) => AllocateNodePointers(_Count, 0);
 
     /// <summary>
     /// 2305843009213693951 is ulong.MaxValue / 8, the largest count of 8-byte pointer elements. The
     /// comparison with 1 only keeps the result at 1 or more and never changes it for this constant.
     /// </summary>
-    internal static unsafe ulong MaxSize(std.dv* self) => 2305843009213693951UL < 1UL ? 1UL : 2305843009213693951UL;
+    internal static unsafe ulong MaxSize(std.ThreadAllocator* self) => 2305843009213693951UL < 1UL ? 1UL : 2305843009213693951UL;
 
-    internal static unsafe std._Aux_cont* Allocate(std.ef* self, ulong _Count) => bwq(_Count, 0);
+    internal static unsafe std._Aux_cont* Allocate(std.AuxContainerAllocator* self, ulong _Count) => AllocateAuxContainers(_Count, 0);
 
-    internal static unsafe ulong MaxSize(std.dz* self) => 2305843009213693951UL < 1UL ? 1UL : 2305843009213693951UL;
+    internal static unsafe ulong MaxSize(std.ThreadNodeAllocator* self) => 2305843009213693951UL < 1UL ? 1UL : 2305843009213693951UL;
 
     /// <summary>
     /// 260 is the destination capacity in wide characters, including the terminator, which is the
     /// Windows MAX_PATH length. wcscpy_s reports an error for a longer source instead of truncating
     /// it.
     /// </summary>
-    internal static unsafe int CopyPath(d.eg* _Dest, char* _Source) => wcscpy_s((char*)_Dest, 260UL, _Source);
+    internal static unsafe int CopyPath(a.PathBuffer* _Dest, char* _Source) => wcscpy_s((char*)_Dest, 260UL, _Source);
 
-    internal static unsafe std.ef* Construct(std.ef* self, std.dv* other) => self;
+    internal static unsafe std.AuxContainerAllocator* Construct(std.AuxContainerAllocator* self, std.ThreadAllocator* other) => self;
 
-    internal static unsafe std.ef* Construct(std.ef* self, std.dz* other) => self;
+    internal static unsafe std.AuxContainerAllocator* Construct(std.AuxContainerAllocator* self, std.ThreadNodeAllocator* other) => self;
 
     internal static unsafe std._Scalar_ptr_iterator_tag PtrCategory(Thread*** first, Thread*** last)
     {
         return default;
     }
 
-    internal static unsafe void DestroyRange(Thread** _First, Thread** _Last, std.dv* _Al, std._Scalar_ptr_iterator_tag category)
+    internal static unsafe void DestroyRange(Thread** _First, Thread** _Last, std.ThreadAllocator* _Al, std._Scalar_ptr_iterator_tag category)
     { }
 
     internal static unsafe std._Scalar_ptr_iterator_tag PtrCategory(ThreadNode*** first, ThreadNode*** last)
@@ -1051,7 +1051,7 @@ internal partial class Module1 {
         return default;
     }
 
-    internal static unsafe void DestroyRange(ThreadNode** _First, ThreadNode** _Last, std.dz* _Al, std._Scalar_ptr_iterator_tag category)
+    internal static unsafe void DestroyRange(ThreadNode** _First, ThreadNode** _Last, std.ThreadNodeAllocator* _Al, std._Scalar_ptr_iterator_tag category)
     { }
 
     /// <summary>
@@ -1112,31 +1112,31 @@ internal partial class Module1 {
 
     internal static unsafe void Destroy(std.ep* self) => byr((std.er*)self);
 
-    internal static unsafe std.em* Construct(std.em* self) => self;
+    internal static unsafe std.WStringAllocator* Construct(std.WStringAllocator* self) => self;
 
     [System.Runtime.CompilerServices.SpecialName]
-    internal static unsafe std.em* Assign(std.em* self, std.em* other) => self;
+    internal static unsafe std.WStringAllocator* Assign(std.WStringAllocator* self, std.WStringAllocator* other) => self;
 
-    internal static unsafe void Deallocate(std.em* self, std.ek* _Ptr, ulong count)
+    internal static unsafe void Deallocate(std.WStringAllocator* self, std.WString* _Ptr, ulong count)
     {
         delete((void*)_Ptr);
     }
 
-    internal static unsafe std.ek* Allocate(std.em* self, ulong _Count) => bzk(_Count, 0);
+    internal static unsafe std.WString* Allocate(std.WStringAllocator* self, ulong _Count) => AllocateWStrings(_Count, 0);
 
-    internal static unsafe std.eq* Construct(std.eq* self, std.ek* _Ptr, std._Container_base_aux* _Pvector)
+    internal static unsafe std.WStringIterator* Construct(std.WStringIterator* self, std.WString* _Ptr, std._Container_base_aux* _Pvector)
     {
-        bzd((std.ej*)self, _Ptr, _Pvector);
+        bzd((std.WStringIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.ej* self, std.ej* _Right) => !bze(self, _Right);
+    internal static unsafe bool NotEqual(std.WStringIteratorBase* self, std.WStringIteratorBase* _Right) => !bze(self, _Right);
 
     /// <summary>
     /// 461168601842738790 is ulong.MaxValue / 40, rounded down.
     /// </summary>
-    internal static unsafe ulong MaxSize(std.em* self) => 461168601842738790UL < 1UL ? 1UL : 461168601842738790UL;
+    internal static unsafe ulong MaxSize(std.WStringAllocator* self) => 461168601842738790UL < 1UL ? 1UL : 461168601842738790UL;
 
     internal static unsafe std.es* Construct(std.es* self)
     {
@@ -1150,39 +1150,39 @@ internal partial class Module1 {
         return self;
     }
 
-    internal static unsafe std.ef* Construct(std.ef* self, std.em* other) => self;
+    internal static unsafe std.AuxContainerAllocator* Construct(std.AuxContainerAllocator* self, std.WStringAllocator* other) => self;
 
-    internal static unsafe std.ek* CheckedBase(std.ek** _It)
+    internal static unsafe std.WString* CheckedBase(std.WString** _It)
     {
-        std.ek* result = CheckedBase(_It, default);
+        std.WString* result = CheckedBase(_It, default);
         return result;
     }
 
-    internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, std.ek** first, std.ek** last)
+    internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, std.WString** first, std.WString** last)
     {
         std.random_access_iterator_tag* result = self;
         return result;
     }
 
-    internal static unsafe std._Nonscalar_ptr_iterator_tag PtrCategory(std.ek** first, std.ek** last)
+    internal static unsafe std._Nonscalar_ptr_iterator_tag PtrCategory(std.WString** first, std.WString** last)
     {
         return default;
     }
 
-    internal static unsafe void Destroy(std.em* self, std.ek* _Ptr) => DestroyObject(_Ptr);
+    internal static unsafe void Destroy(std.WStringAllocator* self, std.WString* _Ptr) => DestroyObject(_Ptr);
 
-    internal static unsafe std.ek* CheckedBase(std.ek** _It, std._Unchanged_checked_iterator_base_type_tag tag)
+    internal static unsafe std.WString* CheckedBase(std.WString** _It, std._Unchanged_checked_iterator_base_type_tag tag)
     {
-        std.ek* result = *_It;
+        std.WString* result = *_It;
         return result;
     }
 
-    internal static unsafe void DestroyObject(std.ek* _Ptr)
+    internal static unsafe void DestroyObject(std.WString* _Ptr)
     {
         DeletingDestroy(_Ptr, 0);
     }
 
-    internal static unsafe void* DeletingDestroy(std.ek* self, uint flags)
+    internal static unsafe void* DeletingDestroy(std.WString* self, uint flags)
     {
         WStringDestroy(self);
         if ((flags & 1U) != 0U)
@@ -1208,12 +1208,12 @@ internal partial class Module1 {
     internal static unsafe void PngFree(void* ptr) => free(ptr);
 
     /// <summary>
-    /// out is set to null before cao(out, 0) runs on it.
+    /// out is set to null before string_resize(out, 0) runs on it.
     /// </summary>
     internal static unsafe void StringInit(sbyte** @out)
     {
         *(long*)@out = 0L;
-        cao(@out, 0UL);
+        string_resize(@out, 0UL);
     }
 
     internal static unsafe void StringCleanup(sbyte** @out)
@@ -1230,9 +1230,9 @@ internal partial class Module1 {
     /// </summary>
     internal static unsafe uint lodepng_load_file(byte** @out, ulong* outsize, sbyte* filename)
     {
-        int num = cau(filename);
+        int num = lodepng_filesize(filename);
         uint result;
-        // A negative size from cau yields 78 and leaves *out and *outsize untouched.
+        // A negative size from lodepng_filesize yields 78 and leaves *out and *outsize untouched.
         if (num < 0)
         {
             result = 78U;
@@ -1246,7 +1246,7 @@ internal partial class Module1 {
             if (*@out == null && num > 0)
                 result = 83U;
             else
-                result = cav(*@out, (ulong)num, filename);
+                result = lodepng_buffer_file(*@out, (ulong)num, filename);
         }
         return result;
     }
@@ -1259,14 +1259,14 @@ internal partial class Module1 {
 
     internal static unsafe void AddHuffmanSymbol(ulong* bp, ucvector* compressed, uint code, uint bitlen)
     {
-        cax(bp, compressed, code, bitlen);
+        addBitsToStreamReversed(bp, compressed, code, bitlen);
     }
 
     /// <summary>
     /// Adler-32 starts from 1, meaning a low sum of 1 and a high sum of 0. Seeding with 0 would
     /// produce a different checksum.
     /// </summary>
-    internal static unsafe uint Adler32(byte* data, uint len) => ccj(1U, data, len);
+    internal static unsafe uint Adler32(byte* data, uint len) => update_adler32(1U, data, len);
 
     /// <summary>
     /// The first bit read becomes the most significant one: bits 1, 1, 0 give 6. With nbits above
@@ -1278,7 +1278,7 @@ internal partial class Module1 {
         for (ulong index = 0; index < nbits; ++index)
         {
             num <<= 1;
-            num |= ccn(bitpointer, bitstream);
+            num |= readBitFromReversedStream(bitpointer, bitstream);
         }
         return num;
     }
@@ -1452,11 +1452,11 @@ internal partial class Module1 {
         return result;
     }
 
-    internal static unsafe void lodepng_clear_text(LodePNGInfo* info) => cda(info);
+    internal static unsafe void lodepng_clear_text(LodePNGInfo* info) => LodePNGText_cleanup(info);
 
-    internal static unsafe void lodepng_clear_itext(LodePNGInfo* info) => cdd(info);
+    internal static unsafe void lodepng_clear_itext(LodePNGInfo* info) => LodePNGIText_cleanup(info);
 
-    internal static unsafe int ColorTreeHas(ColorTree* tree, byte r, byte g, byte b, byte a) => cdi(tree, r, g, b, a) >= 0 ? 1 : 0;
+    internal static unsafe int ColorTreeHas(ColorTree* tree, byte r, byte g, byte b, byte a) => color_tree_get(tree, r, g, b, a) >= 0 ? 1 : 0;
 
     /// <summary>
     /// Smallest grey depth that holds value exactly when lower depths are widened by bit
@@ -1511,14 +1511,14 @@ internal partial class Module1 {
     /// </summary>
     internal static unsafe void WriteSignature(ucvector* @out)
     {
-        can(@out, 137);
-        can(@out, 80);
-        can(@out, 78);
-        can(@out, 71);
-        can(@out, 13);
-        can(@out, 10);
-        can(@out, 26);
-        can(@out, 10);
+        ucvector_push_back(@out, 137);
+        ucvector_push_back(@out, 80);
+        ucvector_push_back(@out, 78);
+        ucvector_push_back(@out, 71);
+        ucvector_push_back(@out, 13);
+        ucvector_push_back(@out, 10);
+        ucvector_push_back(@out, 26);
+        ucvector_push_back(@out, 10);
     }
 
     /// <summary>
@@ -1557,12 +1557,12 @@ internal partial class Module1 {
     internal static unsafe uint lodepng_encode24_file(sbyte* filename, byte* image, uint w, uint h) => lodepng_encode_file(filename, image, w, h, LodePNGColorType.LCT_RGB, 8U);
 
     /// <summary>
-    /// A negative size from cau gives 78. An empty file resizes buffer to 0 and returns 0 without
+    /// A negative size from lodepng_filesize gives 78. An empty file resizes buffer to 0 and returns 0 without
     /// reading, because element 0 of an empty vector cannot be taken.
     /// </summary>
-    internal static unsafe uint LoadFile(std.gx* buffer, std.ap* filename)
+    internal static unsafe uint LoadFile(std.ByteVector* buffer, std.String* filename)
     {
-        int num = cau(StringCStr(filename));
+        int num = lodepng_filesize(StringCStr(filename));
         uint result;
         if (num < 0)
         {
@@ -1571,12 +1571,12 @@ internal partial class Module1 {
         else
         {
             Resize(buffer, (ulong)num);
-            result = num == 0 ? 0U : cav(dlq(buffer, 0UL), (ulong)num, StringCStr(filename));
+            result = num == 0 ? 0U : lodepng_buffer_file(ElementAt(buffer, 0UL), (ulong)num, StringCStr(filename));
         }
         return result;
     }
 
-    internal static unsafe uint Decompress(std.gx* @out, std.gx* @in, LodePNGDecompressSettings* settings)
+    internal static unsafe uint Decompress(std.ByteVector* @out, std.ByteVector* @in, LodePNGDecompressSettings* settings)
     {
         byte* pointer;
         // An empty vector is passed on as a null pointer with size 0, because element 0 of an
@@ -1584,20 +1584,20 @@ internal partial class Module1 {
         if (IsEmpty(@in))
             pointer = null;
         else
-            pointer = cfu(@in, 0UL);
-        uint result = cfg(@out, pointer, cfs(@in), settings);
+            pointer = ConstElementAt(@in, 0UL);
+        uint result = Decompress(@out, pointer, Size(@in), settings);
         return result;
     }
 
-    internal static unsafe uint Compress(std.gx* @out, std.gx* @in, LodePNGCompressSettings* settings)
+    internal static unsafe uint Compress(std.ByteVector* @out, std.ByteVector* @in, LodePNGCompressSettings* settings)
     {
         byte* pointer;
         // Same empty-input handling as Decompress.
         if (IsEmpty(@in))
             pointer = null;
         else
-            pointer = cfu(@in, 0UL);
-        uint result = cfh(@out, pointer, cfs(@in), settings);
+            pointer = ConstElementAt(@in, 0UL);
+        uint result = Compress(@out, pointer, Size(@in), settings);
         return result;
     }
 
@@ -1608,34 +1608,34 @@ internal partial class Module1 {
         return result;
     }
 
-    internal static unsafe uint Decode(std.gx* @out, uint* w, uint* h, std.gx* @in, LodePNGColorType colortype, uint bitdepth)
+    internal static unsafe uint Decode(std.ByteVector* @out, uint* w, uint* h, std.ByteVector* @in, LodePNGColorType colortype, uint bitdepth)
     {
         byte* pointer;
         // Same empty-input handling as Decompress.
         if (IsEmpty(@in))
             pointer = null;
         else
-            pointer = cfu(@in, 0UL);
-        uint result = cfm(@out, w, h, pointer, (ulong)(uint)cfs(@in), colortype, bitdepth);
+            pointer = ConstElementAt(@in, 0UL);
+        uint result = Decode(@out, w, h, pointer, (ulong)(uint)Size(@in), colortype, bitdepth);
         return result;
     }
 
-    internal static unsafe uint Decode(std.gx* @out, uint* w, uint* h, lodepng.State* state, std.gx* @in)
+    internal static unsafe uint Decode(std.ByteVector* @out, uint* w, uint* h, lodepng.State* state, std.ByteVector* @in)
     {
         byte* pointer;
         // Same empty-input handling as Decompress.
         if (IsEmpty(@in))
             pointer = null;
         else
-            pointer = cfu(@in, 0UL);
-        uint result = cfm(@out, w, h, state, pointer, cfs(@in));
+            pointer = ConstElementAt(@in, 0UL);
+        uint result = Decode(@out, w, h, state, pointer, Size(@in));
         return result;
     }
 
-    internal static unsafe uint Encode(std.gx* @out, std.gx* @in, uint w, uint h, LodePNGColorType colortype, uint bitdepth)
+    internal static unsafe uint Encode(std.ByteVector* @out, std.ByteVector* @in, uint w, uint h, LodePNGColorType colortype, uint bitdepth)
     {
         uint result;
-        if (lodepng_get_raw_size_lct(w, h, colortype, bitdepth) > cfs(@in))
+        if (lodepng_get_raw_size_lct(w, h, colortype, bitdepth) > Size(@in))
         {
             result = 84U;
         }
@@ -1645,8 +1645,8 @@ internal partial class Module1 {
             if (IsEmpty(@in))
                 pointer = null;
             else
-                pointer = cfu(@in, 0UL);
-            result = cfn(@out, pointer, w, h, colortype, bitdepth);
+                pointer = ConstElementAt(@in, 0UL);
+            result = Encode(@out, pointer, w, h, colortype, bitdepth);
         }
         return result;
     }
@@ -1654,10 +1654,10 @@ internal partial class Module1 {
     /// <summary>
     /// Same size check as the in-memory Encode, before anything is written to filename.
     /// </summary>
-    internal static unsafe uint Encode(std.ap* filename, std.gx* @in, uint w, uint h, LodePNGColorType colortype, uint bitdepth)
+    internal static unsafe uint Encode(std.String* filename, std.ByteVector* @in, uint w, uint h, LodePNGColorType colortype, uint bitdepth)
     {
         uint result;
-        if (lodepng_get_raw_size_lct(w, h, colortype, bitdepth) > cfs(@in))
+        if (lodepng_get_raw_size_lct(w, h, colortype, bitdepth) > Size(@in))
         {
             result = 84U;
         }
@@ -1667,39 +1667,39 @@ internal partial class Module1 {
             if (IsEmpty(@in))
                 pointer = null;
             else
-                pointer = cfu(@in, 0UL);
-            result = cfn(filename, pointer, w, h, colortype, bitdepth);
+                pointer = ConstElementAt(@in, 0UL);
+            result = Encode(filename, pointer, w, h, colortype, bitdepth);
         }
         return result;
     }
 
-    internal static unsafe void Resize(std.gx* self, ulong _Newsize)
+    internal static unsafe void Resize(std.ByteVector* self, ulong _Newsize)
     {
-        cfr(self, _Newsize, 0);
+        Resize(self, _Newsize, 0);
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool IsEmpty(std.gx* self) => cfs(self) == 0UL;
+    internal static unsafe bool IsEmpty(std.ByteVector* self) => Size(self) == 0UL;
 
     internal static unsafe void Destroy(std.hl* self) => cfz((std.ho*)self);
 
-    internal static unsafe std.hi* Construct(std.hi* self) => self;
+    internal static unsafe std.ByteAllocator* Construct(std.ByteAllocator* self) => self;
 
     [System.Runtime.CompilerServices.SpecialName]
-    internal static unsafe std.hi* Assign(std.hi* self, std.hi* other) => self;
+    internal static unsafe std.ByteAllocator* Assign(std.ByteAllocator* self, std.ByteAllocator* other) => self;
 
-    internal static unsafe std.hh* Construct(std.hh* self, byte* _Ptr, std._Container_base_aux* _Pvector)
+    internal static unsafe std.ByteIterator* Construct(std.ByteIterator* self, byte* _Ptr, std._Container_base_aux* _Pvector)
     {
-        cgm((std.gt*)self, _Ptr, _Pvector);
+        cgm((std.ByteIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
-    internal static unsafe void Deallocate(std.hi* self, byte* _Ptr, ulong count)
+    internal static unsafe void Deallocate(std.ByteAllocator* self, byte* _Ptr, ulong count)
     {
         delete((void*)_Ptr);
     }
 
-    internal static unsafe byte* Allocate(std.hi* self, ulong _Count) => che(_Count, 0);
+    internal static unsafe byte* Allocate(std.ByteAllocator* self, ulong _Count) => AllocateBytes(_Count, 0);
 
     internal static unsafe std.hq* Construct(std.hq* self)
     {
@@ -1713,7 +1713,7 @@ internal partial class Module1 {
         return self;
     }
 
-    internal static unsafe ulong MaxSize(std.hi* self)
+    internal static unsafe ulong MaxSize(std.ByteAllocator* self)
     {
         // One-byte elements, so the limit is ulong.MaxValue itself. The fallback to 1 never
         // applies.
@@ -1723,17 +1723,17 @@ internal partial class Module1 {
         return maxItemsPerBlock;
     }
 
-    internal static unsafe std.hh* AddOffset(std.hh* self, long _Off)
+    internal static unsafe std.ByteIterator* AddOffset(std.ByteIterator* self, long _Off)
     {
-        cgv((std.gt*)self, _Off);
-        std.hh* result = self;
+        cgv((std.ByteIteratorBase*)self, _Off);
+        std.ByteIterator* result = self;
         return result;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.gt* self, std.gt* _Right) => !cgw(self, _Right);
+    internal static unsafe bool NotEqual(std.ByteIteratorBase* self, std.ByteIteratorBase* _Right) => !cgw(self, _Right);
 
-    internal static unsafe std.ef* Construct(std.ef* self, std.hi* other) => self;
+    internal static unsafe std.AuxContainerAllocator* Construct(std.AuxContainerAllocator* self, std.ByteAllocator* other) => self;
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, byte** iterator)
     {
@@ -1758,19 +1758,19 @@ internal partial class Module1 {
         return default;
     }
 
-    internal static unsafe void DestroyRange(byte* _First, byte* _Last, std.hi* _Al, std._Scalar_ptr_iterator_tag category)
+    internal static unsafe void DestroyRange(byte* _First, byte* _Last, std.ByteAllocator* _Al, std._Scalar_ptr_iterator_tag category)
     { }
 
     internal static unsafe std._Undefined_move_tag MoveCategory(byte** iterator) => default;
 
-    internal static unsafe void UninitializedFill(byte* _First, ulong _Count, byte* _Val, std.hi* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
+    internal static unsafe void UninitializedFill(byte* _First, ulong _Count, byte* _Val, std.ByteAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
         chw(_First, _Count, _Val);
     }
 
     internal static unsafe byte* CheckedBase(byte** _It, std._Unchanged_checked_iterator_base_type_tag tag) => *_It;
 
-    internal static unsafe byte* UninitializedMove(byte* _First, byte* _Last, byte* _Dest, std.hi* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
+    internal static unsafe byte* UninitializedMove(byte* _First, byte* _Last, byte* _Dest, std.ByteAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
         byte* result = chz(_First, _Last, _Dest, _Al);
         return result;
@@ -1800,7 +1800,7 @@ internal partial class Module1 {
         uint num1 = 0U;
         for (ulong index = 0; index < nbits; ++index)
         {
-            uint num2 = cid(bitp, bits);
+            uint num2 = readBitFromStream(bitp, bits);
             num1 += num2 << (int)index;
         }
         return num1;
@@ -1808,11 +1808,11 @@ internal partial class Module1 {
 
     /// <summary>
     /// One step of a walk through a table read in pairs, at entry treepos*2 + bit, so bit has to be
-    /// 0 or 1. The limit is half the value returned by cjl.
+    /// 0 or 1. The limit is half the value returned by Size.
     /// </summary>
     internal static unsafe int DecodeSymbolStep(j.__l2.Zlib.HuffmanTree* self, bool* decoded, uint* result, ulong* treepos, uint bit)
     {
-        uint treeBitCount = (uint)cjl((std.ir*)self) / 2U;
+        uint treeBitCount = (uint)Size((std.UIntVector*)self) / 2U;
         int num;
         // A treepos at or past the limit returns 11 and leaves result and decoded untouched.
         if (*treepos >= treeBitCount)
@@ -1821,7 +1821,7 @@ internal partial class Module1 {
         }
         else
         {
-            *(int*)result = *(int*)cjm((std.ir*)self, *treepos * 2UL + bit);
+            *(int*)result = *(int*)ElementAt((std.UIntVector*)self, *treepos * 2UL + bit);
             *(sbyte*)decoded = *result < treeBitCount ? (sbyte)1 : (sbyte)0;
             // A value below the limit is final: decoded is set and treepos restarts at 0 for the
             // next symbol. A larger value moves to node value minus limit, so limit 288 with value
@@ -1936,43 +1936,43 @@ internal partial class Module1 {
 
     internal static unsafe j.__l2.Zlib.HuffmanTree* Construct(j.__l2.Zlib.HuffmanTree* self)
     {
-        cji((std.ir*)self);
+        cji((std.UIntVector*)self);
         return self;
     }
 
-    internal static unsafe void Destroy(j.__l2.Zlib.HuffmanTree* self) => cjj((std.ir*)self);
+    internal static unsafe void Destroy(j.__l2.Zlib.HuffmanTree* self) => cjj((std.UIntVector*)self);
 
     internal static unsafe void Destroy(std.iw* self) => cjx((std.iy*)self);
 
-    internal static unsafe std.it* Construct(std.it* self) => self;
+    internal static unsafe std.UIntAllocator* Construct(std.UIntAllocator* self) => self;
 
     [System.Runtime.CompilerServices.SpecialName]
-    internal static unsafe std.it* Assign(std.it* self, std.it* other) => self;
+    internal static unsafe std.UIntAllocator* Assign(std.UIntAllocator* self, std.UIntAllocator* other) => self;
 
-    internal static unsafe void Deallocate(std.it* self, uint* _Ptr, ulong count)
+    internal static unsafe void Deallocate(std.UIntAllocator* self, uint* _Ptr, ulong count)
     {
         delete((void*)_Ptr);
     }
 
-    internal static unsafe uint* Allocate(std.it* self, ulong _Count) => cld(_Count, 0);
+    internal static unsafe uint* Allocate(std.UIntAllocator* self, ulong _Count) => AllocateUInts(_Count, 0);
 
-    internal static unsafe std.ix* Construct(std.ix* self, uint* _Ptr, std._Container_base_aux* _Pvector)
+    internal static unsafe std.UIntIterator* Construct(std.UIntIterator* self, uint* _Ptr, std._Container_base_aux* _Pvector)
     {
-        cko((std.iq*)self, _Ptr, _Pvector);
+        cko((std.UIntIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
-    internal static unsafe std.ix* AddOffset(std.ix* self, long _Off)
+    internal static unsafe std.UIntIterator* AddOffset(std.UIntIterator* self, long _Off)
     {
-        ckp((std.iq*)self, _Off);
-        std.ix* result = self;
+        ckp((std.UIntIteratorBase*)self, _Off);
+        std.UIntIterator* result = self;
         return result;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.iq* self, std.iq* _Right) => !ckq(self, _Right);
+    internal static unsafe bool NotEqual(std.UIntIteratorBase* self, std.UIntIteratorBase* _Right) => !ckq(self, _Right);
 
-    internal static unsafe ulong MaxSize(std.it* self)
+    internal static unsafe ulong MaxSize(std.UIntAllocator* self)
     {
         // 4611686018427387903 is ulong.MaxValue / 4, the limit for 4-byte uint elements.
         ulong maxItemsPerBlock = 4611686018427387903UL;
@@ -1993,7 +1993,7 @@ internal partial class Module1 {
         return self;
     }
 
-    internal static unsafe std.ef* Construct(std.ef* self, std.it* other) => self;
+    internal static unsafe std.AuxContainerAllocator* Construct(std.AuxContainerAllocator* self, std.UIntAllocator* other) => self;
 
     internal static unsafe std._Int_iterator_tag IntIteratorCategory(int* value)
     {
@@ -2025,34 +2025,34 @@ internal partial class Module1 {
 
     internal static unsafe std._Undefined_move_tag MoveCategory(uint** iterator) => default;
 
-    internal static unsafe void DestroyRange(uint* _First, uint* _Last, std.it* _Al, std._Scalar_ptr_iterator_tag category)
+    internal static unsafe void DestroyRange(uint* _First, uint* _Last, std.UIntAllocator* _Al, std._Scalar_ptr_iterator_tag category)
     { }
 
-    internal static unsafe void UninitializedFill(uint* _First, ulong _Count, uint* _Val, std.it* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
+    internal static unsafe void UninitializedFill(uint* _First, ulong _Count, uint* _Val, std.UIntAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
         clz(_First, _Count, _Val);
     }
 
-    internal static unsafe byte* CheckedBase(std.gt* _It)
+    internal static unsafe byte* CheckedBase(std.ByteIteratorBase* _It)
     {
         byte* result = CheckedBase(_It, default(std._Different_checked_iterator_base_type_tag));
         return result;
     }
 
-    internal static unsafe std._Scalar_ptr_iterator_tag PtrCategory(std.gt* first, byte** last)
+    internal static unsafe std._Scalar_ptr_iterator_tag PtrCategory(std.ByteIteratorBase* first, byte** last)
     {
         return default;
     }
 
     internal static unsafe uint* CheckedBase(uint** _It, std._Unchanged_checked_iterator_base_type_tag tag) => *_It;
 
-    internal static unsafe uint* UninitializedMove(uint* _First, uint* _Last, uint* _Dest, std.it* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
+    internal static unsafe uint* UninitializedMove(uint* _First, uint* _Last, uint* _Dest, std.UIntAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
         uint* result = cmd(_First, _Last, _Dest, _Al);
         return result;
     }
 
-    internal static unsafe byte* CheckedBase(std.gt* _It, std._Different_checked_iterator_base_type_tag tag)
+    internal static unsafe byte* CheckedBase(std.ByteIteratorBase* _It, std._Different_checked_iterator_base_type_tag tag)
     {
         byte* result = cmg(_It);
         return result;
@@ -2125,10 +2125,10 @@ internal partial class Module1 {
     internal static unsafe ATL.CComBSTR* Construct(ATL.CComBSTR* self, ATL.CComBSTR* src)
     {
         *(char**)self = CopyBstr(src);
-        // cmy runs only when the source held a string and the copy came back null. A null source
+        // AtlThrow runs only when the source held a string and the copy came back null. A null source
         // gives a null copy without error.
         if (!IsNull(src) && IsNull(self))
-            cmy(-2147024882);
+            AtlThrow(-2147024882);
         return self;
     }
 
@@ -2150,7 +2150,7 @@ internal partial class Module1 {
     internal static unsafe bool IsNull(ATL.CComBSTR* self) => *(long*)self == 0L;
 
     /// <summary>
-    /// The first 16-bit field, the variant type, is set to 0 (VT_EMPTY) before coo copies into
+    /// The first 16-bit field, the variant type, is set to 0 (VT_EMPTY) before InternalCopy copies into
     /// self. VariantCopy clears its destination first, so leftover bytes must not look like a live
     /// value.
     /// </summary>
@@ -2158,7 +2158,7 @@ internal partial class Module1 {
     internal static unsafe ATL.CComVariant* Construct(ATL.CComVariant* self, ATL.CComVariant* varSrc)
     {
         *(short*)self = 0;
-        coo(self, (tagVARIANT*)varSrc);
+        InternalCopy(self, (tagVARIANT*)varSrc);
         return self;
     }
 
@@ -2206,7 +2206,7 @@ internal partial class Module1 {
     /// 1024 wide characters is the capacity of the whole destination, including the text already in
     /// it. wcscat_s fails instead of writing past that capacity.
     /// </summary>
-    internal static unsafe int AppendText(d.lb* _Dest, char* _Source) => wcscat_s((char*)_Dest, 1024UL, _Source);
+    internal static unsafe int AppendText(a.FileNameBuffer* _Dest, char* _Source) => wcscat_s((char*)_Dest, 1024UL, _Source);
 
     internal static unsafe void Destroy(ThreadNode* self)
     { }
@@ -2230,38 +2230,38 @@ internal partial class Module1 {
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     internal static unsafe bool IsEmpty(std.du* self) => cqy(self) == 0UL;
 
-    internal static unsafe ThreadNode** Dereference(std.ps* self) => crv((std.pr*)self);
+    internal static unsafe ThreadNode** Dereference(std.ThreadNodeIterator* self) => crv((std.ThreadNodeIteratorBase*)self);
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.pr* self, std.pr* _Right) => !crw(self, _Right);
+    internal static unsafe bool NotEqual(std.ThreadNodeIteratorBase* self, std.ThreadNodeIteratorBase* _Right) => !crw(self, _Right);
 
-    internal static unsafe std.ps* Construct(std.ps* self, ThreadNode** _Ptr, std._Container_base_aux* _Pvector)
+    internal static unsafe std.ThreadNodeIterator* Construct(std.ThreadNodeIterator* self, ThreadNode** _Ptr, std._Container_base_aux* _Pvector)
     {
-        csg((std.pr*)self, _Ptr, _Pvector);
+        csg((std.ThreadNodeIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
-    internal static unsafe std.ps* Increment(std.ps* self)
+    internal static unsafe std.ThreadNodeIterator* Increment(std.ThreadNodeIterator* self)
     {
-        csh((std.pr*)self);
-        std.ps* result = self;
+        csh((std.ThreadNodeIteratorBase*)self);
+        std.ThreadNodeIterator* result = self;
         return result;
     }
 
-    internal static unsafe std.ps* SubtractOffset(std.ps* self, long _Off)
+    internal static unsafe std.ThreadNodeIterator* SubtractOffset(std.ThreadNodeIterator* self, long _Off)
     {
-        std.ps* result = AddOffset(self, -_Off);
+        std.ThreadNodeIterator* result = AddOffset(self, -_Off);
         return result;
     }
 
-    internal static unsafe std.pt* Construct(std.pt* self, Thread** _Ptr, std._Container_base_aux* _Pvector)
+    internal static unsafe std.ThreadIterator* Construct(std.ThreadIterator* self, Thread** _Ptr, std._Container_base_aux* _Pvector)
     {
-        csu((std.pq*)self, _Ptr, _Pvector);
+        csu((std.ThreadIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.pq* self, std.pq* _Right) => !csv(self, _Right);
+    internal static unsafe bool NotEqual(std.ThreadIteratorBase* self, std.ThreadIteratorBase* _Right) => !csv(self, _Right);
 
     internal static unsafe std.pu* Construct(std.pu* self)
     {
@@ -2275,24 +2275,24 @@ internal partial class Module1 {
         return self;
     }
 
-    internal static unsafe std.ps* AddOffset(std.ps* self, long _Off)
+    internal static unsafe std.ThreadNodeIterator* AddOffset(std.ThreadNodeIterator* self, long _Off)
     {
-        csz((std.pr*)self, _Off);
-        std.ps* result = self;
+        csz((std.ThreadNodeIteratorBase*)self, _Off);
+        std.ThreadNodeIterator* result = self;
         return result;
     }
 
-    internal static unsafe std.pt* AddOffset(std.pt* self, long _Off)
+    internal static unsafe std.ThreadIterator* AddOffset(std.ThreadIterator* self, long _Off)
     {
-        cta((std.pq*)self, _Off);
-        std.pt* result = self;
+        cta((std.ThreadIteratorBase*)self, _Off);
+        std.ThreadIterator* result = self;
         return result;
     }
 
-    internal static unsafe std.eq* AddOffset(std.eq* self, long _Off)
+    internal static unsafe std.WStringIterator* AddOffset(std.WStringIterator* self, long _Off)
     {
-        ctb((std.ej*)self, _Off);
-        std.eq* result = self;
+        ctb((std.WStringIteratorBase*)self, _Off);
+        std.WStringIterator* result = self;
         return result;
     }
 
@@ -2320,7 +2320,7 @@ internal partial class Module1 {
         return result;
     }
 
-    internal static unsafe void UninitializedFill(Thread** _First, ulong _Count, Thread** _Val, std.dv* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
+    internal static unsafe void UninitializedFill(Thread** _First, ulong _Count, Thread** _Val, std.ThreadAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
         cum(_First, _Count, _Val);
     }
@@ -2337,7 +2337,7 @@ internal partial class Module1 {
         return result;
     }
 
-    internal static unsafe void UninitializedFill(ThreadNode** _First, ulong _Count, ThreadNode** _Val, std.dz* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
+    internal static unsafe void UninitializedFill(ThreadNode** _First, ulong _Count, ThreadNode** _Val, std.ThreadNodeAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
         cun(_First, _Count, _Val);
     }
@@ -2346,9 +2346,9 @@ internal partial class Module1 {
 
     internal static unsafe std._Undefined_move_tag MoveCategory(ThreadNode*** iterator) => default;
 
-    internal static unsafe std._Swap_move_tag MoveCategory(std.ek** iterator) => default;
+    internal static unsafe std._Swap_move_tag MoveCategory(std.WString** iterator) => default;
 
-    internal static unsafe void ConstructElement(std.em* self, std.ek* _Ptr, std.ek* _Val)
+    internal static unsafe void ConstructElement(std.WStringAllocator* self, std.WString* _Ptr, std.WString* _Val)
     {
         cuu(_Ptr, _Val);
     }
@@ -2357,13 +2357,13 @@ internal partial class Module1 {
 
     internal static unsafe ThreadNode** CheckedBase(ThreadNode*** _It, std._Unchanged_checked_iterator_base_type_tag tag) => *_It;
 
-    internal static unsafe Thread** UninitializedMove(Thread** _First, Thread** _Last, Thread** _Dest, std.dv* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
+    internal static unsafe Thread** UninitializedMove(Thread** _First, Thread** _Last, Thread** _Dest, std.ThreadAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
         Thread** result = cuz(_First, _Last, _Dest, _Al);
         return result;
     }
 
-    internal static unsafe ThreadNode** UninitializedMove(ThreadNode** _First, ThreadNode** _Last, ThreadNode** _Dest, std.dz* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
+    internal static unsafe ThreadNode** UninitializedMove(ThreadNode** _First, ThreadNode** _Last, ThreadNode** _Dest, std.ThreadNodeAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
         ThreadNode** result = cva(_First, _Last, _Dest, _Al);
         return result;
@@ -2381,12 +2381,12 @@ internal partial class Module1 {
         return result;
     }
 
-    internal static unsafe void Swap(std.ek* _Left, std.ek* _Right)
+    internal static unsafe void Swap(std.WString* _Left, std.WString* _Right)
     {
         SwapValues(_Left, _Right);
     }
 
-    internal static unsafe void SwapValues(std.ek* _Left, std.ek* _Right)
+    internal static unsafe void SwapValues(std.WString* _Left, std.WString* _Right)
     {
         WStringSwap(_Left, _Right);
     }

@@ -1,6 +1,6 @@
 // Stand-in declarations for the Microsoft C/C++ runtime and C++/CLI support types (msvcrt, msvcp,
-// msvcm: std containers and iterators, exceptions, locale, module start-up) that the native half
-// of 004_Dorsarix names. All are opaque: only code that no job reaches uses them.
+// msvcm: std containers and iterators, exceptions, locale, module start-up) that the native halves
+// of 004_Dorsarix and 005_Dorsarix name. All are opaque: only code that no job reaches uses them.
 internal struct GcRoot { }
 internal struct _iobuf { }
 internal struct _s__ThrowInfo { }
@@ -14,10 +14,10 @@ namespace CrtImplementationDetails
     internal static class Progress { internal enum State { __uninitialized } }
 }
 
-namespace d
+namespace a
 {
-    internal struct eg { }
-    internal struct lb { }
+    internal struct FileNameBuffer { }
+    internal struct PathBuffer { }
 }
 
 namespace std
@@ -37,45 +37,45 @@ namespace std
     internal struct random_access_iterator_tag { }
     internal struct exception { }
     internal struct locale { internal struct facet { } }
-    internal struct ap { }
+    internal struct String { }
     internal struct bl { }
     internal struct du { }
-    internal struct dv { }
+    internal struct ThreadAllocator { }
     internal struct dy { }
-    internal struct dz { }
+    internal struct ThreadNodeAllocator { }
     internal struct ec { }
     internal struct ed { }
     internal struct ee { }
-    internal struct ef { }
-    internal struct ej { }
-    internal struct ek { }
-    internal struct em { }
+    internal struct AuxContainerAllocator { }
+    internal struct WStringIteratorBase { }
+    internal struct WString { }
+    internal struct WStringAllocator { }
     internal struct ep { }
-    internal struct eq { }
+    internal struct WStringIterator { }
     internal struct er { }
     internal struct es { }
     internal struct et { }
     internal struct eu { }
-    internal struct gt { }
-    internal struct gx { }
-    internal struct hh { }
-    internal struct hi { }
+    internal struct ByteIteratorBase { }
+    internal struct ByteVector { }
+    internal struct ByteIterator { }
+    internal struct ByteAllocator { }
     internal struct hl { }
     internal struct ho { }
     internal struct hq { }
     internal struct hs { }
-    internal struct iq { }
-    internal struct ir { }
-    internal struct it { }
+    internal struct UIntIteratorBase { }
+    internal struct UIntVector { }
+    internal struct UIntAllocator { }
     internal struct iw { }
-    internal struct ix { }
+    internal struct UIntIterator { }
     internal struct iy { }
     internal struct iz { }
     internal struct ja { }
-    internal struct pq { }
-    internal struct pr { }
-    internal struct ps { }
-    internal struct pt { }
+    internal struct ThreadIteratorBase { }
+    internal struct ThreadNodeIteratorBase { }
+    internal struct ThreadNodeIterator { }
+    internal struct ThreadIterator { }
     internal struct pu { }
     internal struct pv { }
     internal struct pw { }

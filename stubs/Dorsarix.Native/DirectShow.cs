@@ -28,15 +28,8 @@ internal struct MatchPinName { }
 internal struct MatchPinDirectionAndConnection { }
 internal struct MatchPinDirectionAndCategory { }
 
-namespace a
-{
-    internal struct FileNameBuffer { }
-    internal struct PathBuffer { }
-}
-
 namespace std
 {
-    internal struct AuxContainerAllocator { }
     internal struct ContainerBase { }
     internal struct ContainerHolder { }
     internal struct ElementPointer { }
@@ -51,11 +44,6 @@ namespace std
     internal struct SurfaceVector { }
     internal struct SurfaceVectorStorage { }
     internal struct SurfaceVectorStorageBase { }
-    internal struct ThreadAllocator { }
-    internal struct ThreadIterator { }
-    internal struct ThreadNodeAllocator { }
-    internal struct ThreadNodeIterator { }
-    internal struct ThreadNodeIteratorBase { }
     internal struct ThreadNodeVector { }
     internal struct ThreadVector { }
     internal struct VectorBase { }
