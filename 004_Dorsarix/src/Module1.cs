@@ -930,7 +930,7 @@ internal partial class Module1 {
     /// </summary>
     internal static unsafe void* DeletingDestroy(std._Fac_node* self, uint flags)
     {
-        bug(self);
+        Destroy(self);
         if ((flags & 1U) != 0U)
             delete((void*)self);
         return (void*)self;
@@ -980,9 +980,9 @@ internal partial class Module1 {
     internal static unsafe void Destroy(CImage* self)
     { }
 
-    internal static unsafe void Destroy(std.dy* self) => bvm((std.ed*)self);
+    internal static unsafe void Destroy(std.dy* self) => Destroy((std.ed*)self);
 
-    internal static unsafe void Destroy(std.ec* self) => bvr((std.ee*)self);
+    internal static unsafe void Destroy(std.ec* self) => Destroy((std.ee*)self);
 
     internal static unsafe std.ThreadAllocator* Construct(std.ThreadAllocator* self) => self;
 
@@ -1063,7 +1063,7 @@ internal partial class Module1 {
 
     internal static unsafe void* @new(ulong size, void* _Where) => _Where;
 
-    internal static unsafe void Destroy(Gdiplus.Bitmap* self) => bxf((Gdiplus.Image*)self);
+    internal static unsafe void Destroy(Gdiplus.Bitmap* self) => Destroy((Gdiplus.Image*)self);
 
     /// <summary>
     /// Memory for GDI+ objects comes from GdipAlloc and has to go back through GdipFree, never
@@ -1110,7 +1110,7 @@ internal partial class Module1 {
         return true;
     }
 
-    internal static unsafe void Destroy(std.ep* self) => byr((std.er*)self);
+    internal static unsafe void Destroy(std.ep* self) => Destroy((std.er*)self);
 
     internal static unsafe std.WStringAllocator* Construct(std.WStringAllocator* self) => self;
 
@@ -1126,12 +1126,12 @@ internal partial class Module1 {
 
     internal static unsafe std.WStringIterator* Construct(std.WStringIterator* self, std.WString* _Ptr, std._Container_base_aux* _Pvector)
     {
-        bzd((std.WStringIteratorBase*)self, _Ptr, _Pvector);
+        Construct((std.WStringIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.WStringIteratorBase* self, std.WStringIteratorBase* _Right) => !bze(self, _Right);
+    internal static unsafe bool NotEqual(std.WStringIteratorBase* self, std.WStringIteratorBase* _Right) => !Equal(self, _Right);
 
     /// <summary>
     /// 461168601842738790 is ulong.MaxValue / 40, rounded down.
@@ -1681,7 +1681,7 @@ internal partial class Module1 {
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     internal static unsafe bool IsEmpty(std.ByteVector* self) => Size(self) == 0UL;
 
-    internal static unsafe void Destroy(std.hl* self) => cfz((std.ho*)self);
+    internal static unsafe void Destroy(std.hl* self) => Destroy((std.ho*)self);
 
     internal static unsafe std.ByteAllocator* Construct(std.ByteAllocator* self) => self;
 
@@ -1690,7 +1690,7 @@ internal partial class Module1 {
 
     internal static unsafe std.ByteIterator* Construct(std.ByteIterator* self, byte* _Ptr, std._Container_base_aux* _Pvector)
     {
-        cgm((std.ByteIteratorBase*)self, _Ptr, _Pvector);
+        Construct((std.ByteIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
@@ -1725,13 +1725,13 @@ internal partial class Module1 {
 
     internal static unsafe std.ByteIterator* AddOffset(std.ByteIterator* self, long _Off)
     {
-        cgv((std.ByteIteratorBase*)self, _Off);
+        AddOffset((std.ByteIteratorBase*)self, _Off);
         std.ByteIterator* result = self;
         return result;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.ByteIteratorBase* self, std.ByteIteratorBase* _Right) => !cgw(self, _Right);
+    internal static unsafe bool NotEqual(std.ByteIteratorBase* self, std.ByteIteratorBase* _Right) => !Equal(self, _Right);
 
     internal static unsafe std.AuxContainerAllocator* Construct(std.AuxContainerAllocator* self, std.ByteAllocator* other) => self;
 
@@ -1765,14 +1765,14 @@ internal partial class Module1 {
 
     internal static unsafe void UninitializedFill(byte* _First, ulong _Count, byte* _Val, std.ByteAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
-        chw(_First, _Count, _Val);
+        FillN(_First, _Count, _Val);
     }
 
     internal static unsafe byte* CheckedBase(byte** _It, std._Unchanged_checked_iterator_base_type_tag tag) => *_It;
 
     internal static unsafe byte* UninitializedMove(byte* _First, byte* _Last, byte* _Dest, std.ByteAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        byte* result = chz(_First, _Last, _Dest, _Al);
+        byte* result = CopyUninitialized(_First, _Last, _Dest, _Al);
         return result;
     }
 
@@ -1928,21 +1928,21 @@ internal partial class Module1 {
 
     internal static unsafe j.__l5.PNG* Construct(j.__l5.PNG* self)
     {
-        cje((j.__l5.PNG.Info*)self);
+        Construct((j.__l5.PNG.Info*)self);
         return self;
     }
 
-    internal static unsafe void Destroy(j.__l5.PNG* self) => cjf((j.__l5.PNG.Info*)self);
+    internal static unsafe void Destroy(j.__l5.PNG* self) => Destroy((j.__l5.PNG.Info*)self);
 
     internal static unsafe j.__l2.Zlib.HuffmanTree* Construct(j.__l2.Zlib.HuffmanTree* self)
     {
-        cji((std.UIntVector*)self);
+        Construct((std.UIntVector*)self);
         return self;
     }
 
-    internal static unsafe void Destroy(j.__l2.Zlib.HuffmanTree* self) => cjj((std.UIntVector*)self);
+    internal static unsafe void Destroy(j.__l2.Zlib.HuffmanTree* self) => Destroy((std.UIntVector*)self);
 
-    internal static unsafe void Destroy(std.iw* self) => cjx((std.iy*)self);
+    internal static unsafe void Destroy(std.iw* self) => Destroy((std.iy*)self);
 
     internal static unsafe std.UIntAllocator* Construct(std.UIntAllocator* self) => self;
 
@@ -1958,19 +1958,19 @@ internal partial class Module1 {
 
     internal static unsafe std.UIntIterator* Construct(std.UIntIterator* self, uint* _Ptr, std._Container_base_aux* _Pvector)
     {
-        cko((std.UIntIteratorBase*)self, _Ptr, _Pvector);
+        Construct((std.UIntIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
     internal static unsafe std.UIntIterator* AddOffset(std.UIntIterator* self, long _Off)
     {
-        ckp((std.UIntIteratorBase*)self, _Off);
+        AddOffset((std.UIntIteratorBase*)self, _Off);
         std.UIntIterator* result = self;
         return result;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.UIntIteratorBase* self, std.UIntIteratorBase* _Right) => !ckq(self, _Right);
+    internal static unsafe bool NotEqual(std.UIntIteratorBase* self, std.UIntIteratorBase* _Right) => !Equal(self, _Right);
 
     internal static unsafe ulong MaxSize(std.UIntAllocator* self)
     {
@@ -2030,7 +2030,7 @@ internal partial class Module1 {
 
     internal static unsafe void UninitializedFill(uint* _First, ulong _Count, uint* _Val, std.UIntAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
-        clz(_First, _Count, _Val);
+        FillN(_First, _Count, _Val);
     }
 
     internal static unsafe byte* CheckedBase(std.ByteIteratorBase* _It)
@@ -2048,7 +2048,7 @@ internal partial class Module1 {
 
     internal static unsafe uint* UninitializedMove(uint* _First, uint* _Last, uint* _Dest, std.UIntAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        uint* result = cmd(_First, _Last, _Dest, _Al);
+        uint* result = CopyUninitialized(_First, _Last, _Dest, _Al);
         return result;
     }
 
@@ -2108,7 +2108,7 @@ internal partial class Module1 {
     [System.Runtime.CompilerServices.SpecialName]
     internal static unsafe ATL.jl* Construct(ATL.jl* self, ATL.jl* lp)
     {
-        cpa((ATL.kc*)self, *(long*)lp);
+        Construct((ATL.kc*)self, *(long*)lp);
         return self;
     }
 
@@ -2119,7 +2119,7 @@ internal partial class Module1 {
         return self;
     }
 
-    internal static unsafe void Destroy(ATL.jr* self) => cpd((ATL.kd*)self);
+    internal static unsafe void Destroy(ATL.jr* self) => Destroy((ATL.kd*)self);
 
     [System.Runtime.CompilerServices.SpecialName]
     internal static unsafe ATL.CComBSTR* Construct(ATL.CComBSTR* self, ATL.CComBSTR* src)
@@ -2198,7 +2198,7 @@ internal partial class Module1 {
 
     internal static unsafe ATL.jr* Construct(ATL.jr* self, IUnknown* lp)
     {
-        cpe((ATL.kd*)self, lp);
+        Construct((ATL.kd*)self, lp);
         return self;
     }
 
@@ -2213,7 +2213,7 @@ internal partial class Module1 {
 
     internal static unsafe void* DeletingDestroy(Thread* self, uint flags)
     {
-        cpw(self);
+        Destroy(self);
         if ((flags & 1U) > 0U)
             delete((void*)self);
         return (void*)self;
@@ -2228,22 +2228,22 @@ internal partial class Module1 {
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool IsEmpty(std.du* self) => cqy(self) == 0UL;
+    internal static unsafe bool IsEmpty(std.du* self) => Size(self) == 0UL;
 
-    internal static unsafe ThreadNode** Dereference(std.ThreadNodeIterator* self) => crv((std.ThreadNodeIteratorBase*)self);
+    internal static unsafe ThreadNode** Dereference(std.ThreadNodeIterator* self) => Dereference((std.ThreadNodeIteratorBase*)self);
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.ThreadNodeIteratorBase* self, std.ThreadNodeIteratorBase* _Right) => !crw(self, _Right);
+    internal static unsafe bool NotEqual(std.ThreadNodeIteratorBase* self, std.ThreadNodeIteratorBase* _Right) => !Equal(self, _Right);
 
     internal static unsafe std.ThreadNodeIterator* Construct(std.ThreadNodeIterator* self, ThreadNode** _Ptr, std._Container_base_aux* _Pvector)
     {
-        csg((std.ThreadNodeIteratorBase*)self, _Ptr, _Pvector);
+        Construct((std.ThreadNodeIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
     internal static unsafe std.ThreadNodeIterator* Increment(std.ThreadNodeIterator* self)
     {
-        csh((std.ThreadNodeIteratorBase*)self);
+        Increment((std.ThreadNodeIteratorBase*)self);
         std.ThreadNodeIterator* result = self;
         return result;
     }
@@ -2256,12 +2256,12 @@ internal partial class Module1 {
 
     internal static unsafe std.ThreadIterator* Construct(std.ThreadIterator* self, Thread** _Ptr, std._Container_base_aux* _Pvector)
     {
-        csu((std.ThreadIteratorBase*)self, _Ptr, _Pvector);
+        Construct((std.ThreadIteratorBase*)self, _Ptr, _Pvector);
         return self;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool NotEqual(std.ThreadIteratorBase* self, std.ThreadIteratorBase* _Right) => !csv(self, _Right);
+    internal static unsafe bool NotEqual(std.ThreadIteratorBase* self, std.ThreadIteratorBase* _Right) => !Equal(self, _Right);
 
     internal static unsafe std.pu* Construct(std.pu* self)
     {
@@ -2277,21 +2277,21 @@ internal partial class Module1 {
 
     internal static unsafe std.ThreadNodeIterator* AddOffset(std.ThreadNodeIterator* self, long _Off)
     {
-        csz((std.ThreadNodeIteratorBase*)self, _Off);
+        AddOffset((std.ThreadNodeIteratorBase*)self, _Off);
         std.ThreadNodeIterator* result = self;
         return result;
     }
 
     internal static unsafe std.ThreadIterator* AddOffset(std.ThreadIterator* self, long _Off)
     {
-        cta((std.ThreadIteratorBase*)self, _Off);
+        AddOffset((std.ThreadIteratorBase*)self, _Off);
         std.ThreadIterator* result = self;
         return result;
     }
 
     internal static unsafe std.WStringIterator* AddOffset(std.WStringIterator* self, long _Off)
     {
-        ctb((std.WStringIteratorBase*)self, _Off);
+        AddOffset((std.WStringIteratorBase*)self, _Off);
         std.WStringIterator* result = self;
         return result;
     }
@@ -2322,7 +2322,7 @@ internal partial class Module1 {
 
     internal static unsafe void UninitializedFill(Thread** _First, ulong _Count, Thread** _Val, std.ThreadAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
-        cum(_First, _Count, _Val);
+        FillN(_First, _Count, _Val);
     }
 
     internal static unsafe ThreadNode** CheckedBase(ThreadNode*** _It)
@@ -2339,7 +2339,7 @@ internal partial class Module1 {
 
     internal static unsafe void UninitializedFill(ThreadNode** _First, ulong _Count, ThreadNode** _Val, std.ThreadNodeAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
     {
-        cun(_First, _Count, _Val);
+        FillN(_First, _Count, _Val);
     }
 
     internal static unsafe std._Undefined_move_tag MoveCategory(Thread*** iterator) => default;
@@ -2350,7 +2350,7 @@ internal partial class Module1 {
 
     internal static unsafe void ConstructElement(std.WStringAllocator* self, std.WString* _Ptr, std.WString* _Val)
     {
-        cuu(_Ptr, _Val);
+        ConstructElementValue(_Ptr, _Val);
     }
 
     internal static unsafe Thread** CheckedBase(Thread*** _It, std._Unchanged_checked_iterator_base_type_tag tag) => *_It;
@@ -2359,13 +2359,13 @@ internal partial class Module1 {
 
     internal static unsafe Thread** UninitializedMove(Thread** _First, Thread** _Last, Thread** _Dest, std.ThreadAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        Thread** result = cuz(_First, _Last, _Dest, _Al);
+        Thread** result = CopyUninitialized(_First, _Last, _Dest, _Al);
         return result;
     }
 
     internal static unsafe ThreadNode** UninitializedMove(ThreadNode** _First, ThreadNode** _Last, ThreadNode** _Dest, std.ThreadNodeAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        ThreadNode** result = cva(_First, _Last, _Dest, _Al);
+        ThreadNode** result = CopyUninitialized(_First, _Last, _Dest, _Al);
         return result;
     }
 
