@@ -631,7 +631,7 @@ internal partial class Module1 {
         }
         catch
         {
-            ThrowNestedModuleLoadException(innerException, (System.Exception)null);
+            ThrowNestedModuleLoadException(innerException, null);
         }
     }
 
@@ -676,8 +676,8 @@ internal partial class Module1 {
         catch
         {
             if (flag)
-                Cleanup(self, (System.Exception)null);
-            ThrowModuleLoadException(GetGcRoot((GcRoot*)self), (System.Exception)null);
+                Cleanup(self, null);
+            ThrowModuleLoadException(GetGcRoot((GcRoot*)self), null);
         }
     }
 
@@ -695,7 +695,7 @@ internal partial class Module1 {
         // GCHandle.Alloc with a null target makes a normal (strong) handle that AssignGcRoot later
         // points at a string. The handle is kept in the first pointer-sized field of self. Every
         // Construct needs exactly one Destroy, or the handle and its target stay alive.
-        System.IntPtr handle = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(((object)null));
+        System.IntPtr handle = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(null);
         *(void**)self = handle.ToPointer();
         return self;
     }
@@ -719,7 +719,7 @@ internal partial class Module1 {
         System.Runtime.InteropServices.GCHandle gcHandle = (System.Runtime.InteropServices.GCHandle)ptr;
         // Only the handle's target changes, so the previous message string becomes collectable
         // while the same handle is reused.
-        gcHandle.Target = (object)t;
+        gcHandle.Target = t;
         return self;
     }
 
@@ -932,8 +932,8 @@ internal partial class Module1 {
     {
         Destroy(self);
         if ((flags & 1U) != 0U)
-            delete((void*)self);
-        return (void*)self;
+            delete(self);
+        return self;
     }
 
     [System.Runtime.CompilerServices.SpecialName]
@@ -973,8 +973,8 @@ internal partial class Module1 {
     {
         buy(self);
         if ((flags & 1U) != 0U)
-            delete((void*)self);
-        return (void*)self;
+            delete(self);
+        return self;
     }
 
     internal static unsafe void Destroy(CImage* self)
@@ -1000,19 +1000,19 @@ internal partial class Module1 {
     /// </summary>
     internal static unsafe void Deallocate(std.ThreadAllocator* self, Thread** _Ptr, ulong count)
     {
-        delete((void*)_Ptr);
+        delete(_Ptr);
     }
 
     internal static unsafe Thread** Allocate(std.ThreadAllocator* self, ulong _Count) => AllocateThreadPointers(_Count, 0);
 
     internal static unsafe void Deallocate(std.AuxContainerAllocator* self, std._Aux_cont* _Ptr, ulong count)
     {
-        delete((void*)_Ptr);
+        delete(_Ptr);
     }
 
     internal static unsafe void Deallocate(std.ThreadNodeAllocator* self, ThreadNode** _Ptr, ulong count)
     {
-        delete((void*)_Ptr);
+        delete(_Ptr);
     }
 
     internal static unsafe ThreadNode** Allocate(std.ThreadNodeAllocator* self, ulong _Count) => AllocateNodePointers(_Count, 0);
@@ -1119,7 +1119,7 @@ internal partial class Module1 {
 
     internal static unsafe void Deallocate(std.WStringAllocator* self, std.WString* _Ptr, ulong count)
     {
-        delete((void*)_Ptr);
+        delete(_Ptr);
     }
 
     internal static unsafe std.WString* Allocate(std.WStringAllocator* self, ulong _Count) => AllocateWStrings(_Count, 0);
@@ -1154,14 +1154,12 @@ internal partial class Module1 {
 
     internal static unsafe std.WString* CheckedBase(std.WString** _It)
     {
-        std.WString* result = CheckedBase(_It, default);
-        return result;
+        return CheckedBase(_It, default);
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, std.WString** first, std.WString** last)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std._Nonscalar_ptr_iterator_tag PtrCategory(std.WString** first, std.WString** last)
@@ -1173,8 +1171,7 @@ internal partial class Module1 {
 
     internal static unsafe std.WString* CheckedBase(std.WString** _It, std._Unchanged_checked_iterator_base_type_tag tag)
     {
-        std.WString* result = *_It;
-        return result;
+        return *_It;
     }
 
     internal static unsafe void DestroyObject(std.WString* _Ptr)
@@ -1186,14 +1183,13 @@ internal partial class Module1 {
     {
         WStringDestroy(self);
         if ((flags & 1U) != 0U)
-            delete((void*)self);
-        return (void*)self;
+            delete(self);
+        return self;
     }
 
     internal static unsafe std._Container_base_aux* GetContainer(std._Aux_cont* self)
     {
-        std._Container_base_aux* result = *(std._Container_base_aux**)self;
-        return result;
+        return *(std._Container_base_aux**)self;
     }
 
     /// <summary>
@@ -1468,7 +1464,7 @@ internal partial class Module1 {
         uint result;
         // 0 and 255 are also multiples of 85 and 17, so this test has to come first to return 1
         // for them.
-        if (value == 0 || (int)value == byte.MaxValue)
+        if (value == 0 || value == byte.MaxValue)
             result = 1U;
         else if (value % 17 == 0)
             result = value % 85 == 0 ? 2U : 4U;
@@ -1489,7 +1485,7 @@ internal partial class Module1 {
         short num = (short)abs(a + b - c - c);
         short num1 = (short)abs(b - c);
         short num2 = (short)abs(a - c);
-        result = (int)num >= (int)num1 || (int)num >= (int)num2 ? ((int)num2 < (int)num1 ? (byte)b : (byte)a) : (byte)c;
+        result = num >= num1 || num >= num2 ? (num2 < num1 ? (byte)b : (byte)a) : (byte)c;
         return result;
     }
 
@@ -1585,8 +1581,7 @@ internal partial class Module1 {
             pointer = null;
         else
             pointer = ConstElementAt(@in, 0UL);
-        uint result = Decompress(@out, pointer, Size(@in), settings);
-        return result;
+        return Decompress(@out, pointer, Size(@in), settings);
     }
 
     internal static unsafe uint Compress(std.ByteVector* @out, std.ByteVector* @in, LodePNGCompressSettings* settings)
@@ -1597,15 +1592,13 @@ internal partial class Module1 {
             pointer = null;
         else
             pointer = ConstElementAt(@in, 0UL);
-        uint result = Compress(@out, pointer, Size(@in), settings);
-        return result;
+        return Compress(@out, pointer, Size(@in), settings);
     }
 
     internal static unsafe lodepng.State* CopyState(lodepng.State* self, lodepng.State* other)
     {
         lodepng_state_copy((LodePNGState*)self, (LodePNGState*)other);
-        lodepng.State* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe uint Decode(std.ByteVector* @out, uint* w, uint* h, std.ByteVector* @in, LodePNGColorType colortype, uint bitdepth)
@@ -1616,8 +1609,7 @@ internal partial class Module1 {
             pointer = null;
         else
             pointer = ConstElementAt(@in, 0UL);
-        uint result = Decode(@out, w, h, pointer, (ulong)(uint)Size(@in), colortype, bitdepth);
-        return result;
+        return Decode(@out, w, h, pointer, (ulong)(uint)Size(@in), colortype, bitdepth);
     }
 
     internal static unsafe uint Decode(std.ByteVector* @out, uint* w, uint* h, lodepng.State* state, std.ByteVector* @in)
@@ -1628,8 +1620,7 @@ internal partial class Module1 {
             pointer = null;
         else
             pointer = ConstElementAt(@in, 0UL);
-        uint result = Decode(@out, w, h, state, pointer, Size(@in));
-        return result;
+        return Decode(@out, w, h, state, pointer, Size(@in));
     }
 
     internal static unsafe uint Encode(std.ByteVector* @out, std.ByteVector* @in, uint w, uint h, LodePNGColorType colortype, uint bitdepth)
@@ -1696,7 +1687,7 @@ internal partial class Module1 {
 
     internal static unsafe void Deallocate(std.ByteAllocator* self, byte* _Ptr, ulong count)
     {
-        delete((void*)_Ptr);
+        delete(_Ptr);
     }
 
     internal static unsafe byte* Allocate(std.ByteAllocator* self, ulong _Count) => AllocateBytes(_Count, 0);
@@ -1726,8 +1717,7 @@ internal partial class Module1 {
     internal static unsafe std.ByteIterator* AddOffset(std.ByteIterator* self, long _Off)
     {
         AddOffset((std.ByteIteratorBase*)self, _Off);
-        std.ByteIterator* result = self;
-        return result;
+        return self;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
@@ -1737,20 +1727,17 @@ internal partial class Module1 {
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, byte** iterator)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe byte* CheckedBase(byte** _It)
     {
-        byte* result = CheckedBase(_It, default);
-        return result;
+        return CheckedBase(_It, default);
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, byte** first, byte** last)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std._Scalar_ptr_iterator_tag PtrCategory(byte** first, byte** last)
@@ -1772,8 +1759,7 @@ internal partial class Module1 {
 
     internal static unsafe byte* UninitializedMove(byte* _First, byte* _Last, byte* _Dest, std.ByteAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        byte* result = CopyUninitialized(_First, _Last, _Dest, _Al);
-        return result;
+        return CopyUninitialized(_First, _Last, _Dest, _Al);
     }
 
     internal static unsafe void Swap(byte* _Left, byte* _Right)
@@ -1922,8 +1908,7 @@ internal partial class Module1 {
         short pb = (short)(p > b ? p - b : b - p);
         short pc = (short)(p > c ? p - c : c - p);
         short predictor = pa <= pb && pa <= pc ? a : (pb <= pc ? b : c);
-        byte result = (byte)predictor;
-        return result;
+        return (byte)predictor;
     }
 
     internal static unsafe j.__l5.PNG* Construct(j.__l5.PNG* self)
@@ -1951,7 +1936,7 @@ internal partial class Module1 {
 
     internal static unsafe void Deallocate(std.UIntAllocator* self, uint* _Ptr, ulong count)
     {
-        delete((void*)_Ptr);
+        delete(_Ptr);
     }
 
     internal static unsafe uint* Allocate(std.UIntAllocator* self, ulong _Count) => AllocateUInts(_Count, 0);
@@ -1965,8 +1950,7 @@ internal partial class Module1 {
     internal static unsafe std.UIntIterator* AddOffset(std.UIntIterator* self, long _Off)
     {
         AddOffset((std.UIntIteratorBase*)self, _Off);
-        std.UIntIterator* result = self;
-        return result;
+        return self;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
@@ -2002,20 +1986,17 @@ internal partial class Module1 {
 
     internal static unsafe std.random_access_iterator_tag* IterCategoryAlt(std.random_access_iterator_tag* self, byte** iterator)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe uint* CheckedBase(uint** _It)
     {
-        uint* result = CheckedBase(_It, default);
-        return result;
+        return CheckedBase(_It, default);
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, uint** first, uint** last)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std._Scalar_ptr_iterator_tag PtrCategory(uint** first, uint** last)
@@ -2035,8 +2016,7 @@ internal partial class Module1 {
 
     internal static unsafe byte* CheckedBase(std.ByteIteratorBase* _It)
     {
-        byte* result = CheckedBase(_It, default(std._Different_checked_iterator_base_type_tag));
-        return result;
+        return CheckedBase(_It, default(std._Different_checked_iterator_base_type_tag));
     }
 
     internal static unsafe std._Scalar_ptr_iterator_tag PtrCategory(std.ByteIteratorBase* first, byte** last)
@@ -2048,26 +2028,22 @@ internal partial class Module1 {
 
     internal static unsafe uint* UninitializedMove(uint* _First, uint* _Last, uint* _Dest, std.UIntAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        uint* result = CopyUninitialized(_First, _Last, _Dest, _Al);
-        return result;
+        return CopyUninitialized(_First, _Last, _Dest, _Al);
     }
 
     internal static unsafe byte* CheckedBase(std.ByteIteratorBase* _It, std._Different_checked_iterator_base_type_tag tag)
     {
-        byte* result = cmg(_It);
-        return result;
+        return cmg(_It);
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, uint** iterator)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe byte* UncheckedBase(byte** _It)
     {
-        byte* result = UncheckedBase(_It, default);
-        return result;
+        return UncheckedBase(_It, default);
     }
 
     internal static unsafe std._Scalar_ptr_iterator_tag PtrCategoryAlt(byte** first, byte** last)
@@ -2187,11 +2163,9 @@ internal partial class Module1 {
     /// </summary>
     internal static unsafe void* Detach(ATL.CHandle* self)
     {
-        void* result;
         void* handle = *(void**)self;
         *(long*)self = 0L;
-        result = handle;
-        return result;
+        return handle;
     }
 
     internal static unsafe ATL.CAtlReleaseManagedClassFactories* Construct(ATL.CAtlReleaseManagedClassFactories* self) => self;
@@ -2215,16 +2189,16 @@ internal partial class Module1 {
     {
         Destroy(self);
         if ((flags & 1U) > 0U)
-            delete((void*)self);
-        return (void*)self;
+            delete(self);
+        return self;
     }
 
     internal static unsafe void* DeletingDestroy(ThreadNode* self, uint flags)
     {
         Destroy(self);
         if ((flags & 1U) > 0U)
-            delete((void*)self);
-        return (void*)self;
+            delete(self);
+        return self;
     }
 
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
@@ -2244,14 +2218,12 @@ internal partial class Module1 {
     internal static unsafe std.ThreadNodeIterator* Increment(std.ThreadNodeIterator* self)
     {
         Increment((std.ThreadNodeIteratorBase*)self);
-        std.ThreadNodeIterator* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std.ThreadNodeIterator* SubtractOffset(std.ThreadNodeIterator* self, long _Off)
     {
-        std.ThreadNodeIterator* result = AddOffset(self, -_Off);
-        return result;
+        return AddOffset(self, -_Off);
     }
 
     internal static unsafe std.ThreadIterator* Construct(std.ThreadIterator* self, Thread** _Ptr, std._Container_base_aux* _Pvector)
@@ -2278,22 +2250,19 @@ internal partial class Module1 {
     internal static unsafe std.ThreadNodeIterator* AddOffset(std.ThreadNodeIterator* self, long _Off)
     {
         AddOffset((std.ThreadNodeIteratorBase*)self, _Off);
-        std.ThreadNodeIterator* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std.ThreadIterator* AddOffset(std.ThreadIterator* self, long _Off)
     {
         AddOffset((std.ThreadIteratorBase*)self, _Off);
-        std.ThreadIterator* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std.WStringIterator* AddOffset(std.WStringIterator* self, long _Off)
     {
         AddOffset((std.WStringIteratorBase*)self, _Off);
-        std.WStringIterator* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std.pw* Construct(std.pw* self)
@@ -2310,14 +2279,12 @@ internal partial class Module1 {
 
     internal static unsafe Thread** CheckedBase(Thread*** _It)
     {
-        Thread** result = CheckedBase(_It, default);
-        return result;
+        return CheckedBase(_It, default);
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, Thread*** first, Thread*** last)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe void UninitializedFill(Thread** _First, ulong _Count, Thread** _Val, std.ThreadAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
@@ -2327,14 +2294,12 @@ internal partial class Module1 {
 
     internal static unsafe ThreadNode** CheckedBase(ThreadNode*** _It)
     {
-        ThreadNode** result = CheckedBase(_It, default);
-        return result;
+        return CheckedBase(_It, default);
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, ThreadNode*** first, ThreadNode*** last)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe void UninitializedFill(ThreadNode** _First, ulong _Count, ThreadNode** _Val, std.ThreadNodeAllocator* allocator, std._Scalar_ptr_iterator_tag category, std._Range_checked_iterator_tag check)
@@ -2359,26 +2324,22 @@ internal partial class Module1 {
 
     internal static unsafe Thread** UninitializedMove(Thread** _First, Thread** _Last, Thread** _Dest, std.ThreadAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        Thread** result = CopyUninitialized(_First, _Last, _Dest, _Al);
-        return result;
+        return CopyUninitialized(_First, _Last, _Dest, _Al);
     }
 
     internal static unsafe ThreadNode** UninitializedMove(ThreadNode** _First, ThreadNode** _Last, ThreadNode** _Dest, std.ThreadNodeAllocator* _Al, std._Undefined_move_tag moveCategory, std._Range_checked_iterator_tag check)
     {
-        ThreadNode** result = CopyUninitialized(_First, _Last, _Dest, _Al);
-        return result;
+        return CopyUninitialized(_First, _Last, _Dest, _Al);
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, Thread*** iterator)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe std.random_access_iterator_tag* IterCategory(std.random_access_iterator_tag* self, ThreadNode*** iterator)
     {
-        std.random_access_iterator_tag* result = self;
-        return result;
+        return self;
     }
 
     internal static unsafe void Swap(std.WString* _Left, std.WString* _Right)
