@@ -487,12 +487,12 @@ internal partial class Module1
 	/// These getters read from the allocator when one is attached and fall back to the video
 	/// object's own fields when none is.
 	/// </summary>
-	internal unsafe static int GetVideoUintA(CVideo* h)
+	internal unsafe static int GetVideoWidth(CVideo* h)
 	{
 		int result;
 		if (*(int*)((int)h + 60) != 0)
 		{
-			result = (int)GetVideoUintA((CVMR9Allocator*)*(int*)((int)h + 60));
+			result = (int)GetVideoWidth((CVMR9Allocator*)*(int*)((int)h + 60));
 		}
 		else
 		{
@@ -501,12 +501,12 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static int GetVideoUintB(CVideo* h)
+	internal unsafe static int GetVideoHeight(CVideo* h)
 	{
 		int result;
 		if (*(int*)((int)h + 60) != 0)
 		{
-			result = (int)GetVideoUintB((CVMR9Allocator*)*(int*)((int)h + 60));
+			result = (int)GetVideoHeight((CVMR9Allocator*)*(int*)((int)h + 60));
 		}
 		else
 		{
@@ -515,12 +515,12 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static int GetVideoUintC(CVideo* h)
+	internal unsafe static int GetTextureWidth(CVideo* h)
 	{
 		int result;
 		if (*(int*)((int)h + 60) != 0)
 		{
-			result = (int)GetVideoUintC((CVMR9Allocator*)*(int*)((int)h + 60));
+			result = (int)GetTextureWidth((CVMR9Allocator*)*(int*)((int)h + 60));
 		}
 		else
 		{
@@ -529,12 +529,12 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static int GetVideoUintD(CVideo* h)
+	internal unsafe static int GetTextureHeight(CVideo* h)
 	{
 		int result;
 		if (*(int*)((int)h + 60) != 0)
 		{
-			result = (int)GetVideoUintD((CVMR9Allocator*)*(int*)((int)h + 60));
+			result = (int)GetTextureHeight((CVMR9Allocator*)*(int*)((int)h + 60));
 		}
 		else
 		{
@@ -543,12 +543,12 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static float GetVideoFloatA(CVideo* h)
+	internal unsafe static float GetTextureTu(CVideo* h)
 	{
 		float result;
 		if (*(int*)((int)h + 60) != 0)
 		{
-			result = GetVideoFloatA((CVMR9Allocator*)*(int*)((int)h + 60));
+			result = GetTextureTu((CVMR9Allocator*)*(int*)((int)h + 60));
 		}
 		else
 		{
@@ -557,12 +557,12 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static float GetVideoFloatB(CVideo* h)
+	internal unsafe static float GetTextureTv(CVideo* h)
 	{
 		float result;
 		if (*(int*)((int)h + 60) != 0)
 		{
-			result = GetVideoFloatB((CVMR9Allocator*)*(int*)((int)h + 60));
+			result = GetTextureTv((CVMR9Allocator*)*(int*)((int)h + 60));
 		}
 		else
 		{
@@ -571,19 +571,19 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static void ReleaseVideoA(CVideo* h)
+	internal unsafe static void LockVideo(CVideo* h)
 	{
 		if (*(int*)((int)h + 60) != 0)
 		{
-			aud(*(int*)((int)h + 60));
+			LockAllocator(*(int*)((int)h + 60));
 		}
 	}
 
-	internal unsafe static void ReleaseVideoB(CVideo* h)
+	internal unsafe static void UnlockVideo(CVideo* h)
 	{
 		if (*(int*)((int)h + 60) != 0)
 		{
-			aue(*(int*)((int)h + 60));
+			UnlockAllocator(*(int*)((int)h + 60));
 		}
 	}
 
@@ -889,37 +889,37 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static float GetVideoFloatB(CVMR9Allocator* h)
+	internal unsafe static float GetTextureTv(CVMR9Allocator* h)
 	{
 		float result = *(float*)((int)h + 40);
 		return result;
 	}
 
-	internal unsafe static float GetVideoFloatA(CVMR9Allocator* h)
+	internal unsafe static float GetTextureTu(CVMR9Allocator* h)
 	{
 		float result = *(float*)((int)h + 36);
 		return result;
 	}
 
-	internal unsafe static uint GetVideoUintD(CVMR9Allocator* h)
+	internal unsafe static uint GetTextureHeight(CVMR9Allocator* h)
 	{
 		uint result = (uint)(*(int*)((int)h + 32));
 		return result;
 	}
 
-	internal unsafe static uint GetVideoUintC(CVMR9Allocator* h)
+	internal unsafe static uint GetTextureWidth(CVMR9Allocator* h)
 	{
 		uint result = (uint)(*(int*)((int)h + 28));
 		return result;
 	}
 
-	internal unsafe static uint GetVideoUintB(CVMR9Allocator* h)
+	internal unsafe static uint GetVideoHeight(CVMR9Allocator* h)
 	{
 		uint result = (uint)(*(int*)((int)h + 24));
 		return result;
 	}
 
-	internal unsafe static uint GetVideoUintA(CVMR9Allocator* h)
+	internal unsafe static uint GetVideoWidth(CVMR9Allocator* h)
 	{
 		uint result = (uint)(*(int*)((int)h + 20));
 		return result;

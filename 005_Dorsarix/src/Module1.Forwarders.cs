@@ -15,8 +15,8 @@ internal partial class Module1
 
 	internal unsafe static char* SysAllocStringByteLen(int psz, uint len) => SysAllocStringByteLen((sbyte*)psz, len);
 
-	/// <summary>Video.Lock/Unlock reach the allocator lock through these names.</summary>
-	internal unsafe static void aud(int allocator) => LockAllocator((CVMR9Allocator*)allocator);
+	/// <summary>Video.Lock/Unlock reach the allocator lock through these int forms.</summary>
+	internal unsafe static void LockAllocator(int allocator) => LockAllocator((CVMR9Allocator*)allocator);
 
-	internal unsafe static void aue(int allocator) => UnlockAllocator((CVMR9Allocator*)allocator);
+	internal unsafe static void UnlockAllocator(int allocator) => UnlockAllocator((CVMR9Allocator*)allocator);
 }

@@ -321,17 +321,17 @@ namespace Dorsarix
 			}
 		}
 
-		public unsafe int VideoWidth => Module1.GetVideoUintA(m_video);
+		public unsafe int VideoWidth => Module1.GetVideoWidth(m_video);
 
-		public unsafe int VideoHeight => Module1.GetVideoUintB(m_video);
+		public unsafe int VideoHeight => Module1.GetVideoHeight(m_video);
 
-		public unsafe int TextureWidth => Module1.GetVideoUintC(m_video);
+		public unsafe int TextureWidth => Module1.GetTextureWidth(m_video);
 
-		public unsafe int TextureHeight => Module1.GetVideoUintD(m_video);
+		public unsafe int TextureHeight => Module1.GetTextureHeight(m_video);
 
-		public unsafe float Tu => Module1.GetVideoFloatA(m_video);
+		public unsafe float Tu => Module1.GetTextureTu(m_video);
 
-		public unsafe float Tv => Module1.GetVideoFloatB(m_video);
+		public unsafe float Tv => Module1.GetTextureTv(m_video);
 
 		public unsafe RenderModeType RenderMode => (RenderModeType)Module1.GetVideoRenderMode(m_video);
 
@@ -341,17 +341,17 @@ namespace Dorsarix
 		}
 
 		/// <summary>
-		/// Lock and Unlock call ReleaseVideoA and ReleaseVideoB respectively. Keep calls to them
+		/// Lock and Unlock call LockVideo and UnlockVideo respectively. Keep calls to them
 		/// paired.
 		/// </summary>
 		public unsafe void Lock()
 		{
-			Module1.ReleaseVideoA(m_video);
+			Module1.LockVideo(m_video);
 		}
 
 		public unsafe void Unlock()
 		{
-			Module1.ReleaseVideoB(m_video);
+			Module1.UnlockVideo(m_video);
 		}
 
 		public unsafe int BufferToDC(IntPtr ipDC)
