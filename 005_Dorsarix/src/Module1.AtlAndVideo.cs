@@ -106,7 +106,7 @@ internal partial class Module1
 		}
 	}
 
-	internal unsafe static ATL.ResetGgHandle* ResetGgHandle(ATL.ResetGgHandle* h)
+	internal unsafe static ATL.EnumMonikerPtr* ResetEnumMonikerPtr(ATL.EnumMonikerPtr* h)
 	{
 		ZeroEnumMonikerHolder((ATL.EnumMonikerHolder*)h);
 		return h;
@@ -124,7 +124,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetGhHandle* ResetGhHandle(ATL.ResetGhHandle* h)
+	internal unsafe static ATL.EnumPtr* ResetEnumPtr(ATL.EnumPtr* h)
 	{
 		ZeroEnumHolder((ATL.EnumHolder*)h);
 		return h;
@@ -136,7 +136,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetGiHandle* ResetGiHandle(ATL.ResetGiHandle* h)
+	internal unsafe static ATL.MonikerPtr* ResetMonikerPtr(ATL.MonikerPtr* h)
 	{
 		ZeroMonikerHolder((ATL.MonikerHolder*)h);
 		return h;
@@ -154,7 +154,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetGjHandle* ResetGjHandle(ATL.ResetGjHandle* h)
+	internal unsafe static ATL.PropertyBagPtr* ResetPropertyBagPtr(ATL.PropertyBagPtr* h)
 	{
 		ZeroPropertyBagHolder((ATL.PropertyBagHolder*)h);
 		return h;
@@ -172,7 +172,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetGkHandle* ResetGkHandle(ATL.ResetGkHandle* h, int nNull)
+	internal unsafe static ATL.EnumFiltersPtr* ResetEnumFiltersPtr(ATL.EnumFiltersPtr* h, int nNull)
 	{
 		ZeroEnumFiltersHolder((ATL.EnumFiltersHolder*)h, nNull);
 		return h;
@@ -190,13 +190,13 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetGlHandle* ResetGlHandle(ATL.ResetGlHandle* h)
+	internal unsafe static ATL.EnumPinsPtr* ResetEnumPinsPtr(ATL.EnumPinsPtr* h)
 	{
 		ZeroEnumPinsHolder((ATL.EnumPinsHolder*)h);
 		return h;
 	}
 
-	internal unsafe static ATL.ResetGlHandle* ResetGlHandle(ATL.ResetGlHandle* h, int nNull)
+	internal unsafe static ATL.EnumPinsPtr* ResetEnumPinsPtr(ATL.EnumPinsPtr* h, int nNull)
 	{
 		ZeroEnumPinsHolder((ATL.EnumPinsHolder*)h, nNull);
 		return h;
@@ -214,7 +214,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetGmHandle* ResetGmHandle(ATL.ResetGmHandle* h)
+	internal unsafe static ATL.PinPtr* ResetPinPtr(ATL.PinPtr* h)
 	{
 		ZeroPinHolder((ATL.PinHolder*)h);
 		return h;
@@ -238,7 +238,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetGnHandle* ResetGnHandle(ATL.ResetGnHandle* h)
+	internal unsafe static ATL.EnumMediaTypesPtr* ResetEnumMediaTypesPtr(ATL.EnumMediaTypesPtr* h)
 	{
 		ZeroEnumMediaTypesHolder((ATL.EnumMediaTypesHolder*)h);
 		return h;
@@ -256,13 +256,13 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.ResetEgHandle* ResetEgHandle(ATL.ResetEgHandle* h)
+	internal unsafe static ATL.FilterPtr* ResetFilterPtr(ATL.FilterPtr* h)
 	{
-		ZeroEoHolder((ATL.ResetEoHandle*)h);
+		ZeroFilterHolder((ATL.FilterHolder*)h);
 		return h;
 	}
 
-	internal unsafe static ATL.ResetGoHandle* ResetGoHandle(ATL.ResetGoHandle* h)
+	internal unsafe static ATL.DmoWrapperPtr* ResetDmoWrapperPtr(ATL.DmoWrapperPtr* h)
 	{
 		ZeroDmoWrapperHolder((ATL.DmoWrapperHolder*)h);
 		return h;
@@ -334,7 +334,7 @@ internal partial class Module1
 		return h;
 	}
 
-	internal unsafe static ATL.ResetEoHandle* ZeroEoHolder(ATL.ResetEoHandle* h)
+	internal unsafe static ATL.FilterHolder* ZeroFilterHolder(ATL.FilterHolder* h)
 	{
 		*(int*)h = 0;
 		return h;
@@ -937,20 +937,20 @@ internal partial class Module1
 	}
 
 	[SpecialName]
-	internal unsafe static ATL.BstrHolderHz* AssignHz(ATL.BstrHolderHz* h, ATL.BstrHolderHz* lp)
+	internal unsafe static ATL.BstrHolder* AssignBstrHolder(ATL.BstrHolder* h, ATL.BstrHolder* lp)
 	{
 		bfk((ATL.BstrBase*)h, *(int*)lp);
 		return h;
 	}
 
 	[SpecialName]
-	internal unsafe static ATL.ResetIaHandle* AssignIa(ATL.ResetIaHandle* h, ATL.ResetIaHandle* lp)
+	internal unsafe static ATL.UnknownPtr* AssignUnknownPtr(ATL.UnknownPtr* h, ATL.UnknownPtr* lp)
 	{
 		SetUnknown((ATL.UnknownHolder*)h, (IUnknown*)*(int*)lp);
 		return h;
 	}
 
-	internal unsafe static void ReleaseIb(ATL.UnknownHolder* h)
+	internal unsafe static void ReleaseUnknownHolder(ATL.UnknownHolder* h)
 	{
 		bfn((ATL.UnknownBase*)h);
 	}

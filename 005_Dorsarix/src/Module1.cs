@@ -78,14 +78,14 @@ internal partial class Module1
 		return h;
 	}
 
-	internal unsafe static ATL.ResetEoHandle* InitializePinSlot(ATL.ResetEoHandle* h, int nNull)
+	internal unsafe static ATL.FilterHolder* InitializeFilterHolder(ATL.FilterHolder* h, int nNull)
 	{
 		*(int*)h = 0;
 		return h;
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
-	internal unsafe static bool FilterDiffers(ATL.ResetEoHandle* h, IBaseFilter* pT)
+	internal unsafe static bool FilterDiffers(ATL.FilterHolder* h, IBaseFilter* pT)
 	{
 		bool result;
 		if (FilterMatches(h, pT))
@@ -165,7 +165,7 @@ internal partial class Module1
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
-	internal unsafe static bool FilterMatches(ATL.ResetEoHandle* h, IBaseFilter* pT)
+	internal unsafe static bool FilterMatches(ATL.FilterHolder* h, IBaseFilter* pT)
 	{
 		bool result;
 		// Compares pointer identity only. Two interface pointers to the same filter obtained
@@ -311,7 +311,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static void DestroyFsElement(ATL.SurfacePtr* h)
+	internal unsafe static void DestroySurfacePtr(ATL.SurfacePtr* h)
 	{
 		ReleaseSurfacePointer((ATL.SurfacePtrBase*)h);
 	}
@@ -361,7 +361,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static ATL.SurfacePtr* InitializeFsElement(ATL.SurfacePtr* h)
+	internal unsafe static ATL.SurfacePtr* InitializeSurfacePtr(ATL.SurfacePtr* h)
 	{
 		ClearSurfacePointer((ATL.SurfacePtrBase*)h);
 		return h;
@@ -394,7 +394,7 @@ internal partial class Module1
 		return (IDirect3DSurface9**)h;
 	}
 
-	internal unsafe static void ReleaseFyStorage(std.SurfaceVectorStorage* h)
+	internal unsafe static void ReleaseSurfaceStorage(std.SurfaceVectorStorage* h)
 	{
 		ReleaseSurfaceStorageBase((std.SurfaceVectorStorageBase*)h);
 	}
@@ -457,7 +457,7 @@ internal partial class Module1
 	}
 
 	[SpecialName]
-	internal unsafe static ATL.SurfacePtr* AssignFsElement(ATL.SurfacePtr* h, ATL.SurfacePtr* lp)
+	internal unsafe static ATL.SurfacePtr* AssignSurfacePtr(ATL.SurfacePtr* h, ATL.SurfacePtr* lp)
 	{
 		ConstructSurfacePointer((ATL.SurfacePtrBase*)h, (IDirect3DSurface9*)(*(int*)lp));
 		return h;
@@ -780,7 +780,7 @@ internal partial class Module1
 		ATL.SurfacePtr* ptr = (ATL.SurfacePtr*)PlacementAllocate(4u, (void*)_Ptr);
 		if (ptr != null)
 		{
-			AssignFsElement(ptr, _Val);
+			AssignSurfacePtr(ptr, _Val);
 		}
 	}
 
@@ -795,7 +795,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void* ReleaseElementStorage(ATL.SurfacePtr* h, uint s)
 	{
-		DestroyFsElement(h);
+		DestroySurfacePtr(h);
 		if ((s & 1u) != 0u)
 		{
 			delete(h);
@@ -1061,22 +1061,22 @@ internal partial class Module1
 		return h;
 	}
 
-	internal unsafe static void ReleaseGgBase(ATL.ResetGgHandle* h)
+	internal unsafe static void ReleaseEnumMonikerPtr(ATL.EnumMonikerPtr* h)
 	{
 		ReleaseEnumMonikerHolder((ATL.EnumMonikerHolder*)h);
 	}
 
-	internal unsafe static void ReleaseGhBase(ATL.ResetGhHandle* h)
+	internal unsafe static void ReleaseEnumPtr(ATL.EnumPtr* h)
 	{
 		ReleaseEnumHolder((ATL.EnumHolder*)h);
 	}
 
-	internal unsafe static void ReleaseGiBase(ATL.ResetGiHandle* h)
+	internal unsafe static void ReleaseMonikerPtr(ATL.MonikerPtr* h)
 	{
 		ReleaseMonikerHolder((ATL.MonikerHolder*)h);
 	}
 
-	internal unsafe static void ReleaseGjBase(ATL.ResetGjHandle* h)
+	internal unsafe static void ReleasePropertyBagPtr(ATL.PropertyBagPtr* h)
 	{
 		ReleasePropertyBagHolder((ATL.PropertyBagHolder*)h);
 	}
@@ -1120,22 +1120,22 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static void ReleaseGkState(ATL.ResetGkHandle* h)
+	internal unsafe static void ReleaseEnumFiltersPtr(ATL.EnumFiltersPtr* h)
 	{
 		ReleaseEnumFiltersHolder((ATL.EnumFiltersHolder*)h);
 	}
 
-	internal unsafe static void ReleaseGlState(ATL.ResetGlHandle* h)
+	internal unsafe static void ReleaseEnumPinsPtr(ATL.EnumPinsPtr* h)
 	{
 		ReleaseEnumPinsHolder((ATL.EnumPinsHolder*)h);
 	}
 
-	internal unsafe static void ReleaseGmState(ATL.ResetGmHandle* h)
+	internal unsafe static void ReleasePinPtr(ATL.PinPtr* h)
 	{
 		ReleasePinHolder((ATL.PinHolder*)h);
 	}
 
-	internal unsafe static void ReleaseGnState(ATL.ResetGnHandle* h)
+	internal unsafe static void ReleaseEnumMediaTypesPtr(ATL.EnumMediaTypesPtr* h)
 	{
 		ReleaseEnumMediaTypesHolder((ATL.EnumMediaTypesHolder*)h);
 	}
@@ -1253,7 +1253,7 @@ internal partial class Module1
 		return result;
 	}
 
-	internal unsafe static void ReleaseGoState(ATL.ResetGoHandle* h)
+	internal unsafe static void ReleaseDmoWrapperPtr(ATL.DmoWrapperPtr* h)
 	{
 		ReleaseDmoWrapperHolder((ATL.DmoWrapperHolder*)h);
 	}

@@ -55,7 +55,7 @@ namespace std
 namespace ATL
 {
     internal struct BstrBase { }
-    internal struct BstrHolderHz { }
+    internal struct BstrHolder { }
     internal struct CRegKey { }
     internal struct ComBstr { }
     internal struct CounterSlot { }
@@ -80,18 +80,18 @@ namespace ATL
     internal struct PinRef { }
     internal struct PropertyBagHolder { }
     internal struct PropertyBagRef { }
-    internal struct ResetEgHandle { }
-    internal struct ResetEoHandle { }
-    internal struct ResetGgHandle { }
-    internal struct ResetGhHandle { }
-    internal struct ResetGiHandle { }
-    internal struct ResetGjHandle { }
-    internal struct ResetGkHandle { }
-    internal struct ResetGlHandle { }
-    internal struct ResetGmHandle { }
-    internal struct ResetGnHandle { }
-    internal struct ResetGoHandle { }
-    internal struct ResetIaHandle { }
+    internal struct FilterPtr { }
+    internal struct FilterHolder { }
+    internal struct EnumMonikerPtr { }
+    internal struct EnumPtr { }
+    internal struct MonikerPtr { }
+    internal struct PropertyBagPtr { }
+    internal struct EnumFiltersPtr { }
+    internal struct EnumPinsPtr { }
+    internal struct PinPtr { }
+    internal struct EnumMediaTypesPtr { }
+    internal struct DmoWrapperPtr { }
+    internal struct UnknownPtr { }
     internal struct SurfacePtr { }
     internal struct SurfacePtrBase { }
     internal struct UnknownBase { }
