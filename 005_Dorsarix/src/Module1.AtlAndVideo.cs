@@ -436,7 +436,7 @@ internal partial class Module1
 		{
 			*(short*)h = 10;
 			*(int*)((int)h + 8) = -2147024882;
-			ban(-2147024882);
+			AtlThrow(-2147024882);
 		}
 		ATL.CComVariant* result = h;
 		return result;
@@ -629,7 +629,7 @@ internal partial class Module1
 
 	internal unsafe static void ReleaseVector(std.ContainerHolder* h)
 	{
-		bbw((std.ContainerBase*)h);
+		ReleaseContainerBase((std.ContainerBase*)h);
 	}
 
 	internal unsafe static std.IteratorResult* GetBeginIterator(std.VectorBase* h, std.IteratorResult* s)
@@ -648,7 +648,7 @@ internal partial class Module1
 
 	/// <summary>
 	/// Returns false for zero capacity and leaves all three pointers null; a capacity above the
-	/// maximum goes to bcb instead of allocating.
+	/// maximum goes to ThrowElementVectorLengthError instead of allocating.
 	/// </summary>
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal unsafe static bool InitializeVector(std.VectorBase* h, uint _Capacity)
@@ -665,7 +665,7 @@ internal partial class Module1
 		{
 			if (GetVectorCapacity(h) < _Capacity)
 			{
-				bcb();
+				ThrowElementVectorLengthError();
 			}
 			else
 			{
@@ -715,7 +715,7 @@ internal partial class Module1
 
 	internal unsafe static void DestroyRange(std.VectorBase* h, std.ElementPointer* _First, std.ElementPointer* _Last)
 	{
-		bcn(_First, _Last, (std.NativeBuffer*)((int)h + 8));
+		DestroyElements(_First, _Last, (std.NativeBuffer*)((int)h + 8));
 	}
 
 	internal unsafe static void DeallocateBlock(std.NativeBuffer* h, std.ElementPointer* _Ptr, uint count)
@@ -725,7 +725,7 @@ internal partial class Module1
 
 	internal unsafe static std.ElementPointer* AllocateBlock(std.NativeBuffer* h, uint _Count)
 	{
-		std.ElementPointer* result = bcp(_Count, 0);
+		std.ElementPointer* result = AllocateElements(_Count, 0);
 		return result;
 	}
 
@@ -862,7 +862,7 @@ internal partial class Module1
 	{
 		while ((int)_First != (int)_Last)
 		{
-			bou(_Dest, _First);
+			AssignElement(_Dest, _First);
 			_Dest = (std.ElementPointer*)((int)_Dest + 28);
 			_First = (std.ElementPointer*)((int)_First + 28);
 		}
@@ -880,7 +880,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void* FreeBlock(std.ElementPointer* h, uint s)
 	{
-		bot(h);
+		DestroyElementValue(h);
 		if ((s & 1u) != 0u)
 		{
 			delete((void*)h);
@@ -939,7 +939,7 @@ internal partial class Module1
 	[SpecialName]
 	internal unsafe static ATL.BstrHolder* AssignBstrHolder(ATL.BstrHolder* h, ATL.BstrHolder* lp)
 	{
-		bfk((ATL.BstrBase*)h, *(int*)lp);
+		AssignBstr((ATL.BstrBase*)h, *(int*)lp);
 		return h;
 	}
 
@@ -952,7 +952,7 @@ internal partial class Module1
 
 	internal unsafe static void ReleaseUnknownHolder(ATL.UnknownHolder* h)
 	{
-		bfn((ATL.UnknownBase*)h);
+		ReleaseUnknown((ATL.UnknownBase*)h);
 	}
 
 	/// <summary>
@@ -965,7 +965,7 @@ internal partial class Module1
 		*(int*)h = (int)CopyBstr(src);
 		if (!IsBstrEmpty(src) && IsBstrEmpty(h))
 		{
-			ban(-2147024882);
+			AtlThrow(-2147024882);
 		}
 		ATL.ComBstr* result = h;
 		return result;
@@ -1035,7 +1035,7 @@ internal partial class Module1
 		{
 			*(short*)h = 10;
 			*(int*)((int)h + 8) = num;
-			ban(num);
+			AtlThrow(num);
 		}
 	}
 
@@ -1108,7 +1108,7 @@ internal partial class Module1
 
 	internal unsafe static ATL.UnknownHolder* SetUnknown(ATL.UnknownHolder* h, IUnknown* lp)
 	{
-		bfo((ATL.UnknownBase*)h, lp);
+		SetUnknown((ATL.UnknownBase*)h, lp);
 		return h;
 	}
 
@@ -1155,7 +1155,7 @@ internal partial class Module1
 
 	internal unsafe static void* DeleteThread(Thread* h, uint s)
 	{
-		bgg(h);
+		DestroyThread(h);
 		if ((s & 1u) != 0u)
 		{
 			delete((void*)h);
@@ -1194,14 +1194,14 @@ internal partial class Module1
 
 	internal unsafe static std.ThreadNodeIterator* GetThreadNodeBegin(std.ThreadNodeVector* h, std.ThreadNodeIterator* s)
 	{
-		bid(s, *(int*)((int)h + 12), (std._Container_base_aux*)h);
+		InitializeThreadNodeIterator(s, *(int*)((int)h + 12), (std._Container_base_aux*)h);
 		std.ThreadNodeIterator* result = s;
 		return result;
 	}
 
 	internal unsafe static std.ThreadNodeIterator* GetThreadNodeEnd(std.ThreadNodeVector* h, std.ThreadNodeIterator* s)
 	{
-		bid(s, *(int*)((int)h + 16), (std._Container_base_aux*)h);
+		InitializeThreadNodeIterator(s, *(int*)((int)h + 16), (std._Container_base_aux*)h);
 		std.ThreadNodeIterator* result = s;
 		return result;
 	}
@@ -1245,14 +1245,14 @@ internal partial class Module1
 	{
 		if (!IsThreadNodeEmpty(h))
 		{
-			asg(h, *(int*)((int)h + 16) - 4, *(int*)((int)h + 16));
+			DestroyNodeRange(h, *(int*)((int)h + 16) - 4, *(int*)((int)h + 16));
 			*(int*)((int)h + 16) = *(int*)((int)h + 16) - 4;
 		}
 	}
 
 	internal unsafe static ThreadNode** GetThreadNodeIterator(std.ThreadNodeIterator* h)
 	{
-		ThreadNode** result = bif((std.ThreadNodeIteratorBase*)h);
+		ThreadNode** result = DereferenceThreadNodeIterator((std.ThreadNodeIteratorBase*)h);
 		return result;
 	}
 
@@ -1260,7 +1260,7 @@ internal partial class Module1
 	internal unsafe static bool ThreadNodeIteratorNotEqual(std.ThreadNodeIteratorBase* h, std.ThreadNodeIteratorBase* _Right)
 	{
 		int num;
-		if (!big(h, _Right))
+		if (!ThreadNodeIteratorEqual(h, _Right))
 		{
 			num = 1;
 		}
@@ -1292,21 +1292,21 @@ internal partial class Module1
 
 	internal unsafe static std.ThreadIterator* GetThreadIteratorBegin(std.ThreadVector* h, std.ThreadIterator* s)
 	{
-		biu(s, *(int*)((int)h + 12), (std._Container_base_aux*)h);
+		InitializeThreadIterator(s, *(int*)((int)h + 12), (std._Container_base_aux*)h);
 		std.ThreadIterator* result = s;
 		return result;
 	}
 
 	internal unsafe static std.ThreadIterator* GetThreadIteratorEnd(std.ThreadVector* h, std.ThreadIterator* s)
 	{
-		biu(s, *(int*)((int)h + 16), (std._Container_base_aux*)h);
+		InitializeThreadIterator(s, *(int*)((int)h + 16), (std._Container_base_aux*)h);
 		std.ThreadIterator* result = s;
 		return result;
 	}
 
 	internal unsafe static Thread** UninitializedFillThreads(std.ThreadVector* h, Thread** _Ptr, uint _Count, Thread** _Val)
 	{
-		bjn(_Ptr, _Count, _Val, (std.ThreadAllocator*)((int)h + 8));
+		FillUninitialized(_Ptr, _Count, _Val, (std.ThreadAllocator*)((int)h + 8));
 		Thread** result = (Thread**)((int)_Ptr + (int)(_Count * 4));
 		return result;
 	}
