@@ -114,14 +114,12 @@ internal partial class Module1
 
 	internal unsafe static IEnumMoniker** GetEnumMonikerPointer(ATL.EnumMonikerHolder* h)
 	{
-		IEnumMoniker** result = (IEnumMoniker**)h;
-		return result;
+		return (IEnumMoniker**)h;
 	}
 
 	internal unsafe static ATL.EnumMonikerRef* GetEnumMonikerValue(ATL.EnumMonikerHolder* h)
 	{
-		ATL.EnumMonikerRef* result = (ATL.EnumMonikerRef*)*(int*)h;
-		return result;
+		return (ATL.EnumMonikerRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.EnumPtr* ResetEnumPtr(ATL.EnumPtr* h)
@@ -132,8 +130,7 @@ internal partial class Module1
 
 	internal unsafe static ATL.EnumRef* GetEnumValue(ATL.EnumHolder* h)
 	{
-		ATL.EnumRef* result = (ATL.EnumRef*)*(int*)h;
-		return result;
+		return (ATL.EnumRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.MonikerPtr* ResetMonikerPtr(ATL.MonikerPtr* h)
@@ -144,14 +141,12 @@ internal partial class Module1
 
 	internal unsafe static IMoniker** GetMonikerPointer(ATL.MonikerHolder* h)
 	{
-		IMoniker** result = (IMoniker**)h;
-		return result;
+		return (IMoniker**)h;
 	}
 
 	internal unsafe static ATL.MonikerRef* GetMonikerValue(ATL.MonikerHolder* h)
 	{
-		ATL.MonikerRef* result = (ATL.MonikerRef*)*(int*)h;
-		return result;
+		return (ATL.MonikerRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.PropertyBagPtr* ResetPropertyBagPtr(ATL.PropertyBagPtr* h)
@@ -162,14 +157,12 @@ internal partial class Module1
 
 	internal unsafe static IPropertyBag** GetPropertyBagPointer(ATL.PropertyBagHolder* h)
 	{
-		IPropertyBag** result = (IPropertyBag**)h;
-		return result;
+		return (IPropertyBag**)h;
 	}
 
 	internal unsafe static ATL.PropertyBagRef* GetPropertyBagValue(ATL.PropertyBagHolder* h)
 	{
-		ATL.PropertyBagRef* result = (ATL.PropertyBagRef*)*(int*)h;
-		return result;
+		return (ATL.PropertyBagRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.EnumFiltersPtr* ResetEnumFiltersPtr(ATL.EnumFiltersPtr* h, int nNull)
@@ -180,14 +173,12 @@ internal partial class Module1
 
 	internal unsafe static IEnumFilters** GetEnumFiltersPointer(ATL.EnumFiltersHolder* h)
 	{
-		IEnumFilters** result = (IEnumFilters**)h;
-		return result;
+		return (IEnumFilters**)h;
 	}
 
 	internal unsafe static ATL.EnumFiltersRef* GetEnumFiltersValue(ATL.EnumFiltersHolder* h)
 	{
-		ATL.EnumFiltersRef* result = (ATL.EnumFiltersRef*)*(int*)h;
-		return result;
+		return (ATL.EnumFiltersRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.EnumPinsPtr* ResetEnumPinsPtr(ATL.EnumPinsPtr* h)
@@ -204,14 +195,12 @@ internal partial class Module1
 
 	internal unsafe static IEnumPins** GetEnumPinsPointer(ATL.EnumPinsHolder* h)
 	{
-		IEnumPins** result = (IEnumPins**)h;
-		return result;
+		return (IEnumPins**)h;
 	}
 
 	internal unsafe static ATL.EnumPinsRef* GetEnumPinsValue(ATL.EnumPinsHolder* h)
 	{
-		ATL.EnumPinsRef* result = (ATL.EnumPinsRef*)*(int*)h;
-		return result;
+		return (ATL.EnumPinsRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.PinPtr* ResetPinPtr(ATL.PinPtr* h)
@@ -222,20 +211,17 @@ internal partial class Module1
 
 	internal unsafe static IPin* GetPinValue(ATL.PinHolder* h)
 	{
-		IPin* result = (IPin*)*(int*)h;
-		return result;
+		return (IPin*)*(int*)h;
 	}
 
 	internal unsafe static IPin** GetPinPointer(ATL.PinHolder* h)
 	{
-		IPin** result = (IPin**)h;
-		return result;
+		return (IPin**)h;
 	}
 
 	internal unsafe static ATL.PinRef* GetPinRef(ATL.PinHolder* h)
 	{
-		ATL.PinRef* result = (ATL.PinRef*)*(int*)h;
-		return result;
+		return (ATL.PinRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.EnumMediaTypesPtr* ResetEnumMediaTypesPtr(ATL.EnumMediaTypesPtr* h)
@@ -246,14 +232,12 @@ internal partial class Module1
 
 	internal unsafe static IEnumMediaTypes** GetEnumMediaTypesPointer(ATL.EnumMediaTypesHolder* h)
 	{
-		IEnumMediaTypes** result = (IEnumMediaTypes**)h;
-		return result;
+		return (IEnumMediaTypes**)h;
 	}
 
 	internal unsafe static ATL.EnumMediaTypesRef* GetEnumMediaTypesValue(ATL.EnumMediaTypesHolder* h)
 	{
-		ATL.EnumMediaTypesRef* result = (ATL.EnumMediaTypesRef*)*(int*)h;
-		return result;
+		return (ATL.EnumMediaTypesRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.FilterPtr* ResetFilterPtr(ATL.FilterPtr* h)
@@ -270,14 +254,12 @@ internal partial class Module1
 
 	internal unsafe static IDMOWrapperFilter** GetDmoWrapperPointer(ATL.DmoWrapperHolder* h)
 	{
-		IDMOWrapperFilter** result = (IDMOWrapperFilter**)h;
-		return result;
+		return (IDMOWrapperFilter**)h;
 	}
 
 	internal unsafe static ATL.DmoWrapperRef* GetDmoWrapperValue(ATL.DmoWrapperHolder* h)
 	{
-		ATL.DmoWrapperRef* result = (ATL.DmoWrapperRef*)*(int*)h;
-		return result;
+		return (ATL.DmoWrapperRef*)*(int*)h;
 	}
 
 	internal unsafe static ATL.EnumMonikerHolder* ZeroEnumMonikerHolder(ATL.EnumMonikerHolder* h)
@@ -438,8 +420,7 @@ internal partial class Module1
 			*(int*)((int)h + 8) = -2147024882;
 			AtlThrow(-2147024882);
 		}
-		ATL.CComVariant* result = h;
-		return result;
+		return h;
 	}
 
 	/// <summary>
@@ -455,8 +436,7 @@ internal partial class Module1
 
 	internal unsafe static int ClearVariant(ATL.CComVariant* h)
 	{
-		int result = VariantClear((tagVARIANT*)h);
-		return result;
+		return VariantClear((tagVARIANT*)h);
 	}
 
 	internal unsafe static void ClearVariantVoid(ATL.CComVariant* h)
@@ -611,8 +591,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static uint GetVectorSize(std.VectorBase* h)
 	{
-		uint result = (uint)((*(int*)((int)h + 16) - *(int*)((int)h + 12)) / 28);
-		return result;
+		return (uint)((*(int*)((int)h + 16) - *(int*)((int)h + 12)) / 28);
 	}
 
 	internal unsafe static std.ElementPointer* GetElementAt(std.VectorBase* h, uint _Pos)
@@ -623,8 +602,7 @@ internal partial class Module1
 		{
 			_invalid_parameter_noinfo();
 		}
-		std.ElementPointer* result = (std.ElementPointer*)((int)(*(int*)((int)h + 12)) + (int)(_Pos * 28));
-		return result;
+		return (std.ElementPointer*)((int)(*(int*)((int)h + 12)) + (int)(_Pos * 28));
 	}
 
 	internal unsafe static void ReleaseVector(std.ContainerHolder* h)
@@ -635,15 +613,13 @@ internal partial class Module1
 	internal unsafe static std.IteratorResult* GetBeginIterator(std.VectorBase* h, std.IteratorResult* s)
 	{
 		SetIteratorRange(s, (std.ElementPointer*)*(int*)((int)h + 12), (std._Container_base_aux*)h);
-		std.IteratorResult* result = s;
-		return result;
+		return s;
 	}
 
 	internal unsafe static std.IteratorResult* GetEndIterator(std.VectorBase* h, std.IteratorResult* s)
 	{
 		SetIteratorRange(s, (std.ElementPointer*)*(int*)((int)h + 16), (std._Container_base_aux*)h);
-		std.IteratorResult* result = s;
-		return result;
+		return s;
 	}
 
 	/// <summary>
@@ -696,21 +672,18 @@ internal partial class Module1
 
 	internal unsafe static std.NativeBuffer* ConstructAllocator(std.NativeBuffer* h)
 	{
-		std.NativeBuffer* result = h;
-		return result;
+		return h;
 	}
 
 	[SpecialName]
 	internal unsafe static std.NativeBuffer* ConstructAllocator(std.NativeBuffer* h, std.NativeBuffer* s)
 	{
-		std.NativeBuffer* result = h;
-		return result;
+		return h;
 	}
 
 	internal unsafe static uint GetVectorCapacity(std.VectorBase* h)
 	{
-		uint result = GetMaxSize((std.NativeBuffer*)((int)h + 8));
-		return result;
+		return GetMaxSize((std.NativeBuffer*)((int)h + 8));
 	}
 
 	internal unsafe static void DestroyRange(std.VectorBase* h, std.ElementPointer* _First, std.ElementPointer* _Last)
@@ -720,13 +693,12 @@ internal partial class Module1
 
 	internal unsafe static void DeallocateBlock(std.NativeBuffer* h, std.ElementPointer* _Ptr, uint count)
 	{
-		delete((void*)_Ptr);
+		delete(_Ptr);
 	}
 
 	internal unsafe static std.ElementPointer* AllocateBlock(std.NativeBuffer* h, uint _Count)
 	{
-		std.ElementPointer* result = AllocateElements(_Count, 0);
-		return result;
+		return AllocateElements(_Count, 0);
 	}
 
 	internal unsafe static std.IteratorResult* SetIteratorRange(std.IteratorResult* h, std.ElementPointer* _Ptr, std._Container_base_aux* _Pvector)
@@ -763,8 +735,7 @@ internal partial class Module1
 		{
 			num2 = 1u;
 		}
-		uint result = num2;
-		return result;
+		return num2;
 	}
 
 	internal unsafe static std.VectorIterator* InitializeIterator(std.VectorIterator* h, std.ElementPointer* _Ptr, std._Container_base_aux* _Pvector)
@@ -822,21 +793,18 @@ internal partial class Module1
 	internal unsafe static std.ElementPointer* UncheckedPointer(std.ElementPointer** _It)
 	{
 		std._Unchanged_checked_iterator_base_type_tag _Ut = default(std._Unchanged_checked_iterator_base_type_tag);
-		std.ElementPointer* result = UncheckedPointer(_It, _Ut);
-		return result;
+		return UncheckedPointer(_It, _Ut);
 	}
 
 	internal unsafe static std.random_access_iterator_tag* GetIteratorCategory(std.random_access_iterator_tag* h, std.ElementPointer** s, std.ElementPointer** t)
 	{
-		std.random_access_iterator_tag* result = h;
-		return result;
+		return h;
 	}
 
 	internal unsafe static std._Nonscalar_ptr_iterator_tag GetPointerCategory(std.ElementPointer** h, std.ElementPointer** s)
 	{
 		std._Nonscalar_ptr_iterator_tag value = default(std._Nonscalar_ptr_iterator_tag);
-		std._Nonscalar_ptr_iterator_tag result = value;
-		return result;
+		return value;
 	}
 
 	internal unsafe static void DestroyElements(std.ElementPointer* _First, std.ElementPointer* _Last, std.NativeBuffer* _Al, std._Nonscalar_ptr_iterator_tag category)
@@ -883,46 +851,39 @@ internal partial class Module1
 		DestroyElementValue(h);
 		if ((s & 1u) != 0u)
 		{
-			delete((void*)h);
+			delete(h);
 		}
-		void* result = (void*)h;
-		return result;
+		return h;
 	}
 
 	internal unsafe static float GetTextureTv(CVMR9Allocator* h)
 	{
-		float result = *(float*)((int)h + 40);
-		return result;
+		return *(float*)((int)h + 40);
 	}
 
 	internal unsafe static float GetTextureTu(CVMR9Allocator* h)
 	{
-		float result = *(float*)((int)h + 36);
-		return result;
+		return *(float*)((int)h + 36);
 	}
 
 	internal unsafe static uint GetTextureHeight(CVMR9Allocator* h)
 	{
-		uint result = (uint)(*(int*)((int)h + 32));
-		return result;
+		return (uint)(*(int*)((int)h + 32));
 	}
 
 	internal unsafe static uint GetTextureWidth(CVMR9Allocator* h)
 	{
-		uint result = (uint)(*(int*)((int)h + 28));
-		return result;
+		return (uint)(*(int*)((int)h + 28));
 	}
 
 	internal unsafe static uint GetVideoHeight(CVMR9Allocator* h)
 	{
-		uint result = (uint)(*(int*)((int)h + 24));
-		return result;
+		return (uint)(*(int*)((int)h + 24));
 	}
 
 	internal unsafe static uint GetVideoWidth(CVMR9Allocator* h)
 	{
-		uint result = (uint)(*(int*)((int)h + 20));
-		return result;
+		return (uint)(*(int*)((int)h + 20));
 	}
 
 	internal unsafe static void SetVideoDevice(CVMR9Allocator* h, IDirect3DDevice9* pDevice)
@@ -967,8 +928,7 @@ internal partial class Module1
 		{
 			AtlThrow(-2147024882);
 		}
-		ATL.ComBstr* result = h;
-		return result;
+		return h;
 	}
 
 	/// <summary>
@@ -1022,8 +982,7 @@ internal partial class Module1
 
 	internal unsafe static int CopyVariant(ATL.CComVariant* h, tagVARIANT* pSrc)
 	{
-		int result = VariantCopy((tagVARIANT*)h, pSrc);
-		return result;
+		return VariantCopy((tagVARIANT*)h, pSrc);
 	}
 
 	internal unsafe static void AssignVariantChecked(ATL.CComVariant* h, tagVARIANT* pSrc)
@@ -1114,8 +1073,7 @@ internal partial class Module1
 
 	internal unsafe static int AppendWideString(a.FileNameBuffer* _Dest, char* _Source)
 	{
-		int result = wcscat_s((char*)_Dest, 1024u, _Source);
-		return result;
+		return wcscat_s((char*)_Dest, 1024u, _Source);
 	}
 
 	internal unsafe static void ResetThreadNode(ThreadNode* h)
@@ -1158,10 +1116,9 @@ internal partial class Module1
 		DestroyThread(h);
 		if ((s & 1u) != 0u)
 		{
-			delete((void*)h);
+			delete(h);
 		}
-		void* result = (void*)h;
-		return result;
+		return h;
 	}
 
 	internal unsafe static void* DeleteThreadNode(ThreadNode* h, uint s)
@@ -1169,17 +1126,15 @@ internal partial class Module1
 		ResetThreadNode(h);
 		if ((s & 1u) != 0u)
 		{
-			delete((void*)h);
+			delete(h);
 		}
-		void* result = (void*)h;
-		return result;
+		return h;
 	}
 
 	internal unsafe static uint GetThreadCount(std.ThreadVector* h)
 	{
 		// Entries are 4-byte pointers, so the count is the byte span shifted right by two.
-		uint result = (uint)(*(int*)((int)h + 16) - *(int*)((int)h + 12) >> 2);
-		return result;
+		return (uint)(*(int*)((int)h + 16) - *(int*)((int)h + 12) >> 2);
 	}
 
 	internal unsafe static Thread** GetThreadAt(std.ThreadVector* h, uint _Pos)
@@ -1188,28 +1143,24 @@ internal partial class Module1
 		{
 			_invalid_parameter_noinfo();
 		}
-		Thread** result = (Thread**)((int)(*(int*)((int)h + 12)) + (int)(_Pos * 4));
-		return result;
+		return (Thread**)((int)(*(int*)((int)h + 12)) + (int)(_Pos * 4));
 	}
 
 	internal unsafe static std.ThreadNodeIterator* GetThreadNodeBegin(std.ThreadNodeVector* h, std.ThreadNodeIterator* s)
 	{
 		InitializeThreadNodeIterator(s, *(int*)((int)h + 12), (std._Container_base_aux*)h);
-		std.ThreadNodeIterator* result = s;
-		return result;
+		return s;
 	}
 
 	internal unsafe static std.ThreadNodeIterator* GetThreadNodeEnd(std.ThreadNodeVector* h, std.ThreadNodeIterator* s)
 	{
 		InitializeThreadNodeIterator(s, *(int*)((int)h + 16), (std._Container_base_aux*)h);
-		std.ThreadNodeIterator* result = s;
-		return result;
+		return s;
 	}
 
 	internal unsafe static uint GetThreadNodeCount(std.ThreadNodeVector* h)
 	{
-		uint result = (uint)(*(int*)((int)h + 16) - *(int*)((int)h + 12) >> 2);
-		return result;
+		return (uint)(*(int*)((int)h + 16) - *(int*)((int)h + 12) >> 2);
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
@@ -1233,8 +1184,7 @@ internal partial class Module1
 		{
 			_invalid_parameter_noinfo();
 		}
-		ThreadNode** result = (ThreadNode**)((int)(*(int*)((int)h + 12)) + (int)(_Pos * 4));
-		return result;
+		return (ThreadNode**)((int)(*(int*)((int)h + 12)) + (int)(_Pos * 4));
 	}
 
 	/// <summary>
@@ -1252,8 +1202,7 @@ internal partial class Module1
 
 	internal unsafe static ThreadNode** GetThreadNodeIterator(std.ThreadNodeIterator* h)
 	{
-		ThreadNode** result = DereferenceThreadNodeIterator((std.ThreadNodeIteratorBase*)h);
-		return result;
+		return DereferenceThreadNodeIterator((std.ThreadNodeIteratorBase*)h);
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
@@ -1286,29 +1235,25 @@ internal partial class Module1
 		{
 			num = *(int*)((int)h + 20) - *(int*)((int)h + 12) >> 2;
 		}
-		uint result = (uint)num;
-		return result;
+		return (uint)num;
 	}
 
 	internal unsafe static std.ThreadIterator* GetThreadIteratorBegin(std.ThreadVector* h, std.ThreadIterator* s)
 	{
 		InitializeThreadIterator(s, *(int*)((int)h + 12), (std._Container_base_aux*)h);
-		std.ThreadIterator* result = s;
-		return result;
+		return s;
 	}
 
 	internal unsafe static std.ThreadIterator* GetThreadIteratorEnd(std.ThreadVector* h, std.ThreadIterator* s)
 	{
 		InitializeThreadIterator(s, *(int*)((int)h + 16), (std._Container_base_aux*)h);
-		std.ThreadIterator* result = s;
-		return result;
+		return s;
 	}
 
 	internal unsafe static Thread** UninitializedFillThreads(std.ThreadVector* h, Thread** _Ptr, uint _Count, Thread** _Val)
 	{
 		FillUninitialized(_Ptr, _Count, _Val, (std.ThreadAllocator*)((int)h + 8));
-		Thread** result = (Thread**)((int)_Ptr + (int)(_Count * 4));
-		return result;
+		return (Thread**)((int)_Ptr + (int)(_Count * 4));
 	}
 
 	internal unsafe static uint GetThreadNodeVectorSize(std.ThreadNodeVector* h)
@@ -1322,7 +1267,6 @@ internal partial class Module1
 		{
 			num = *(int*)((int)h + 20) - *(int*)((int)h + 12) >> 2;
 		}
-		uint result = (uint)num;
-		return result;
+		return (uint)num;
 	}
 }

@@ -124,8 +124,7 @@ internal partial class Module1
 
 	internal unsafe static uint GetMaxThreadCount(std.ThreadVector* h)
 	{
-		uint result = GetThreadMaxCount((std.ThreadAllocator*)((byte*)h + 8));
-		return result;
+		return GetThreadMaxCount((std.ThreadAllocator*)((byte*)h + 8));
 	}
 
 	internal unsafe static void DestroyThreadRange(std.ThreadVector* h, Thread** _First, Thread** _Last)
@@ -145,8 +144,7 @@ internal partial class Module1
 
 	internal unsafe static uint GetCapacityLimit(std.ThreadNodeVector* h)
 	{
-		uint result = GetNodeMaxCount((std.ThreadNodeAllocator*)((byte*)h + 8));
-		return result;
+		return GetNodeMaxCount((std.ThreadNodeAllocator*)((byte*)h + 8));
 	}
 
 	internal unsafe static void DestroyNodeRange(std.ThreadNodeVector* h, ThreadNode** _First, ThreadNode** _Last)
@@ -204,8 +202,7 @@ internal partial class Module1
 	{
 		// The destination holds 260 wide characters including the terminator. A nonzero result
 		// means the copy failed.
-		int result = wcscpy_s((char*)_Dest, 260u, _Source);
-		return result;
+		return wcscpy_s((char*)_Dest, 260u, _Source);
 	}
 
 	internal unsafe static std.AuxContainerAllocator* AssignThreadAllocator(std.AuxContainerAllocator* h, std.ThreadAllocator* s)
@@ -262,8 +259,7 @@ internal partial class Module1
 
 	internal static int AbsoluteValue(int _X)
 	{
-		int result = labs(_X);
-		return result;
+		return labs(_X);
 	}
 
 	internal unsafe static IUnknown* CastToUnknown(IUnknown* h)
@@ -273,14 +269,12 @@ internal partial class Module1
 
 	internal unsafe static int DispatchMessage(tagMSG* lpMsg)
 	{
-		int result = DispatchMessageW(lpMsg);
-		return result;
+		return DispatchMessageW(lpMsg);
 	}
 
 	internal unsafe static int SendMessage(HWND__* hWnd, uint Msg, uint wParam, int lParam)
 	{
-		int result = SendMessageW(hWnd, Msg, wParam, lParam);
-		return result;
+		return SendMessageW(hWnd, Msg, wParam, lParam);
 	}
 
 	internal unsafe static IVMRSurfaceAllocator9* GetSurfaceAllocatorRef(IVMRSurfaceAllocator9* h)
@@ -301,14 +295,12 @@ internal partial class Module1
 	internal unsafe static int NotifyAllocatorRelease(CVMR9Allocator* h, uint dwID)
 	{
 		DeleteSurfaces(h);
-		int result = 0;
-		return result;
+		return 0;
 	}
 
 	internal unsafe static int NotifyAllocatorUser(CVMR9Allocator* h, uint dwUserID)
 	{
-		int result = 0;
-		return result;
+		return 0;
 	}
 
 	internal unsafe static void DestroySurfacePtr(ATL.SurfacePtr* h)
@@ -321,8 +313,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static uint IncrementRefCount(CVMR9Allocator* h)
 	{
-		uint result = (uint)InterlockedIncrement((int*)((byte*)h + 96));
-		return result;
+		return (uint)InterlockedIncrement((int*)((byte*)h + 96));
 	}
 
 	/// <summary>
@@ -344,8 +335,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static uint GetVectorSize(std.SurfaceVector* h)
 	{
-		uint result = (uint)(*(int*)((byte*)h + 16) - *(int*)((byte*)h + 12) >> 2);
-		return result;
+		return (uint)(*(int*)((byte*)h + 16) - *(int*)((byte*)h + 12) >> 2);
 	}
 
 	/// <summary>
@@ -357,8 +347,7 @@ internal partial class Module1
 		{
 			_invalid_parameter_noinfo();
 		}
-		ATL.SurfacePtr* result = (ATL.SurfacePtr*)(*(int*)((byte*)h + 12) + (int)(_Pos * 4u));
-		return result;
+		return (ATL.SurfacePtr*)(*(int*)((byte*)h + 12) + (int)(_Pos * 4u));
 	}
 
 	internal unsafe static ATL.SurfacePtr* InitializeSurfacePtr(ATL.SurfacePtr* h)
@@ -486,8 +475,7 @@ internal partial class Module1
 
 	internal unsafe static ATL.SurfacePtr* GetIteratorElement(std.SurfaceIterator* h)
 	{
-		ATL.SurfacePtr* result = DereferenceIterator((std.SurfaceConstIterator*)h);
-		return result;
+		return DereferenceIterator((std.SurfaceConstIterator*)h);
 	}
 
 	internal unsafe static std.SurfaceIterator* EndVectorIterator(std.SurfaceVector* h, std.SurfaceIterator* s)
@@ -498,8 +486,7 @@ internal partial class Module1
 
 	internal unsafe static uint GetVectorCapacity(std.SurfaceVector* h)
 	{
-		uint result = GetVectorMaxSize((std.SurfacePtrAllocator*)((byte*)h + 8));
-		return result;
+		return GetVectorMaxSize((std.SurfacePtrAllocator*)((byte*)h + 8));
 	}
 
 	internal unsafe static void DestroyVectorRange(std.SurfaceVector* h, ATL.SurfacePtr* _First, ATL.SurfacePtr* _Last)
@@ -676,8 +663,7 @@ internal partial class Module1
 
 	internal unsafe static ATL.SurfacePtr* UninitializedCopyVector(std.SurfaceVector* h, ATL.SurfacePtr* _First, ATL.SurfacePtr* _Last, ATL.SurfacePtr* _Ptr)
 	{
-		ATL.SurfacePtr* result = CopyUninitialized(_First, _Last, _Ptr, (std.SurfacePtrAllocator*)((byte*)h + 8));
-		return result;
+		return CopyUninitialized(_First, _Last, _Ptr, (std.SurfacePtrAllocator*)((byte*)h + 8));
 	}
 
 	internal unsafe static std.AuxContainerAllocator* AssignContainerAllocator(std.AuxContainerAllocator* h, std.SurfacePtrAllocator* s)
@@ -1027,8 +1013,7 @@ internal partial class Module1
 	/// </summary>
 	internal static long FramesPerSecToFrameLength(double fps)
 	{
-		long result = (long)(10000000L / fps);
-		return result;
+		return (long)(10000000L / fps);
 	}
 
 	/// <summary>

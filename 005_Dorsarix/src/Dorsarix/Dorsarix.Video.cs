@@ -79,8 +79,7 @@ namespace Dorsarix
 		{
 			// Copying the event to a local first means a handler removed concurrently cannot leave
 			// a null delegate to be invoked.
-			PlayStateChangeEvent playStateChangeEvent = null;
-			playStateChangeEvent = this.OnPlayStateChange;
+			PlayStateChangeEvent playStateChangeEvent = this.OnPlayStateChange;
 			if (playStateChangeEvent != null)
 			{
 				playStateChangeEvent(value0);
@@ -92,8 +91,7 @@ namespace Dorsarix
 		[SpecialName]
 		protected void raise_OnTextureAllocated(long value0, IntPtr value1, IntPtr value2)
 		{
-			TextureAllocatedEvent textureAllocatedEvent = null;
-			textureAllocatedEvent = this.OnTextureAllocated;
+			TextureAllocatedEvent textureAllocatedEvent = this.OnTextureAllocated;
 			if (textureAllocatedEvent != null)
 			{
 				textureAllocatedEvent(value0, value1, value2);
@@ -105,8 +103,7 @@ namespace Dorsarix
 		[SpecialName]
 		protected void raise_OnDisplayChanged(long value0, IntPtr value1, IntPtr value2)
 		{
-			DisplayChangedEvent displayChangedEvent = null;
-			displayChangedEvent = this.OnDisplayChanged;
+			DisplayChangedEvent displayChangedEvent = this.OnDisplayChanged;
 			if (displayChangedEvent != null)
 			{
 				displayChangedEvent(value0, value1, value2);
@@ -118,8 +115,7 @@ namespace Dorsarix
 		[SpecialName]
 		protected void raise_OnDisposed()
 		{
-			DisposedEvent disposedEvent = null;
-			disposedEvent = this.OnDisposed;
+			DisposedEvent disposedEvent = this.OnDisposed;
 			if (disposedEvent != null)
 			{
 				disposedEvent();
