@@ -2082,20 +2082,20 @@ internal partial class Module1 {
     }
 
     [System.Runtime.CompilerServices.SpecialName]
-    internal static unsafe ATL.jl* Construct(ATL.jl* self, ATL.jl* lp)
+    internal static unsafe ATL.BstrHolder* Construct(ATL.BstrHolder* self, ATL.BstrHolder* lp)
     {
-        Construct((ATL.kc*)self, *(long*)lp);
+        Construct((ATL.BstrBase*)self, *(long*)lp);
         return self;
     }
 
     [System.Runtime.CompilerServices.SpecialName]
-    internal static unsafe ATL.jq* Construct(ATL.jq* self, ATL.jq* lp)
+    internal static unsafe ATL.UnknownPtr* Construct(ATL.UnknownPtr* self, ATL.UnknownPtr* lp)
     {
-        Construct((ATL.jr*)self, *(IUnknown**)lp);
+        Construct((ATL.UnknownHolder*)self, *(IUnknown**)lp);
         return self;
     }
 
-    internal static unsafe void Destroy(ATL.jr* self) => Destroy((ATL.kd*)self);
+    internal static unsafe void Destroy(ATL.UnknownHolder* self) => Destroy((ATL.UnknownBase*)self);
 
     [System.Runtime.CompilerServices.SpecialName]
     internal static unsafe ATL.CComBSTR* Construct(ATL.CComBSTR* self, ATL.CComBSTR* src)
@@ -2170,9 +2170,9 @@ internal partial class Module1 {
 
     internal static unsafe ATL.CAtlReleaseManagedClassFactories* Construct(ATL.CAtlReleaseManagedClassFactories* self) => self;
 
-    internal static unsafe ATL.jr* Construct(ATL.jr* self, IUnknown* lp)
+    internal static unsafe ATL.UnknownHolder* Construct(ATL.UnknownHolder* self, IUnknown* lp)
     {
-        Construct((ATL.kd*)self, lp);
+        Construct((ATL.UnknownBase*)self, lp);
         return self;
     }
 

@@ -90,9 +90,9 @@ namespace ATL
     internal struct CComCriticalSection { }
     internal struct CComVariant { }
     internal struct CHandle { }
-    internal struct jl { }
-    internal struct jq { }
-    internal struct jr { }
-    internal struct kc { }
-    internal struct kd { }
+    internal struct BstrHolder { }
+    internal struct UnknownPtr { }
+    internal struct UnknownHolder { }
+    internal struct BstrBase { }
+    internal struct UnknownBase { }
 }

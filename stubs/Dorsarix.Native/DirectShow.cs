@@ -54,8 +54,6 @@ namespace std
 
 namespace ATL
 {
-    internal struct BstrBase { }
-    internal struct BstrHolder { }
     internal struct CRegKey { }
     internal struct ComBstr { }
     internal struct CounterSlot { }
@@ -91,9 +89,6 @@ namespace ATL
     internal struct PinPtr { }
     internal struct EnumMediaTypesPtr { }
     internal struct DmoWrapperPtr { }
-    internal struct UnknownPtr { }
     internal struct SurfacePtr { }
     internal struct SurfacePtrBase { }
-    internal struct UnknownBase { }
-    internal struct UnknownHolder { }
 }

@@ -80,9 +80,9 @@ internal partial class Module1
     internal static extern unsafe byte* cmg(std.ByteIteratorBase* iterator);
     internal static extern void AtlThrow(int hr);
     internal static extern unsafe int InternalCopy(ATL.CComVariant* self, tagVARIANT* source);
-    internal static extern unsafe void Construct(ATL.kc* self, long value);
-    internal static extern unsafe void Destroy(ATL.kd* self);
-    internal static extern unsafe void Construct(ATL.kd* self, IUnknown* value);
+    internal static extern unsafe void Construct(ATL.BstrBase* self, long value);
+    internal static extern unsafe void Destroy(ATL.UnknownBase* self);
+    internal static extern unsafe void Construct(ATL.UnknownBase* self, IUnknown* value);
     internal static extern unsafe void Destroy(Thread* self);
     internal static extern unsafe ulong Size(std.du* self);
     internal static extern unsafe ThreadNode** Dereference(std.ThreadNodeIteratorBase* self);
