@@ -184,8 +184,8 @@ namespace Dorsarix
         {
             get
             {
-            // The native call returns an integer; any nonzero value means true.
-            return Module1.Image_IsLoaded(m_image) != 0;
+                // The native call returns an integer; any nonzero value means true.
+                return Module1.Image_IsLoaded(m_image) != 0;
             }
         }
 
