@@ -303,9 +303,9 @@ namespace hi2txt.wellano.hi2txt.model
 		/// </summary>
 		public bool isIgnored(IDictionary<string, IList<object>> pDataSeries, int[] linesOrder, IList<string> pKeepColumns, IList<string> pKeepValues, bool pKeepFirst)
 		{
-			for (int pLineIndex = 0; pLineIndex < linesOrder.Length; pLineIndex++)
+			for (int lineIndex = 0; lineIndex < linesOrder.Length; lineIndex++)
 			{
-				bool b = isIgnored(pDataSeries, pLineIndex, pLineIndex, null, 0, pKeepColumns, pKeepValues, pKeepFirst);
+				bool b = isIgnored(pDataSeries, lineIndex, lineIndex, null, 0, pKeepColumns, pKeepValues, pKeepFirst);
 				if (!b)
 				{
 					return false;
@@ -367,11 +367,11 @@ namespace hi2txt.wellano.hi2txt.model
 				if (sortField != null)
 				{
 					List<IndexValue> datasToSort = new global::hi2txt.java.util.ArrayList<IndexValue>();
-					for (int pLineIndex = 0; pLineIndex < nbrOfLines; pLineIndex++)
+					for (int lineIndex = 0; lineIndex < nbrOfLines; lineIndex++)
 					{
-						object sortOn = OutputField.getValue(sortField, pDataSeries, pLineIndex, pLineIndex, null);
+						object sortOn = OutputField.getValue(sortField, pDataSeries, lineIndex, lineIndex, null);
 						// A null sort value is replaced by 0, so missing entries sort as zero.
-						ListX.add(datasToSort, new IndexValue(pLineIndex, (sortOn != null) ? sortOn : 0));
+						ListX.add(datasToSort, new IndexValue(lineIndex, (sortOn != null) ? sortOn : 0));
 					}
 
 					short sortOrder = ( mSortOrder != null && mSortOrder.Equals("desc") ) ? IndexValueComparator.ORDER_DESC : IndexValueComparator.ORDER_ASC;

@@ -66,9 +66,9 @@ public class Format
         // Only these tag names become operations; any other child element is ignored.
         List<XmlNode> operations = XMLFactory.getChildrenByTagName(pXML, new string[] {"concat", "add", "increment", "substract", "decrement", "multiply", "divide", "remainder", "trunc", "divide_trunc", "divide_round", "round", "shift", "pad", "trim", "prefix", "suffix", "postfix", "sum", "max", "min", "replace", "case", "uppercase", "lowercase", "capitalize", "loopindex", "script"});
         IList<XmlNode> cases = new List<XmlNode>();
-        foreach (XmlNode pOperation in operations) {
-            if (pOperation.Name.Equals("case")) {
-                cases.Add(pOperation);
+        foreach (XmlNode operationXML in operations) {
+            if (operationXML.Name.Equals("case")) {
+                cases.Add(operationXML);
             }
             else {
                 // Flush the pending run of cases before the non-case operation, so the switch runs
@@ -80,7 +80,7 @@ public class Format
                     }
                     cases.Clear();
                 }
-                FormatOperation operation = FormatOperation.createAndLoadDescription(pOperation, pFormats, pRoot);
+                FormatOperation operation = FormatOperation.createAndLoadDescription(operationXML, pFormats, pRoot);
                 // A tag the factory does not know (the names above match in any case) gives null,
                 // which is not added.
                 if (operation != null) {
@@ -152,15 +152,15 @@ public class Format
             {
                 IList<FormatOperation> operations = mOperations;
                 for (int operationIndex = 0; operationIndex < operations.Count; operationIndex++) {
-                    FormatOperation pOperation = operations[operationIndex];
+                    FormatOperation operation = operations[operationIndex];
                     try {
-                        input = pOperation.apply(input, pDataSeries, pIndex, pOrderedIndex, pAsOperationsInput);
+                        input = operation.apply(input, pDataSeries, pIndex, pOrderedIndex, pAsOperationsInput);
                     }
                     catch (System.FormatException exc) {
                         // Only non-empty input is logged, so blank values that cannot parse pass
                         // silently.
                         if (input != null && input.Length > 0) {
-                            Log.err("input '" + input + "' cannot be converted to a valid number for operation " + pOperation.GetType());
+                            Log.err("input '" + input + "' cannot be converted to a valid number for operation " + operation.GetType());
                         }
                     }
                 }
@@ -204,8 +204,8 @@ public class Format
             {
                 IList<FormatOperation> operations = mOperations;
                 for (int operationIndex = 0; operationIndex < operations.Count; operationIndex++) {
-                    FormatOperation pOperation = operations[operationIndex];
-                    if (pOperation is FormatOperationLoopIndex) {
+                    FormatOperation operation = operations[operationIndex];
+                    if (operation is FormatOperationLoopIndex) {
                         dependency = true;
                         break;
                     }
@@ -225,10 +225,10 @@ public class Format
             {
                 IList<FormatOperation> operations = mOperations;
                 for (int operationIndex = 0; operationIndex < operations.Count; operationIndex++) {
-                    FormatOperation pOperation = operations[operationIndex];
-                    if (pOperation.getFields() != null) {
+                    FormatOperation operation = operations[operationIndex];
+                    if (operation.getFields() != null) {
                         {
-                            IList<OutputField> operationFields = pOperation.getFields();
+                            IList<OutputField> operationFields = operation.getFields();
                             for (int fieldIndex = 0; fieldIndex < operationFields.Count; fieldIndex++) {
                                 OutputField field = operationFields[fieldIndex];
                                 if (fields == null) {

@@ -134,17 +134,17 @@ public abstract class FormatOperation
     /// values.
     /// </summary>
     public bool loadDescription(XmlNode pXML, IDictionary<string,Format> pFormats, string pParentId, XmlNode pRoot) {
-        XmlAttributeCollection axml = pXML.Attributes;
-        for (int pAttribute = 0;pAttribute < axml.Count;pAttribute++) {
-            XmlNode anAttribute = axml[pAttribute];
+        XmlAttributeCollection attributes = pXML.Attributes;
+        for (int attributeIndex = 0;attributeIndex < attributes.Count;attributeIndex++) {
+            XmlNode anAttribute = attributes[attributeIndex];
             addAttribute(anAttribute.Name, anAttribute.Value);
         }
         List<XmlNode> fields = XMLFactory.getChildrenByTagName(pXML, new string[] {"field", "column", "txt"});
         if (fields.Count == 0) {
             addImplicitField(pParentId, pXML.Name, pXML.InnerText);
         }
-        foreach (XmlNode pField in fields) {
-            OutputField field = new OutputField().loadDescription(pField, pFormats, pRoot);
+        foreach (XmlNode fieldXML in fields) {
+            OutputField field = new OutputField().loadDescription(fieldXML, pFormats, pRoot);
             if (mFields == null) {
                 mFields = new List<OutputField>();
             }
@@ -216,8 +216,8 @@ public abstract class FormatOperation
             {
                 IList<OutputField> fields = mFields;
                 for (int fieldIndex = 0; fieldIndex < fields.Count; fieldIndex++) {
-                    OutputField pField = fields[fieldIndex];
-                    if (!pField.isImplicitField()) {
+                    OutputField field = fields[fieldIndex];
+                    if (!field.isImplicitField()) {
                         singleImplicitField = false;
                         break;
                     }
@@ -239,8 +239,8 @@ public abstract class FormatOperation
             {
                 IList<OutputField> fields = mFields;
                 for (int fieldIndex = 0; fieldIndex < fields.Count; fieldIndex++) {
-                    OutputField pField = fields[fieldIndex];
-                    if (!pField.isImplicitField()) {
+                    OutputField field = fields[fieldIndex];
+                    if (!field.isImplicitField()) {
                         nonImplicitField = true;
                         break;
                     }

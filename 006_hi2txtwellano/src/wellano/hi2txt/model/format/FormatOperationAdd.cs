@@ -28,8 +28,8 @@ class FormatOperationAdd : FormatOperation
             {
                 IList<OutputField> fields = mFields;
                 for (int fieldIndex = 0; fieldIndex < fields.Count; fieldIndex++) {
-                    OutputField pField = fields[fieldIndex];
-                    decimal operationValue = System.Decimal.Parse(cleanForNumericTarget(StringUtil.valueOf((OutputField.getValue(pField, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null)))), System.Globalization.CultureInfo.InvariantCulture);
+                    OutputField field = fields[fieldIndex];
+                    decimal operationValue = System.Decimal.Parse(cleanForNumericTarget(StringUtil.valueOf((OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null)))), System.Globalization.CultureInfo.InvariantCulture);
                     decimal currentValue = DECIMAL_NULL;
                     if (result == DECIMAL_NULL) {
                         result = operationValue;

@@ -22,8 +22,8 @@ class FormatOperationCapitalize : FormatOperation
             {
                 IList<OutputField> fields = mFields;
                 for (int fieldIndex = 0; fieldIndex < fields.Count; fieldIndex++) {
-                    OutputField pField = fields[fieldIndex];
-                    lineToCapitalize = StringUtil.valueOf(OutputField.getValue(pField, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
+                    OutputField field = fields[fieldIndex];
+                    lineToCapitalize = StringUtil.valueOf(OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null));
                 }
             }
         }

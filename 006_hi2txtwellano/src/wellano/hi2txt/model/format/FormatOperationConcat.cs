@@ -21,8 +21,8 @@ class FormatOperationConcat : FormatOperation
             {
                 IList<OutputField> fields = mFields;
                 for (int fieldIndex = 0; fieldIndex < fields.Count; fieldIndex++) {
-                    OutputField pField = fields[fieldIndex];
-                    object oValue = OutputField.getValue(pField, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null);
+                    OutputField field = fields[fieldIndex];
+                    object oValue = OutputField.getValue(field, pDataSeries, pIndex, pOrderedIndex, inputAsOperationInput ? input : null);
                     if (oValue != null) {
                         output = (output != null ? output : "") + oValue;
                     }
