@@ -49,13 +49,13 @@ class FormatCase
     /// </summary>
     public string getOutput(string pInput) {
         string dst = mDst;
-        bool pFirstFormat = true;
+        bool firstFormat = true;
         if (mFormats != null) {
             IList<Format> formats = mFormats;
             for (int formatIndex = 0; formatIndex < formats.Count; formatIndex++) {
-                Format pFormat = formats[formatIndex];
-                dst = pFormat.format(pFirstFormat ? pInput : dst, null, -1, -1);
-                pFirstFormat = false;
+                Format format = formats[formatIndex];
+                dst = format.format(firstFormat ? pInput : dst, null, -1, -1);
+                firstFormat = false;
             }
         }
         return dst;
@@ -66,8 +66,8 @@ class FormatCase
         if (pFormats != null) {
             IList<Format> formats = pFormats;
             for (int formatIndex = 0; formatIndex < formats.Count; formatIndex++) {
-                Format pFormat = formats[formatIndex];
-                result = pFormat.format(result, null, -1, -1);
+                Format format = formats[formatIndex];
+                result = format.format(result, null, -1, -1);
             }
         }
         return result;
@@ -89,31 +89,31 @@ class FormatCase
             src = StringUtil.replaceAll(src, "0x", "");
             byte[] bytes = new byte[src.Length / 2];
             for (int i = 0; i + 1 < src.Length; i += 2) {
-                string v = StringUtil.substring(src, i, i + 2);
-                bytes[i / 2] = ((byte)((Character.digit(StringUtil.charAt(v, 0), 16) << 4) + Character.digit(StringUtil.charAt(v, 1), 16)));
+                string hex = StringUtil.substring(src, i, i + 2);
+                bytes[i / 2] = ((byte)((Character.digit(StringUtil.charAt(hex, 0), 16) << 4) + Character.digit(StringUtil.charAt(hex, 1), 16)));
             }
-            BigInteger n = BigIntegerUtil.createUnsigned(bytes);
-            int o = (int)(uint)(n & uint.MaxValue);
-            BigInteger t = BigIntegerUtil.createUnsigned(StringUtil.getBytes(pInput));
-            int val = (int)(uint)(t & uint.MaxValue);
+            BigInteger srcNumber = BigIntegerUtil.createUnsigned(bytes);
+            int srcValue = (int)(uint)(srcNumber & uint.MaxValue);
+            BigInteger inputNumber = BigIntegerUtil.createUnsigned(StringUtil.getBytes(pInput));
+            int inputValue = (int)(uint)(inputNumber & uint.MaxValue);
             // Operator formats run on the decimal form of the input number before the comparison.
-            val = IntegerUtil.valueOf(format(StringUtil.valueOf(val), mOperationFormats));
+            inputValue = IntegerUtil.valueOf(format(StringUtil.valueOf(inputValue), mOperationFormats));
             if (mOperator == null) {
-                return o == val;
+                return srcValue == inputValue;
             }
             switch (mOperator) {
                 case "<":
-                    return val < o;
+                    return inputValue < srcValue;
                 case "==":
-                    return val == o;
+                    return inputValue == srcValue;
                 case ">":
-                    return val > o;
+                    return inputValue > srcValue;
                 case ">=":
-                    return val >= o;
+                    return inputValue >= srcValue;
                 case "<=":
-                    return val <= o;
+                    return inputValue <= srcValue;
                 case "!=":
-                    return !(val == o);
+                    return !(inputValue == srcValue);
             }
         }
         // Both sides are parsed as Int64 after the operator formats. An operator that matches no
@@ -124,9 +124,8 @@ class FormatCase
                 BigInteger a = BigIntegerUtil.valueOf(System.Convert.ToInt64(pInput));
                 try {
                     BigInteger b = BigIntegerUtil.valueOf(System.Convert.ToInt64(src));
-                    string comparisonOperator = mOperator;
-                    if (comparisonOperator != null) {
-                        switch (comparisonOperator) {
+                    if (mOperator != null) {
+                        switch (mOperator) {
                             case "<":
                                 return a.CompareTo(b) < 0;
                             case "==":
