@@ -51,9 +51,9 @@ public class FormatOperationScript : FormatOperation {
 		}
 		else {
 			try {
-				ScriptEngine tScript = new ScriptEngine();
-				tScript.EnableExposedClrTypes = true;
-				tScript.Evaluate("var result = 0" + txt);
+				ScriptEngine engine = new ScriptEngine();
+				engine.EnableExposedClrTypes = true;
+				engine.Evaluate("var result = 0" + txt);
 			}
 			catch (Exception) {
 				return false;
@@ -77,11 +77,11 @@ public class FormatOperationScript : FormatOperation {
 
 	public static String evaluateScript(String script, String input, IDictionary<String, IList<Object>> pDataSeries, int pIndex, int pOrderedIndex, bool inputAsOperationInput) {
 		// On any failure, the result is an empty string, not null.
-		String tret = "";
+		String scriptResult = "";
 		try {
-			ScriptEngine tScript = new ScriptEngine();
-			tScript.EnableExposedClrTypes = true;
-			tScript.SetGlobalValue("INPUT", input);
+			ScriptEngine engine = new ScriptEngine();
+			engine.EnableExposedClrTypes = true;
+			engine.SetGlobalValue("INPUT", input);
 			// Each data column becomes a global: a single value as a scalar, several values as an
 			// array. Empty columns are not set, nor any column when no series is handed in.
 			if (pDataSeries != null)
@@ -89,10 +89,10 @@ public class FormatOperationScript : FormatOperation {
 				IList<Object> field = pDataSeries[key];
 				if (field != null && field.Count > 0) {
 					if (field.Count == 1) {
-						tScript.SetGlobalValue(key, toScriptValue(field[0]));
+						engine.SetGlobalValue(key, toScriptValue(field[0]));
 					}
 					else {
-						tScript.SetGlobalValue(key, tScript.Array.New(field.Select(toScriptValue).ToArray()));
+						engine.SetGlobalValue(key, engine.Array.New(field.Select(toScriptValue).ToArray()));
 					}
 				}
 			}
@@ -100,16 +100,16 @@ public class FormatOperationScript : FormatOperation {
             // is appended to INPUT, so ".length" yields the input's length.
             if (isExplicitScript(script)) {
                 script = script.Substring(SCRIPT_PREFIX.Length);
-                tScript.Evaluate(script);
+                engine.Evaluate(script);
             } else {
-                tScript.Evaluate("var result = INPUT" + script);
+                engine.Evaluate("var result = INPUT" + script);
             }
-			tret = StringUtil.valueOf(tScript.GetGlobalValue("result"));
+			scriptResult = StringUtil.valueOf(engine.GetGlobalValue("result"));
 		}
 		catch (Exception exception) {
 			Log.err(exception.Message);
 		}
-		return tret;
+		return scriptResult;
 	}
 }
 }
