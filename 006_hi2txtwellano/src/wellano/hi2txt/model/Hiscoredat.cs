@@ -66,10 +66,10 @@ namespace hi2txt.wellano.hi2txt.model
 			// The reader is closed only at the normal end; an exception while reading leaves the
 			// file open.
 			FileStream fileInputStream = new FileStream(datfile.FullName, FileMode.Open, FileAccess.Read);
-			StreamReader dis = new StreamReader(fileInputStream);
+			StreamReader reader = new StreamReader(fileInputStream);
 			String strLine;
 			HiscoredatEntry occurrence = new HiscoredatEntry();
-			while ((strLine = dis.ReadLine()) != null)
+			while ((strLine = reader.ReadLine()) != null)
 			{
 				if (!isComment(strLine)){
 					strLine = cleanLine(strLine);
@@ -119,7 +119,7 @@ namespace hi2txt.wellano.hi2txt.model
 				}
 			}
 			//Close the input stream
-			dis.Close();
+			reader.Close();
 			return occurrences;
 		}
 

@@ -136,8 +136,7 @@ namespace hi2txt.wellano.hi2txt.model
 					bool fmtIsKnown = false;
 					if (pInputFormatsDefinition != null)
 					{
-						Format f;
-						f = MapUtil.get(pInputFormatsDefinition, fmt);
+						Format f = MapUtil.get(pInputFormatsDefinition, fmt);
 						// Lookup order: formats already defined, then a format element with that
 						// id under the root, then an auto-created format. Auto-created ones are
 						// cached in the definitions map so later fields reuse them.
@@ -267,8 +266,7 @@ namespace hi2txt.wellano.hi2txt.model
 					value = "";
 				}
 			}
-			value = pField.format(value, pDataSeries, pIndex, pOrderedIndex);
-			return value;
+			return pField.format(value, pDataSeries, pIndex, pOrderedIndex);
 		}
 
 		public static int getNbrOfValues(OutputField pField, IDictionary<string, IList<object>> pDataSeries)

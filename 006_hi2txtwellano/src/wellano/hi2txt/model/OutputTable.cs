@@ -305,8 +305,7 @@ namespace hi2txt.wellano.hi2txt.model
 		{
 			for (int lineIndex = 0; lineIndex < linesOrder.Length; lineIndex++)
 			{
-				bool b = isIgnored(pDataSeries, lineIndex, lineIndex, null, 0, pKeepColumns, pKeepValues, pKeepFirst);
-				if (!b)
+				if (!isIgnored(pDataSeries, lineIndex, lineIndex, null, 0, pKeepColumns, pKeepValues, pKeepFirst))
 				{
 					return false;
 				}
@@ -324,12 +323,12 @@ namespace hi2txt.wellano.hi2txt.model
 			foreach (string key in Keys)
 			{
 				OutputField f = this[key];
-				int of = OutputField.getNbrOfValues(f, pDataSeries);
-				if (of > 0)
+				int nbrOfValues = OutputField.getNbrOfValues(f, pDataSeries);
+				if (nbrOfValues > 0)
 				{
-					if (of > max)
+					if (nbrOfValues > max)
 					{
-						max = of;
+						max = nbrOfValues;
 					}
 				}
 				else

@@ -27,7 +27,7 @@ class FormatOperationSum : FormatOperation {
 			// whole column, for example rows 5, 7 and 8 give 20.
 			if (mFields.Count == 1 && StringUtil.equals(mFields[0].getType(), "column")) {
 				OutputField field = mFields[0];
-				for (int nbrOfSeries = OutputField.getNbrOfValues(field, pDataSeries), seriesIndex = (0); seriesIndex < nbrOfSeries; ++ seriesIndex) {
+				for (int nbrOfSeries = OutputField.getNbrOfValues(field, pDataSeries), seriesIndex = 0; seriesIndex < nbrOfSeries; ++ seriesIndex) {
 					decimal value = decimal.Parse(FormatOperation.cleanForNumericTarget(StringUtil.valueOf(OutputField.getValue(field, pDataSeries, seriesIndex, seriesIndex, inputAsOperationInput ? input : null))), System.Globalization.CultureInfo.InvariantCulture);
 					decimal opValue = DECIMAL_NULL;
 					// The first value seen seeds the total, so an existing input is added to the
