@@ -131,7 +131,7 @@ namespace hi2txt.wellano.hi2txtu {
                 Collections.sort<String>(lGamesModified); //Modified
                 Collections.sort<String>(lGamesClonedSimple); //Cloned
 
-                Int32 index = 1;
+                int index = 1;
                 foreach(var lGame in lGamesRemoved) {
                     ConsoleX.WriteLine("game '" + lGame + "' removed (" + (index++) + "/" + ListX.size(lGamesRemoved) + ")");
                 }

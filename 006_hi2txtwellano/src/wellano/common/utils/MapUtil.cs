@@ -8,7 +8,7 @@ namespace hi2txt.wellano.common.utils {
         /// same as a missing key.
         /// </summary>
         public static U get<T, U>(this IDictionary<T, U> map, T key) where U : class {
-            if ((object) key == null || !map.ContainsKey(key)) {
+            if (key == null || !map.ContainsKey(key)) {
                 return null;
             }
             return map[key];

@@ -32,9 +32,7 @@ namespace hi2txt.wellano.hi2txt.model.format
 		}
 		// The decimal is truncated toward zero by the BigInteger conversion, e.g. "12.9" gives 12
 		// and "-3.7" gives -3; Decimal.Parse throws on text that is not a number after cleaning.
-		BigInteger lResult = new BigInteger(Decimal.Parse(cleanForNumericTarget(result), CultureInfo.InvariantCulture));
-		result = StringUtil.valueOf(lResult);
-		return result;
+		return StringUtil.valueOf(new BigInteger(Decimal.Parse(cleanForNumericTarget(result), CultureInfo.InvariantCulture)));
 	}
 
 
