@@ -50,7 +50,7 @@ Public Class Form2
     End Function
 
     Public Function loadform(ByVal ForNewList As Boolean, ByVal ForFlyer As Boolean, ByVal ForInstructions As Boolean, ByVal ForDescription As Boolean, ByVal ForROM As Boolean, ByVal ForOnline As Boolean, ByVal Auto As Boolean) As Boolean
-        Static lastSelectedSection As String
+        Static lastListedFolder As String
 
         If ForROM Then
             Button3.Visible = True
@@ -63,7 +63,7 @@ Public Class Form2
         Module1.SelecteFile = ""
 
         Dim filelist() As String = Nothing
-        Dim dirlast As String = ""
+        Dim IniSection As String = ""
         Dim tried As Boolean = False
 
         If ForOnline Then
@@ -83,7 +83,7 @@ ImagesTried:
 
             Me.Text = "Select Online File"
 
-            lastSelectedSection = ""
+            lastListedFolder = ""
             ListBox1.Items.Clear()
             Dim msgrec As String = ""
 
@@ -229,7 +229,7 @@ ImagesTried:
 
         ElseIf ForDescription Then
             Me.Text = "Select Game"
-            lastSelectedSection = ""
+            lastListedFolder = ""
             ListBox1.Items.Clear()
             Dim temp(UBound(IPDBList)) As String
             For i As Integer = 0 To UBound(IPDBList)
@@ -243,14 +243,14 @@ ImagesTried:
 
         ElseIf ForROM Then
             Me.Text = "Select PinMAME ROM"
-            lastSelectedSection = ""
+            lastListedFolder = ""
             ListBox1.Items.Clear()
             ListBox1.Items.AddRange(VPinMAMEList)
             Return True
 
         ElseIf ForFlyer Then
             Me.Text = "Select Flyer"
-            lastSelectedSection = ""
+            lastListedFolder = ""
             ListBox1.Items.Clear()
             filelist = GetAllFiles(Application.StartupPath & "\MEDIA\Flyer Images\front", "*.*", "*.png;*.jpg", False, False)
 
@@ -294,7 +294,7 @@ ImagesTried:
 
 
             Me.Text = "Select Instructions"
-            lastSelectedSection = ""
+            lastListedFolder = ""
             ListBox1.Items.Clear()
             filelist = GetAllFiles(Application.StartupPath & "\MEDIA\Instruction Cards", "*.*", "*.png;*.swf", False, False)
 
@@ -333,7 +333,7 @@ ImagesTried:
 
         ElseIf ForNewList Then
             Me.Text = "Select System"
-            lastSelectedSection = ""
+            lastListedFolder = ""
             ListBox1.Items.Clear()
             ListBox1.Items.Add("Visual Pinball")
             ListBox1.Items.Add("Future Pinball")
@@ -353,23 +353,23 @@ ImagesTried:
         Else
             Me.Text = "Select File"
             If LCase(LastSysSection) = "visual pinball" Or LCase(LastSysSection) = "future pinball" Then
-                dirlast = Replace(LastSysSection, " ", "")
+                IniSection = Replace(LastSysSection, " ", "")
             Else
                 For i As Integer = 1 To 20
                     If INI.ReadString("System_" & i.ToString, "Name", "") = LastSysSection Then
-                        dirlast = "System_" & i.ToString
+                        IniSection = "System_" & i.ToString
                         Exit For
                     End If
                 Next
             End If
 
-            Dim dir As String = INI.ReadString(dirlast, "TablePath", "")
+            Dim dir As String = INI.ReadString(IniSection, "TablePath", "")
 
-            If LCase(dir) = LCase(lastSelectedSection) Then
+            If LCase(dir) = LCase(lastListedFolder) Then
                 Return True
             End If
             ListBox1.Items.Clear()
-            lastSelectedSection = dir
+            lastListedFolder = dir
 
             If SafeDirectoryExists(dir) = False Then
                 Return True

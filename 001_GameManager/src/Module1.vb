@@ -1402,19 +1402,19 @@ Module Module1
                         End Select
                     End If
                     If SrcFile <> "" Then
-                        Dim SysFolder As String
+                        Dim IniSection As String
                         Dim TableFolder As String
                         If LCase(LastSysSection) = LCase("visual pinball") Or LCase(LastSysSection) = LCase("future pinball") Then
-                            SysFolder = Replace(LastSysSection, " ", "")
+                            IniSection = Replace(LastSysSection, " ", "")
                         Else
                             For i = 1 To 20
                                 If INI.ReadString("System_" & i.ToString, "Name", "") = LastSysSection Then
-                                    SysFolder = "System_" & i.ToString
+                                    IniSection = "System_" & i.ToString
                                     Exit For
                                 End If
                             Next
                         End If
-                        TableFolder = INI.ReadString(SysFolder, "TablePath", "")
+                        TableFolder = INI.ReadString(IniSection, "TablePath", "")
                         If DoROM = True Then
                             TableFolder = VPinMAMERomPath2
                         End If
