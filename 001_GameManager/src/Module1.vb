@@ -595,7 +595,7 @@ Module Module1
             Dim filesforsearching(UBound(files)) As String
             For n As Integer = 0 To UBound(files)
                 filesforsearching(n) = Replace(Path.GetExtension(files(n)), ".", "") _
-                         & "|" & Replace(ToAlphaNumeirc(Path.GetFileNameWithoutExtension(files(n))), "the", "") _
+                         & "|" & Replace(ToAlphaNumeric(Path.GetFileNameWithoutExtension(files(n))), "the", "") _
                          & vbNullChar & files(n)
             Next
             Array.Sort(filesforsearching)
@@ -627,7 +627,7 @@ Module Module1
         Dir = Path.GetDirectoryName(Dir & "\test.test")
         Dim MatchIndex As Integer = Array.BinarySearch(ArrFileMatchNamesStr, Dir & "|")
         Ext = Replace(LCase(Ext), ".", "")
-        fileWoExt = Ext & "|" & Replace(ToAlphaNumeirc(fileWoExt), "the", "")
+        fileWoExt = Ext & "|" & Replace(ToAlphaNumeric(fileWoExt), "the", "")
         Static files() As String
         If MatchIndex > -1 Then
             MatchIndex = ArrFileMatchNamesIndex(MatchIndex)
@@ -664,7 +664,7 @@ Module Module1
             Dim filesforsearching(UBound(files)) As String
             For n As Integer = 0 To UBound(files)
                 filesforsearching(n) = Replace(Path.GetExtension(files(n)), ".", "") _
-                         & "|" & Replace(ToAlphaNumeirc(Path.GetFileNameWithoutExtension(files(n))), "the", "") _
+                         & "|" & Replace(ToAlphaNumeric(Path.GetFileNameWithoutExtension(files(n))), "the", "") _
                          & vbNullChar & files(n)
             Next
             Array.Sort(filesforsearching)
@@ -701,7 +701,7 @@ Module Module1
         End If
     End Function
 
-    Private Function ToAlphaNumeirc(S As String) As String
+    Private Function ToAlphaNumeric(S As String) As String
         Dim Lchar As Integer = Asc("a") - 1
         Dim Rchar As Integer = Asc("z") + 1
         Dim LNum As Integer = Asc("0") - 1
@@ -766,12 +766,12 @@ Module Module1
         End Try
         Return False
     End Function
-    Public Function GetAllFiles(ByVal dirInfo As String, ByVal dirPattern As String, ByVal filePattern As String, Optional ByVal incdirs As Boolean = True, Optional doesleep As Boolean = False) As String()
+    Public Function GetAllFiles(ByVal dirPath As String, ByVal dirPattern As String, ByVal filePattern As String, Optional ByVal incdirs As Boolean = True, Optional doesleep As Boolean = False) As String()
         Dim Lst As New ArrayList
         If LCase(dirPattern) Like "*ystem volume*" Then
             Return Nothing
         End If
-        If LCase(dirInfo) Like "*ystem volume*" Then
+        If LCase(dirPath) Like "*ystem volume*" Then
             incdirs = False
         End If
 
@@ -785,7 +785,7 @@ Module Module1
             For Each p As String In filePattern.Split(";"c)
                 If doesleep Then Thread.Sleep(10)
                 If InStr(p, "[") > 0 Then
-                    Dim fls() As String = Directory.GetFiles(dirInfo, Replace(p, "[", "?"))
+                    Dim fls() As String = Directory.GetFiles(dirPath, Replace(p, "[", "?"))
                     p = Replace(p, "[", "[[]")
                     For Each fl As String In fls
                         If LCase(Mid(fl, InStrRev(fl, "\") + 1)) Like LCase(p) Then
@@ -793,13 +793,13 @@ Module Module1
                         End If
                     Next
                 Else
-                    Lst.AddRange(Directory.GetFiles(dirInfo, p))
+                    Lst.AddRange(Directory.GetFiles(dirPath, p))
                 End If
             Next
         End If
         ' Collect subdirectories if needed
         If incdirs Then
-            For Each d As String In Directory.GetDirectories(dirInfo, dirPattern)
+            For Each d As String In Directory.GetDirectories(dirPath, dirPattern)
                 If doesleep Then Thread.Sleep(10)
                 Lst.AddRange(GetAllFiles(d, dirPattern, filePattern, True, False))
             Next
