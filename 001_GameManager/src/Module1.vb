@@ -1123,7 +1123,7 @@ Module Module1
                 End If
                 Dim found As Boolean = False
                 Dim foundDir As Boolean = False
-                Dim origtable2 As String = Table
+                Dim TableWithoutExt As String = Table
                 If File.Exists(INI.ReadString(GameList(GameID).System, "tablepath") & "\" & Table & ".vpt") Then
                     Table = Path.GetFileName(INI.ReadString(GameList(GameID).System, "tablepath") & "\" & Table & ".vpt")
                 ElseIf File.Exists(INI.ReadString(GameList(GameID).System, "tablepath") & "\" & Table & ".vpx") Then
@@ -1142,18 +1142,18 @@ Module Module1
                     Dim SrcPath As String = INI.ReadString(GameList(GameID).System, "tablepath")
                     Table = FindFile(SrcPath, GameList(GameID).RomName, GameList(GameID).StrippedRomName, ".vpt;.vpx;.fpt;.upt;.zip;.7z;.rar")
                     If Table = "" Then Table = FindFile(SrcPath, GameList(GameID).GameName, GameList(GameID).StrippedGameName, ".vpt;.vpx;.fpt;.upt;.zip;.7z;.rar")
-                    Dim tmpLeft As String = ""
+                    Dim SubFolder As String = ""
                     If Table = "" Then
                         If foundDir = False Then
                             foundDir = True
-                            If SafeDirectoryExists(SrcPath & "\" & origtable2) Then
-                                SrcPath = SrcPath & "\" & origtable2
-                                tmpLeft &= origtable2 & "\"
+                            If SafeDirectoryExists(SrcPath & "\" & TableWithoutExt) Then
+                                SrcPath = SrcPath & "\" & TableWithoutExt
+                                SubFolder &= TableWithoutExt & "\"
                                 found = True
                             Else
                                 If SafeDirectoryExists(SrcPath & "\" & GameList(GameID).GameName) Then
                                     SrcPath = SrcPath & "\" & GameList(GameID).GameName
-                                    tmpLeft &= GameList(GameID).GameName & "\"
+                                    SubFolder &= GameList(GameID).GameName & "\"
                                     found = True
                                 End If
                             End If
@@ -1164,7 +1164,7 @@ Module Module1
                                 Dim ext As String = LCase(Replace(Path.GetExtension(f), ".", ""))
                                 Select Case ext
                                     Case "vpt", "vpx", "fpt", "upt"
-                                        Table = tmpLeft & Path.GetFileName(f)
+                                        Table = SubFolder & Path.GetFileName(f)
                                         Exit For
                                 End Select
                             Next
@@ -1173,7 +1173,7 @@ Module Module1
                                     Dim ext As String = LCase(Replace(Path.GetExtension(f), ".", ""))
                                     Select Case ext
                                         Case "7z", "rar", "zip"
-                                            Table = tmpLeft & Path.GetFileName(f)
+                                            Table = SubFolder & Path.GetFileName(f)
                                             Exit For
                                     End Select
                                 Next
@@ -1188,15 +1188,15 @@ Module Module1
                             Exit Sub
                         End If
                     Else
-                        Table = tmpLeft & Path.GetFileName(Table)
+                        Table = SubFolder & Path.GetFileName(Table)
                     End If
                 End If
             End If
-            Dim Execut As String = INI.ReadString(GameList(GameID).System, "Executable")
-            If Len(Execut) > 4 Then
-                If Right(LCase(Execut), 4) <> ".exe" Then Execut &= ".exe"
+            Dim Executable As String = INI.ReadString(GameList(GameID).System, "Executable")
+            If Len(Executable) > 4 Then
+                If Right(LCase(Executable), 4) <> ".exe" Then Executable &= ".exe"
             Else
-                Execut &= ".exe"
+                Executable &= ".exe"
             End If
             Dim AltDir As String = INI.ReadString(GameList(GameID).System, "tablepath", "")
             Dim AltFile As String = Table
@@ -1241,7 +1241,7 @@ Module Module1
             Parameter = ReplaceAllCase(Parameter, "[TABLEPATH]", AltDir)
             Parameter = ReplaceAllCase(Parameter, "[TABLEFILE]", AltFile)
             p.StartInfo.Arguments = Parameter
-            p.StartInfo.FileName = Execut
+            p.StartInfo.FileName = Executable
             p.StartInfo.WorkingDirectory = INI.ReadString(GameList(GameID).System, "WorkingPath")
             p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
             p.StartInfo.UseShellExecute = True
