@@ -472,9 +472,9 @@ Module Module1
             End If
             If Doinstructions = True Then
                 If Len(Path.GetFileNameWithoutExtension(SelecteFile)) > 2 Then
-                    Dim testfile As String = SelecteFile
-                    Dim Testsuffix As String = Right(Path.GetFileNameWithoutExtension(SelecteFile), 2)
-                    Select Case Testsuffix
+                    Dim ChosenFile As String = SelecteFile
+                    Dim Suffix As String = Right(Path.GetFileNameWithoutExtension(SelecteFile), 2)
+                    Select Case Suffix
                         Case " 1", " 2", " 3", " 4", " 5", " 6", " 7", " 8"
                             SelecteFile = Mid(Path.GetFileNameWithoutExtension(SelecteFile), 1, Len(Path.GetFileNameWithoutExtension(SelecteFile)) - 2) & Path.GetExtension(SelecteFile)
                         Case Else
@@ -487,12 +487,12 @@ Module Module1
                     End If
                     Try
                         For i = 1 To 8
-                            Dim testfile2 As String = Mid(Path.GetFileNameWithoutExtension(SelecteFile), 1, Len(Path.GetFileNameWithoutExtension(SelecteFile))) & " " & i.ToString & Path.GetExtension(SelecteFile)
+                            Dim NumberedFile As String = Mid(Path.GetFileNameWithoutExtension(SelecteFile), 1, Len(Path.GetFileNameWithoutExtension(SelecteFile))) & " " & i.ToString & Path.GetExtension(SelecteFile)
                             DesFile = DesFolder & "\" & ReplaceInvalidFileChars(Ref.txtDesc.Text) & " " & i.ToString & Path.GetExtension(SelecteFile)
                             params = "user=" & HttpUtility.UrlEncode(U)
                             params &= "&password=" & HttpUtility.UrlEncode(P)
                             params &= "&folder=" & HttpUtility.UrlEncode(LastOnlineFolder)
-                            params &= "&file=" & HttpUtility.UrlEncode(testfile2)
+                            params &= "&file=" & HttpUtility.UrlEncode(NumberedFile)
                             params &= "&download=1"
                             WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                         Next
@@ -513,14 +513,14 @@ Module Module1
                     Try
                         WC.DownloadFile(My.Settings.MediaServiceUrl & "Media_Search_PinballX.aspx?" & params, DesFile)
                     Catch
-                        If SelecteFile <> testfile Then
+                        If SelecteFile <> ChosenFile Then
                             If Directory.Exists(DesFolder) = False Then
                                 Try
                                     Directory.CreateDirectory(DesFolder)
                                 Catch
                                 End Try
                             End If
-                            SelecteFile = testfile
+                            SelecteFile = ChosenFile
                             params = "user=" & HttpUtility.UrlEncode(U)
                             params &= "&password=" & HttpUtility.UrlEncode(P)
                             params &= "&folder=" & HttpUtility.UrlEncode(LastOnlineFolder)
@@ -1034,9 +1034,9 @@ Module Module1
         Dim cnt As Integer = 0
         While InStr(LCase(s), LCase(find)) > 0
             cnt += 1
-            Dim tmp As Integer = InStr(LCase(s), LCase(find))
-            Dim tmpstr As String = Mid(s, tmp, Len(find))
-            s = Replace(s, tmpstr, rep)
+            Dim Pos As Integer = InStr(LCase(s), LCase(find))
+            Dim Found As String = Mid(s, Pos, Len(find))
+            s = Replace(s, Found, rep)
             If cnt > 5000 Then Exit While
         End While
         Return s
