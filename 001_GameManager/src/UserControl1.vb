@@ -7,7 +7,7 @@ Public Class UserControl1
     Public ShowRom As Boolean = False
 
     ''' <summary>
-    ''' Copying fills this row's fields, whose change handlers set ChangesMade, so the flag is saved
+    ''' Copying fills C's fields from this row's, and their change handlers set ChangesMade, so the flag is saved
     ''' first and restored afterwards. A copy therefore never counts as an unsaved change by itself.
     ''' </summary>
     Public Sub CreateCopy(ByVal C As UserControl1, ByVal Name As String)
