@@ -64,8 +64,8 @@ Public Class Form1
         AddSystem("Visual Pinball")
         AddSystem("Future Pinball")
         For i As Integer = 1 To 20
-            Dim temp As String = INI.ReadString("System_" & i.ToString, "Name", "")
-            If temp <> "" Then AddSystem(temp)
+            Dim SystemName As String = INI.ReadString("System_" & i.ToString, "Name", "")
+            If SystemName <> "" Then AddSystem(SystemName)
         Next
     End Sub
 
