@@ -775,13 +775,13 @@ Module Module1
             incdirs = False
         End If
 
-        Dim fPattern As Boolean = (dirPattern IsNot Nothing)
-        Dim fOther As Boolean = (filePattern IsNot Nothing)
+        Dim HasDirPattern As Boolean = (dirPattern IsNot Nothing)
+        Dim HasFilePattern As Boolean = (filePattern IsNot Nothing)
 
-        If fPattern AndAlso dirPattern.Length = 0 Then dirPattern = "*.*"
-        If fOther AndAlso filePattern.Length = 0 Then filePattern = "*.*"
+        If HasDirPattern AndAlso dirPattern.Length = 0 Then dirPattern = "*.*"
+        If HasFilePattern AndAlso filePattern.Length = 0 Then filePattern = "*.*"
         ' Pick out the files.
-        If fOther Then
+        If HasFilePattern Then
             For Each p As String In filePattern.Split(";"c)
                 If doesleep Then Thread.Sleep(10)
                 If InStr(p, "[") > 0 Then
@@ -1566,21 +1566,21 @@ Module Module1
             incdirs = False
         End If
 
-        Dim fPattern As Boolean = (dirPattern IsNot Nothing)
-        Dim fOther As Boolean = (filePattern IsNot Nothing)
+        Dim HasDirPattern As Boolean = (dirPattern IsNot Nothing)
+        Dim HasFilePattern As Boolean = (filePattern IsNot Nothing)
 
-        If fPattern AndAlso dirPattern.Length = 0 Then dirPattern = "*.*"
-        If fOther AndAlso filePattern.Length = 0 Then filePattern = "*.*"
+        If HasDirPattern AndAlso dirPattern.Length = 0 Then dirPattern = "*.*"
+        If HasFilePattern AndAlso filePattern.Length = 0 Then filePattern = "*.*"
         Dim Lst As New ArrayList
         Dim IncDirsList As New ArrayList
         ' Pick out the files.
-        If fOther Then
+        If HasFilePattern Then
             For Each p As String In filePattern.Split(";"c)
                 Lst.AddRange(dirInfo.GetFiles(p))
             Next
         End If
         Application.DoEvents()
-        If fPattern Then
+        If HasDirPattern Then
             For Each d As DirectoryInfo In dirInfo.GetDirectories(dirPattern)
                 IncDirsList.Add(d.FullName)
             Next
