@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using System.ComponentModel;
 
 using Dorsarix.Tools;
-using Dorsarix.Tools.ExtensionMethods;
 using Dorsarix.FrontEnd;
 
 namespace SetupWizard

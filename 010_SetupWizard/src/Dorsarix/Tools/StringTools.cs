@@ -72,7 +72,3 @@ namespace Dorsarix.Tools
         }
     }
 }
-
-namespace Dorsarix.Tools.ExtensionMethods
-{
-}
