@@ -32,7 +32,7 @@ namespace SetupWizard
         public CustomSelect(int top)
         {
             // List view rows are matched to this list by index, both when the initial check states
-            // are set and in SectionListBox_ItemChecked.
+            // are set and in SectionListView_ItemChecked.
             m_customSectionList = Globals.XmlSectionManager.GetCustomXmlSectionList();
 
             int width = Globals.MainPanel.Width;
@@ -108,7 +108,7 @@ namespace SetupWizard
 
 
             // Attached last, so building and adding the list view does not add or remove sections.
-            m_lvwSection.ItemChecked += new ItemCheckedEventHandler(SectionListBox_ItemChecked);
+            m_lvwSection.ItemChecked += new ItemCheckedEventHandler(SectionListView_ItemChecked);
         }
         #endregion
 
@@ -148,7 +148,7 @@ namespace SetupWizard
         /// </summary>
         /// <param name="sender">The sender.</param>
         /// <param name="e">The <see cref="System.Windows.Forms.ItemCheckedEventArgs"/> instance containing the event data.</param>
-        private void SectionListBox_ItemChecked(object sender, ItemCheckedEventArgs e)
+        private void SectionListView_ItemChecked(object sender, ItemCheckedEventArgs e)
         {
             // Rows with no matching entry in the section list are ignored.
             if (e.Item.Index >= m_customSectionList.Count)

@@ -63,7 +63,7 @@ namespace SetupWizard
 
             // Attached last, so the Checked values set by CreateSectionList above are not fed back
             // into SearchXmlSectionList.
-            m_sectionListView.ItemChecked += new ItemCheckedEventHandler(SectionListBox_ItemChecked);
+            m_sectionListView.ItemChecked += new ItemCheckedEventHandler(SectionListView_ItemChecked);
         }
 
         #endregion
@@ -97,7 +97,7 @@ namespace SetupWizard
             return false;
         }
 
-        private void SectionListBox_ItemChecked(object sender, ItemCheckedEventArgs e)
+        private void SectionListView_ItemChecked(object sender, ItemCheckedEventArgs e)
         {
             // Rows past the end of m_searchSectionList have no section to add or remove.
             if (e.Item.Index >= m_searchSectionList.Count) return;
