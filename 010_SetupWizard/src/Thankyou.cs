@@ -18,27 +18,27 @@ namespace SetupWizard
         private string m_paypalLink;
         private EventHandler Control_EventHandler;
 
-        public Thankyou(XmlSetting xmlSetting, int Top)
+        public Thankyou(XmlSetting xmlSetting, int top)
         {
             m_paypalLink = xmlSetting.GetXmlOption("PayPal Link").Url;
             Control_EventHandler = new EventHandler(Control_Click);
 
             System.Resources.ResourceManager rm = new System.Resources.ResourceManager("SetupWizard.SetupWizard", System.Reflection.Assembly.GetExecutingAssembly());
-            int W = Globals.MainPanel.Width;
+            int width = Globals.MainPanel.Width;
 
             // Registered users get a label and a picture with no click handler. Others get only
-            // the clickable picture, placed at Top + 47.
+            // the clickable picture, placed at top + 47.
             if (Dorsarix.Tools.RegistryTools.IsRegistered())
             {
-                m_thankyouLabel = FormControls.AddLabel("Register", xmlSetting.GetXmlOption("Register").Description, "", 0, 8, Top + 16, W - 41, 16, MySettings.SetupWizard.TextColor, ContentAlignment.TopLeft, Settings.SetupWizard.FontSize, FontStyle.Regular, false);
-                m_thankyouPic = FormControls.AddPictureBox(xmlSetting, null, "Thankyou", "Thankyou!", 4, (W / 2) - 64, m_thankyouLabel.Top + m_thankyouLabel.Height + 8, 100, 97, AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right);
+                m_thankyouLabel = FormControls.AddLabel("Register", xmlSetting.GetXmlOption("Register").Description, "", 0, 8, top + 16, width - 41, 16, MySettings.SetupWizard.TextColor, ContentAlignment.TopLeft, Settings.SetupWizard.FontSize, FontStyle.Regular, false);
+                m_thankyouPic = FormControls.AddPictureBox(xmlSetting, null, "Thankyou", "Thankyou!", 4, (width / 2) - 64, m_thankyouLabel.Top + m_thankyouLabel.Height + 8, 100, 97, AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right);
                 m_thankyouPic.Image = (Image)rm.GetObject("thanks");
                 Globals.MainPanel.Controls.Add(m_thankyouLabel);
             }
             else
             {
 
-                m_thankyouPic = FormControls.AddPictureBox(xmlSetting, Control_EventHandler, "Donate", "Donate via PayPal", 4, (W / 2) - 98, Top + 47, 197, 78, AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right);
+                m_thankyouPic = FormControls.AddPictureBox(xmlSetting, Control_EventHandler, "Donate", "Donate via PayPal", 4, (width / 2) - 98, top + 47, 197, 78, AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right);
                 m_thankyouPic.Image = (Image)rm.GetObject("paypal");
             }
             // Finish off

@@ -51,8 +51,8 @@ namespace SetupWizard
             catch
             {
             }
-            int W = Globals.MainPanel.Width;
-            int H = Globals.MainPanel.Height;
+            int width = Globals.MainPanel.Width;
+            int height = Globals.MainPanel.Height;
 
             Size txtSize = FormControls.GetDefaultTextSize(Dorsarix.FrontEnd.Globals.MainForm, 'X', 24, Settings.SetupWizard.FontSize);
             top += 4;
@@ -60,11 +60,11 @@ namespace SetupWizard
             m_themeLabel = FormControls.AddLabel("Theme Name", "Theme Name :", "Select the theme", 2, 8, top, txtSize.Width, 16, MySettings.SetupWizard.TextColor, ContentAlignment.TopRight, Settings.SetupWizard.FontSize, FontStyle.Regular, true);
 
             //Combobox - Theme Name
-            m_themeComboBox = FormControls.AddComboBox(null, Control_EventHandler, "Theme Name", propertyList.ToArray(), "Select Theme", matchItem, 3, txtSize.Width + 8, top - 2, W - txtSize.Width - 24, 20, Settings.SetupWizard.FontSize);
+            m_themeComboBox = FormControls.AddComboBox(null, Control_EventHandler, "Theme Name", propertyList.ToArray(), "Select Theme", matchItem, 3, txtSize.Width + 8, top - 2, width - txtSize.Width - 24, 20, Settings.SetupWizard.FontSize);
             // The next row starts 8 pixels below the label.
             top += m_themeLabel.Height + 8;
             //Picturebox - Theme Snap
-            m_themePic = FormControls.AddPictureBox(null, null, "Theme Snap", "Theme Snapshot", 4, (W / 2) - (W - 113) / 2, top + 4, W - 113, H - top - 16, AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right);
+            m_themePic = FormControls.AddPictureBox(null, null, "Theme Snap", "Theme Snapshot", 4, (width / 2) - (width - 113) / 2, top + 4, width - 113, height - top - 16, AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right);
             string imagePath = Path.Combine(Path.Combine(Path.Combine(Application.StartupPath, "THEMES"), m_themeComboBox.Text), "snap.png");
             // With no snap.png for the shown name, the preview starts empty.
             if (File.Exists(imagePath))
