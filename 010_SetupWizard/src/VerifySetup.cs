@@ -318,10 +318,10 @@ namespace SetupWizard
             {
                 if (Globals.RalveRixIniFile.Read<bool>("HTMLApplications", "Enabled_" + (i + 1)))
                 {                    
-                    string Name = Globals.RalveRixIniFile.Read("HTMLApplications", "Name_" + (i + 1));
+                    string name = Globals.RalveRixIniFile.Read("HTMLApplications", "Name_" + (i + 1));
 
                     m_rtbVerify.Invoke(new MethodInvoker(() => { m_rtbVerify.SelectionColor = Color.Blue; }));
-                    m_rtbVerify.Invoke(new Action(() => { m_rtbVerify.AppendText(string.Format("Verifying HTML Application {0}: {1}...", i + 1, Name) + m_newLine); }));
+                    m_rtbVerify.Invoke(new Action(() => { m_rtbVerify.AppendText(string.Format("Verifying HTML Application {0}: {1}...", i + 1, name) + m_newLine); }));
 
                     foreach (XmlSetting xmlSetting in xmlSection.XmlSettingList)
                     {
@@ -348,10 +348,10 @@ namespace SetupWizard
             {
                 if (Globals.RalveRixIniFile.Read<bool>("ExternalApplications", "Enabled_" + (i + 1)))
                 {
-                    string Name = Globals.RalveRixIniFile.Read("ExternalApplications", "Name_" + (i + 1));
+                    string name = Globals.RalveRixIniFile.Read("ExternalApplications", "Name_" + (i + 1));
 
                     m_rtbVerify.Invoke(new MethodInvoker(() => { m_rtbVerify.SelectionColor = Color.Blue; }));
-                    m_rtbVerify.Invoke(new Action(() => { m_rtbVerify.AppendText(string.Format("Verifying External Application {0}: {1}...", i + 1, Name) + m_newLine); }));
+                    m_rtbVerify.Invoke(new Action(() => { m_rtbVerify.AppendText(string.Format("Verifying External Application {0}: {1}...", i + 1, name) + m_newLine); }));
 
                     foreach (XmlSetting xmlSetting in xmlSection.XmlSettingList)
                     {
