@@ -796,7 +796,7 @@ namespace SetupWizard
                     string text = null;
                     // Progress is measured over all 255 slots. For example, i = 127 gives
                     // (int)(127 / 255 * 100) = 49.
-                    backgroundWorker.ReportProgress((int)(i / 255f * 100.0f), string.Format(@"Processing '{0}'...", emuSection));
+                    backgroundWorker.ReportProgress((int)(i / (float)RalveRix.NumberOfEmulators * 100.0f), string.Format(@"Processing '{0}'...", emuSection));
                     switch (m_systemProfileSortType)
                     {
                         case SystemProfileSortType.Name:
@@ -832,7 +832,7 @@ namespace SetupWizard
                 for (int i = 0; i < systemProfileSortIndexList.Count; i++)
                 {
                     string emuSection = string.Format(@"Emulator_{0}", i + 1);
-                    backgroundWorker.ReportProgress((int)(i / 255f * 100.0f), string.Format(@"Processing '{0}'...", emuSection));
+                    backgroundWorker.ReportProgress((int)(i / (float)RalveRix.NumberOfEmulators * 100.0f), string.Format(@"Processing '{0}'...", emuSection));
                     int oldIndex = systemProfileSortIndexList[i].OldIndex;
                     // Both arrays are 1-based. Slots past the sorted count stay 0 in both, so the
                     // renumbering maps 0 to 10000 and back to 0.
